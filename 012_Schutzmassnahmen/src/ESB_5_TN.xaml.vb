@@ -1,0 +1,3 @@
+Partial Public Class ESB_5_TN
+
+End Class

@@ -1,0 +1,47 @@
+<Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Public Class KWh
+    Inherits System.Windows.Controls.UserControl
+    Implements System.Windows.Markup.IComponentConnector
+    
+    Friend WithEvents myMouseFrame As System.Windows.Controls.Border
+    
+    Friend WithEvents LayoutCanvas As System.Windows.Controls.Canvas
+    
+    Private _contentLoaded As Boolean
+    
+    '''<summary>
+    '''InitializeComponent
+    '''</summary>
+    <System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+     System.CodeDom.Compiler.GeneratedCodeAttribute("PresentationBuildTasks", "4.0.0.0")>  _
+    Public Sub InitializeComponent() Implements System.Windows.Markup.IComponentConnector.InitializeComponent
+        If _contentLoaded Then
+            Return
+        End If
+        _contentLoaded = true
+        Dim resourceLocater As System.Uri = New System.Uri("/Schutzmassnahmen;component/controls/netz/kwh.xaml", System.UriKind.Relative)
+        
+        #ExternalSource("..\..\Controls\Netz\kwh.xaml",1)
+        System.Windows.Application.LoadComponent(Me, resourceLocater)
+        
+        #End ExternalSource
+    End Sub
+    
+    <System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+     System.CodeDom.Compiler.GeneratedCodeAttribute("PresentationBuildTasks", "4.0.0.0"),  _
+     System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Never),  _
+     System.Diagnostics.CodeAnalysis.SuppressMessageAttribute("Microsoft.Design", "CA1033:InterfaceMethodsShouldBeCallableByChildTypes"),  _
+     System.Diagnostics.CodeAnalysis.SuppressMessageAttribute("Microsoft.Maintainability", "CA1502:AvoidExcessiveComplexity"),  _
+     System.Diagnostics.CodeAnalysis.SuppressMessageAttribute("Microsoft.Performance", "CA1800:DoNotCastUnnecessarily")>  _
+    Public Sub Connect(ByVal connectionId As Integer, ByVal target As Object) Implements System.Windows.Markup.IComponentConnector.Connect
+        If (connectionId = 1) Then
+            Me.myMouseFrame = CType(target,System.Windows.Controls.Border)
+            Return
+        End If
+        If (connectionId = 2) Then
+            Me.LayoutCanvas = CType(target,System.Windows.Controls.Canvas)
+            Return
+        End If
+        Me._contentLoaded = true
+    End Sub
+End Class

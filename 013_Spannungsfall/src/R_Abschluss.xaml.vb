@@ -1,0 +1,4 @@
+Partial Public Class R_Abschluss
+
+
+End Class
