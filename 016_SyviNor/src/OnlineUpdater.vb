@@ -148,7 +148,7 @@ Public Class OnlineUpdater
         xdoc.Declaration = New XDeclaration("1.0", "UTF-8", Nothing)
 
         Dim xUpdateInfo As XElement = <UpdateInfo Application=<%= _infoLocal.AppName %> UpdaterVersion=<%= _infoLocal.UpdaterVersion %>>
-                                              <Version Version=<%= _infoLocal.AppVersion %>/>
+                                              <Version Value=<%= _infoLocal.AppVersion %>/>
                                           </UpdateInfo>
         xdoc.Add(xUpdateInfo)
 

@@ -917,6 +917,12 @@ Public Class clsDatabase
         Private Liste As New Dictionary(Of String, clsParameter)
         Private _AllowZeroLengthForCharParameter As Boolean = True ' Character-Felder mit String der Länge 0 werden als SQL-null behandelt
 
+        Public Sub New(ByVal ParamArray Parameter() As clsParameter)
+            For Each p As clsParameter In Parameter
+                Liste.Add(UCase(p.Name), p)
+            Next
+        End Sub
+
         Public Sub Clear()
             ' Only the entries are removed; the index windows and AllowZeroLengthForCharParameter
             ' keep their values.
@@ -1341,16 +1347,27 @@ Public Class clsDatabase
             p = Nothing
         End Sub
 
-#Region " clsParameter "
-        ''' <summary>
-        ''' This is a plain holder; Len stays 0 unless an Add overload or the Len property sets it.
-        ''' </summary>
-        Private Class clsParameter
-            Public Type As OleDbType
-            Public Len As Integer
-            Public Value As Object
-        End Class
+    End Class
 #End Region
+
+#Region " clsParameter "
+    ''' <summary>
+    ''' This is a plain holder; Len stays 0 unless an Add overload or the Len property sets it.
+    ''' </summary>
+    Public Class clsParameter
+        Public Name As String
+        Public Type As OleDbType
+        Public Len As Integer
+        Public Value As Object
+
+        Public Sub New()
+        End Sub
+
+        Public Sub New(ByVal Name As String, ByVal Type As OleDbType, ByVal Value As Object)
+            Me.Name = Name
+            Me.Type = Type
+            Me.Value = Value
+        End Sub
     End Class
 #End Region
 End Class
