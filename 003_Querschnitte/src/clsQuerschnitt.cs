@@ -1,6 +1,6 @@
 using System;
 using SyviNor;
-using ObsalixKernel;
+using InstromKernel;
 
 namespace Querschnitte
 {

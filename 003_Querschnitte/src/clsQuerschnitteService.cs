@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using SyviNor;
 using System.Data.OleDb;
 using Microsoft.VisualBasic;
-using ObsalixKernel;
+using InstromKernel;
 
 
 namespace Querschnitte

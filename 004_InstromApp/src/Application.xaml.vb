@@ -34,7 +34,7 @@ Class Application
         ' Only the first inner exception's message is shown; deeper levels are dropped.
         If e.Exception.InnerException IsNot Nothing Then Details = e.Exception.InnerException.Message
 
-        Dim Meldung As New dlgMeldung(dlgMeldung.enmMeldungsdialog.Fehlermeldung, "Exception", e.Exception.Message, Details, System.Windows.MessageBoxButton.OK)
+        Dim Meldung As New dlgMeldung(dlgMeldung.enmMeldungsdialog.Fehler, "Exception", e.Exception.Message, Details, System.Windows.MessageBoxButton.OK)
         Meldung.Show()
 
     End Sub

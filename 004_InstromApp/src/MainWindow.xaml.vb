@@ -1,11 +1,9 @@
-Imports InstromKernel.clsKabel.eKabeleigenschaften
 Imports System.Collections.ObjectModel
 Imports Netz_GUI
 Imports InstromKernel
 Imports Netzeditor
 Imports System.ComponentModel
 Imports Netzeditor.clsSchalter
-Imports Kabel.clsKabeltypen.eKabeleigenschaften
 Imports System.Windows.Media.Animation
 Imports SyviNor
 Imports Schutzmassnahmen

@@ -46,9 +46,9 @@ Public Class AuswahlDialog
     ''' </summary>
     Private Sub dlgAuswahl_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles MyBase.Loaded
         Try
-            Me.Title = Global.ObsalixKernel.Anwendung.Translate("Formularauswahl")
-            Me.ButtonAccept.Content = Global.ObsalixKernel.Anwendung.Translate("Anzeigen")
-            Me.ButtonCancel.Content = Global.ObsalixKernel.Anwendung.Translate("Abbrechen")
+            Me.Title = Global.InstromKernel.Anwendung.Translate("Formularauswahl")
+            Me.ButtonAccept.Content = Global.InstromKernel.Anwendung.Translate("Anzeigen")
+            Me.ButtonCancel.Content = Global.InstromKernel.Anwendung.Translate("Abbrechen")
 
             'datagrid füllen:
             Me.FormularGruppen.ItemsSource = Me._KonfigListe
@@ -78,7 +78,7 @@ Public Class AuswahlDialog
         ' With nothing selected, the notice is shown and the dialog stays open with no
         ' DialogResult set.
         If Counter = 0 Then
-            Global.ObsalixKernel.Anwendung.Hinweis(Global.ObsalixKernel.Anwendung.Translate("Sie haben keine Dokumente für die Anzeige ausgewählt!"), "", MessageBoxButton.OK, Nothing)
+            Global.InstromKernel.Anwendung.Hinweis(Global.InstromKernel.Anwendung.Translate("Sie haben keine Dokumente für die Anzeige ausgewählt!"), "", MessageBoxButton.OK, Nothing)
         Else
             Me.DialogResult = True
             Me.Close()

@@ -2,7 +2,7 @@ Imports Netzeditor.clsDef
 Imports Netzeditor.CommonCommands
 Imports System.Windows
 Imports System.Windows.Input
-Imports ObsalixKernel
+Imports InstromKernel
 
 Public Class ContextMenuDokumente
 

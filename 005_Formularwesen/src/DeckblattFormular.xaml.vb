@@ -14,22 +14,22 @@ Public Class DeckblattFormular
     Private Sub Page_Loaded(sender As Object, e As Windows.RoutedEventArgs) Handles Me.Loaded
 
 
-        lbKunde.Text = ObsalixKernel.Anwendung.Translate("Kunde")
-        lbAnlagenbezeichnung.Text = ObsalixKernel.Anwendung.Translate("Anlagenbezeichnung")
-        lbHersteller.Text = ObsalixKernel.Anwendung.Translate("Hersteller") & " / " & ObsalixKernel.Anwendung.Translate("Firma")
-        lbProjektname.Text = ObsalixKernel.Anwendung.Translate("Projektname")
-        lbProjektnummer.Text = ObsalixKernel.Anwendung.Translate("Projektnummer")
-        lbInstallationsOrt.Text = ObsalixKernel.Anwendung.Translate("Installationsort")
-        lbProjektVerantwortlicher.Text = ObsalixKernel.Anwendung.Translate("Projektverantwortlicher")
-        lbErstellt.Text = ObsalixKernel.Anwendung.Translate("erstellt")
-        lbBearbeitet.Text = ObsalixKernel.Anwendung.Translate("zuletzt bearbeitet am")
+        lbKunde.Text = InstromKernel.Anwendung.Translate("Kunde")
+        lbAnlagenbezeichnung.Text = InstromKernel.Anwendung.Translate("Anlagenbezeichnung")
+        lbHersteller.Text = InstromKernel.Anwendung.Translate("Hersteller") & " / " & InstromKernel.Anwendung.Translate("Firma")
+        lbProjektname.Text = InstromKernel.Anwendung.Translate("Projektname")
+        lbProjektnummer.Text = InstromKernel.Anwendung.Translate("Projektnummer")
+        lbInstallationsOrt.Text = InstromKernel.Anwendung.Translate("Installationsort")
+        lbProjektVerantwortlicher.Text = InstromKernel.Anwendung.Translate("Projektverantwortlicher")
+        lbErstellt.Text = InstromKernel.Anwendung.Translate("erstellt")
+        lbBearbeitet.Text = InstromKernel.Anwendung.Translate("zuletzt bearbeitet am")
 
-        lbBewilligung.Content = ObsalixKernel.Anwendung.Translate("Bewilligung")
-        lbKommentar.Text = ObsalixKernel.Anwendung.Translate("Kommentar")
+        lbBewilligung.Content = InstromKernel.Anwendung.Translate("Bewilligung")
+        lbKommentar.Text = InstromKernel.Anwendung.Translate("Kommentar")
 
-        lbTel.Content = ObsalixKernel.Anwendung.Translate("Telefon")
-        lbFax.Content = ObsalixKernel.Anwendung.Translate("Fax")
-        lbEmail.Content = ObsalixKernel.Anwendung.Translate("Email")
+        lbTel.Content = InstromKernel.Anwendung.Translate("Telefon")
+        lbFax.Content = InstromKernel.Anwendung.Translate("Fax")
+        lbEmail.Content = InstromKernel.Anwendung.Translate("Email")
 
         ' Without an open project only the captions are set and every data field stays blank.
         ' FormularGruppe is read only inside this branch, so it must be assigned before Loaded

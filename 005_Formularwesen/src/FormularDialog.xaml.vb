@@ -293,7 +293,7 @@ Public Class FormularDialog : Inherits System.Windows.Window : Implements System
                     Dim bd As Border
                     ' Both children sit in the same grid cell, so the second one is drawn over the
                     ' page.
-                    If ObsalixKernel.Anwendung.Ausbildungsversion Then
+                    If InstromKernel.Anwendung.Ausbildungsversion Then
                         Dim gP As New Grid
                         gP.Children.Add(myFrameS)
                         gP.Children.Add(New AusbildungsVersion)
@@ -664,7 +664,7 @@ Public Class FormularDialog : Inherits System.Windows.Window : Implements System
         If pdlg.ShowDialog().Value Then
             ' The paginator uses the printable area chosen in the dialog, not the form's own size.
             myPages = New CustomPaginator(lstSeiten, New Size(pdlg.PrintableAreaWidth, pdlg.PrintableAreaHeight))
-            pdlg.PrintDocument(myPages, ObsalixKernel.Anwendung.ApplicationName & " - Formulardruck")
+            pdlg.PrintDocument(myPages, InstromKernel.Anwendung.ApplicationName & " - Formulardruck")
 
             'Die Rotation wäre den Formularen sonst im Weg. Also danach wieder zurücksetzen.
             For Each seite As FormularSeite In lstSeiten
@@ -831,29 +831,29 @@ Public Class FormularDialog : Inherits System.Windows.Window : Implements System
     Private Sub Window_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles MyBase.Loaded
         '#Menü Datei#
         'Hauptmenueintrag
-        DateiMenuItem.Header = ObsalixKernel.Anwendung.Translate("Datei")
+        DateiMenuItem.Header = InstromKernel.Anwendung.Translate("Datei")
         'Dokumente drucken
-        DruckenMenuItem.Header = ObsalixKernel.Anwendung.Translate("Drucken")
-        DruckenSeiteMenuItem.Header = ObsalixKernel.Anwendung.Translate("Drucken (Aktuelle Seite)")
+        DruckenMenuItem.Header = InstromKernel.Anwendung.Translate("Drucken")
+        DruckenSeiteMenuItem.Header = InstromKernel.Anwendung.Translate("Drucken (Aktuelle Seite)")
         ' Both print items share the Print command and its gesture. Clearing the text keeps the
         ' shortcut from being shown twice.
         DruckenSeiteMenuItem.InputGestureText = ""
         'Dialog abschliessen
-        SchliessenMenuItem.Header = ObsalixKernel.Anwendung.Translate("Schließen")
+        SchliessenMenuItem.Header = InstromKernel.Anwendung.Translate("Schließen")
 
         '#Menü Ansicht#
         'Hauptmenueintrag
-        AnsichtMenuItem.Header = ObsalixKernel.Anwendung.Translate("Ansicht")
+        AnsichtMenuItem.Header = InstromKernel.Anwendung.Translate("Ansicht")
         'Fenstergrösse anpassen
-        FenstergroesseMenuItem.Header = ObsalixKernel.Anwendung.Translate("Fenstergrösse")
-        FensterbreiteMenuItem.Header = ObsalixKernel.Anwendung.Translate("Fensterbreite")
-        FensterhoeheMenuItem.Header = ObsalixKernel.Anwendung.Translate("Fensterhöhe")
+        FenstergroesseMenuItem.Header = InstromKernel.Anwendung.Translate("Fenstergrösse")
+        FensterbreiteMenuItem.Header = InstromKernel.Anwendung.Translate("Fensterbreite")
+        FensterhoeheMenuItem.Header = InstromKernel.Anwendung.Translate("Fensterhöhe")
         'Vergrössern
-        VergroessernMenuItem.Header = ObsalixKernel.Anwendung.Translate("Vergrössern")
-        VerkleinernMenuItem.Header = ObsalixKernel.Anwendung.Translate("Verkleinern")
+        VergroessernMenuItem.Header = InstromKernel.Anwendung.Translate("Vergrössern")
+        VerkleinernMenuItem.Header = InstromKernel.Anwendung.Translate("Verkleinern")
         'Format
-        MenuFormatHoch.Header = ObsalixKernel.Anwendung.Translate("Hochformat (Alle Seiten)")
-        MenuFormatQuer.Header = ObsalixKernel.Anwendung.Translate("Querformat (Alle Seiten)")
+        MenuFormatHoch.Header = InstromKernel.Anwendung.Translate("Hochformat (Alle Seiten)")
+        MenuFormatQuer.Header = InstromKernel.Anwendung.Translate("Querformat (Alle Seiten)")
 
         ' The scroll handler is attached only after load, so scrolling during construction cannot
         ' touch the page list.
@@ -942,10 +942,10 @@ Public Class FormularDialog : Inherits System.Windows.Window : Implements System
 
         Dim saveFileDialog1 As New Microsoft.Win32.SaveFileDialog()
 
-        saveFileDialog1.InitialDirectory = ObsalixKernel.Anwendung.Dokumentenpfad
+        saveFileDialog1.InitialDirectory = InstromKernel.Anwendung.Dokumentenpfad
         ' StreamWriter without an explicit encoding writes UTF-8, matching the filter label. False
         ' overwrites an existing file. The dialog asks before overwriting.
-        saveFileDialog1.Filter = ObsalixKernel.Anwendung.Translate("Textdatei") & " Unicode (UTF-8) |*.txt"
+        saveFileDialog1.Filter = InstromKernel.Anwendung.Translate("Textdatei") & " Unicode (UTF-8) |*.txt"
         saveFileDialog1.FileName = Formular.FormularName & ".txt"
         saveFileDialog1.OverwritePrompt = True
         If Not saveFileDialog1.ShowDialog().Value Then Exit Sub

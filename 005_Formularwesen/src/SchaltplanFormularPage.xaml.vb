@@ -2,7 +2,7 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.ComponentModel
 Imports Netzeditor
-Imports ObsalixKernel
+Imports InstromKernel
 
 Public Class SchaltplanFormularPage
     Inherits Page

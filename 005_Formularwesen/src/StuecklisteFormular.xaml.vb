@@ -271,9 +271,9 @@ Public Partial Class StuecklisteFormular
 
     Private Sub Page_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         ' Headers are translated on every Loaded, not in the constructor.
-        colBezeichnung.Header = ObsalixKernel.Anwendung.Translate("Bezeichnung")
-        colDaten.Header = ObsalixKernel.Anwendung.Translate("Daten")
-        colMenge.Header = ObsalixKernel.Anwendung.Translate("Menge")
+        colBezeichnung.Header = InstromKernel.Anwendung.Translate("Bezeichnung")
+        colDaten.Header = InstromKernel.Anwendung.Translate("Daten")
+        colMenge.Header = InstromKernel.Anwendung.Translate("Menge")
     End Sub
 
 End Class

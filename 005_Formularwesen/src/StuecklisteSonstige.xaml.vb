@@ -52,18 +52,18 @@ Public Class StuecklisteSonstige
 #Region "Eventhandling"
     Private Sub Window_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
 
-        Me.ButtonDelete.Content = Global.ObsalixKernel.Anwendung.Translate("Löschen")
-        Me.ButtonEdit.Content = Global.ObsalixKernel.Anwendung.Translate("Bearbeiten")
-        Me.ButtonInsert.Content = Global.ObsalixKernel.Anwendung.Translate("Einfügen")
-        Me.ButtonCancel.Content = Global.ObsalixKernel.Anwendung.Translate("Abbrechen")
+        Me.ButtonDelete.Content = Global.InstromKernel.Anwendung.Translate("Löschen")
+        Me.ButtonEdit.Content = Global.InstromKernel.Anwendung.Translate("Bearbeiten")
+        Me.ButtonInsert.Content = Global.InstromKernel.Anwendung.Translate("Einfügen")
+        Me.ButtonCancel.Content = Global.InstromKernel.Anwendung.Translate("Abbrechen")
 
-        Me.ColumnBezeichnung.Header = Global.ObsalixKernel.Anwendung.Translate("Bezeichnung")
-        Me.ColumnOrt.Header = Global.ObsalixKernel.Anwendung.Translate("Ort")
-        Me.ColumnAnlage.Header = Global.ObsalixKernel.Anwendung.Translate("Anlage")
-        Me.ColumnDaten.Header = Global.ObsalixKernel.Anwendung.Translate("Daten")
-        Me.ColumnMenge.Header = Global.ObsalixKernel.Anwendung.Translate("Menge")
+        Me.ColumnBezeichnung.Header = Global.InstromKernel.Anwendung.Translate("Bezeichnung")
+        Me.ColumnOrt.Header = Global.InstromKernel.Anwendung.Translate("Ort")
+        Me.ColumnAnlage.Header = Global.InstromKernel.Anwendung.Translate("Anlage")
+        Me.ColumnDaten.Header = Global.InstromKernel.Anwendung.Translate("Daten")
+        Me.ColumnMenge.Header = Global.InstromKernel.Anwendung.Translate("Menge")
 
-        Me.Title = Global.ObsalixKernel.Anwendung.Translate("Manuelle Stücklisteneinträge")
+        Me.Title = Global.InstromKernel.Anwendung.Translate("Manuelle Stücklisteneinträge")
 
         ' GetStueckliste fills the passed collection. The same call refreshes the list after saves
         ' and deletes.

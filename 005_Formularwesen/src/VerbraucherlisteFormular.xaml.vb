@@ -121,12 +121,12 @@ Public Partial Class VerbraucherlisteFormular
 
     Private Sub Page_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         ' Both words are translated separately and joined with a slash.
-        colKnoten.Header = ObsalixKernel.Anwendung.Translate("Knoten") & "/" & ObsalixKernel.Anwendung.Translate("Zweig")
-        colBMK.Header = ObsalixKernel.Anwendung.Translate("BMK")
-        colBezeichnung.Header = ObsalixKernel.Anwendung.Translate("Bezeichnung")
-        ColAnzahl.Header = ObsalixKernel.Anwendung.Translate("Anzahl")
-        ColEin.Header = ObsalixKernel.Anwendung.Translate("Ein")
-        ColParameter.Header = ObsalixKernel.Anwendung.Translate("Parameter")
-        ColFehlerstatus.Header = ObsalixKernel.Anwendung.Translate("Fehlerstatus")
+        colKnoten.Header = InstromKernel.Anwendung.Translate("Knoten") & "/" & InstromKernel.Anwendung.Translate("Zweig")
+        colBMK.Header = InstromKernel.Anwendung.Translate("BMK")
+        colBezeichnung.Header = InstromKernel.Anwendung.Translate("Bezeichnung")
+        ColAnzahl.Header = InstromKernel.Anwendung.Translate("Anzahl")
+        ColEin.Header = InstromKernel.Anwendung.Translate("Ein")
+        ColParameter.Header = InstromKernel.Anwendung.Translate("Parameter")
+        ColFehlerstatus.Header = InstromKernel.Anwendung.Translate("Fehlerstatus")
     End Sub
 End Class

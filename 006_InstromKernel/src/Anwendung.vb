@@ -400,7 +400,7 @@ Public Class Anwendung
                 End If
 
                 If ReadSettings() Then
-                    SyviNor.clsInitErrorDialog.SetErrorDialog()
+                    clsInitErrorDialog.SetErrorDialog()
                     _isInited = True
                     Return True
                 Else

@@ -233,4 +233,36 @@ Partial Public Class clsResourcen
         End Try
     End Function
 
+    Private _FehlendeZuordnungen As List(Of String)
+
+    ''' <summary>
+    ''' IDs of the loaded translations that have no resZuordnung row for _ModulID. Read once from the
+    ''' database and then kept, so that ZuordnungenEintragen can clear it after writing the rows.
+    ''' </summary>
+    Public Function FehlendeZuordnungen() As List(Of String)
+        Dim Sql As String = "select ID from resZuordnung where ID_Module=@ID_Module"
+
+        If _FehlendeZuordnungen IsNot Nothing Then Return _FehlendeZuordnungen
+        _FehlendeZuordnungen = New List(Of String)
+        Try
+            Dim db As New clsDatabase
+            If Resourcen IsNot Nothing AndAlso db.Open(Anwendung.ResourcenDatenbank, Anwendung.Gruppendatei, Anwendung.Benutzer, Anwendung.Passwort, True, False) Then
+                Dim Zugeordnet As New HashSet(Of String)
+                Dim rd As OleDb.OleDbDataReader = db.GetDataReader(Sql, New clsDatabase.clsParameterListe(New clsDatabase.clsParameter("ID_Module", OleDb.OleDbType.Integer, _ModulID)))
+                Do While rd.Read
+                    Zugeordnet.Add(clsDatabase.StringAuslesen(rd, 0, ""))
+                Loop
+                rd.Close()
+                db.Close()
+
+                For Each ID As String In Resourcen.Keys
+                    If Not Zugeordnet.Contains(ID) Then _FehlendeZuordnungen.Add(ID)
+                Next
+            End If
+        Catch ex As Exception
+            AppError.Message(ex, Sql, False)
+        End Try
+        Return _FehlendeZuordnungen
+    End Function
+
 End Class

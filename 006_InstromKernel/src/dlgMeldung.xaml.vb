@@ -1,5 +1,4 @@
 Imports System.Windows
-Imports TEAM.kalkpez.gvk.pia.InstromKernelConfig
 
 Public Class dlgMeldung
 

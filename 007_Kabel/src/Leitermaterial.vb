@@ -25,7 +25,7 @@ Public Class Leitermaterial
     End Get
   End Property
 
-  Public ReadOnly Property Alpha20Temp As String
+  Public ReadOnly Property Alpha20Temp As Double
     Get
       Return _alpha20Temp
     End Get

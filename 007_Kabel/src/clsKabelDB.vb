@@ -71,7 +71,7 @@ Public Class clsKabelDB
 
     Public Function TempLeiterZurBauartID(ByVal BauartID As String) As Double
         If String.IsNullOrEmpty(BauartID) Then
-            Return ""
+            Return 0
         End If
 
         Dim SQL As String = "Select TempLeiter from VIEW_Bauarten Where BauartID = " & SqlText(BauartID)
@@ -80,7 +80,7 @@ Public Class clsKabelDB
 
     Public Function LeitermaterialIDZurBauartID(ByVal BauartID As String) As Double
         If String.IsNullOrEmpty(BauartID) Then
-            Return ""
+            Return 0
         End If
 
         Dim SQL As String = "Select LeitermaterialID from VIEW_Bauarten Where BauartID = " & SqlText(BauartID)
@@ -89,7 +89,7 @@ Public Class clsKabelDB
 
     Public Function GetBezugstemperatur(ByVal VerlegeartID As String) As Double
         If String.IsNullOrEmpty(VerlegeartID) Then
-            Return ""
+            Return Double.NaN
         End If
 
         Dim SQL As String = "Select Bezugstemperatur from VIEW_RefVA where RefVAID = " & SqlText(VerlegeartID)
@@ -123,7 +123,7 @@ Public Class clsKabelDB
             ' of 20 yields 2.5. No matching row leaves NaN.
             SQL = ("SELECT Querschnitt FROM VIEW_Strombelastbarkeit WHERE RefVAID = " & SqlText(VerlegeartID) & " AND IsoMaterialID = " & IsoMaterialID & " AND LeitungsartID = " & LeitungsArtID & " AND LeiterMaterialID = " & LeiterMatID & " AND BetriebsartID = " & BetriebsartID & " AND " & "Imax30" & " >= " & Strom.ToString().Replace(",", ".") & " ORDER BY Querschnitt ASC")
 
-            DBReader = DB.GetDataReader(SQL)
+            DBReader = DB.GetDataReader(SQL, Me.ParameterLand)
 
             dBelastungsgrenze = Double.NaN
             While DBReader.Read()
@@ -187,7 +187,7 @@ Public Class clsKabelDB
 
         Try
             SQL = "SELECT DISTINCT Querschnitt, Imax30 FROM VIEW_Strombelastbarkeit WHERE RefVAID = " & SqlText(refVA.ID) & " AND IsoMaterialID = " & bauart.Isomaterial.ID & " AND LeitungsartID = " & bauart.Leitungsart.ID & " AND LeiterMaterialID = " & bauart.Leitermaterial.ID & " AND BetriebsartID = " & betriebsart.ID
-            DBReader = DB.GetDataReader(SQL)
+            DBReader = DB.GetDataReader(SQL, Me.ParameterLand)
 
             Dim strombelastbarkeiten As New List(Of Strombelastbarkeit)
             While DBReader.Read()
@@ -217,7 +217,7 @@ Public Class clsKabelDB
             ' No RefVAID filter: each row carries its own installation method, which is
             ' resolved per row.
             SQL = "SELECT DISTINCT RefVAID, Querschnitt, Imax30 FROM VIEW_Strombelastbarkeit WHERE IsoMaterialID = " & bauart.Isomaterial.ID & " AND LeitungsartID = " & bauart.Leitungsart.ID & " AND LeiterMaterialID = " & bauart.Leitermaterial.ID & " AND BetriebsartID = " & betriebsart.ID
-            DBReader = DB.GetDataReader(SQL)
+            DBReader = DB.GetDataReader(SQL, Me.ParameterLand)
 
             Dim strombelastbarkeiten As New List(Of Strombelastbarkeit)
             While DBReader.Read()

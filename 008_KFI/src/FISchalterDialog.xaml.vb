@@ -13,7 +13,7 @@ Public Class FISchalterDialog
     ''' <summary>
     ''' Must be called before the dialog is shown, because Initdata reads the breaker passed here.
     ''' </summary>
-    Public Sub Init(ByVal Resourcen As ObsalixKernel.clsResourcen, ByVal FISchalter As clsFIBase)
+    Public Sub Init(ByVal Resourcen As InstromKernel.clsResourcen, ByVal FISchalter As clsFIBase)
 
         Me.FISchalter = FISchalter
         InitResourcen(Resourcen)
@@ -21,7 +21,7 @@ Public Class FISchalterDialog
 
     End Sub
 
-    Private Sub InitResourcen(ByVal Resourcen As ObsalixKernel.clsResourcen)
+    Private Sub InitResourcen(ByVal Resourcen As InstromKernel.clsResourcen)
         OkButton.Content = Resourcen.Text("Ok")
         CancelButton.Content = Resourcen.Text("Abbrechen")
         Title = Resourcen.Text("FI-Schalter")

@@ -130,25 +130,20 @@ Public Class GebundenerMesswert
         End Set
     End Property
 
-    Public Property FontSize1 As Integer Implements IValue.FontSize1
+    Public Property FontSize1 As Double Implements IValue.FontSize1
         Get
-            ' CInt rounds a fractional size to the nearest integer, ties to even: 10.5 reads back
-            ' as 10.
-            Return CInt(Messwert.FontSize1)
+            Return Messwert.FontSize1
         End Get
-        Set(value As Integer)
+        Set(value As Double)
             Messwert.FontSize1 = value
         End Set
     End Property
 
-    ''' <summary>
-    ''' Same rounding as FontSize1.
-    ''' </summary>
-    Public Property FontSize2 As Integer Implements IValue.FontSize2
+    Public Property FontSize2 As Double Implements IValue.FontSize2
         Get
-            Return CInt(Messwert.FontSize2)
+            Return Messwert.FontSize2
         End Get
-        Set(value As Integer)
+        Set(value As Double)
             Messwert.FontSize2 = value
         End Set
     End Property

@@ -15,7 +15,7 @@ Public Class clsControlTools
         Try
             ' Only the folder part passes through UriPath; ImageName is appended as given. Any
             ' exception yields Nothing.
-            Return New BitmapImage(New Uri(UriPath(ObsalixKernel.Anwendung.Bilderpfad & "\Schutzmassnahmen\") & ImageName, UriKind.Absolute))
+            Return New BitmapImage(New Uri(UriPath(InstromKernel.Anwendung.Bilderpfad & "\Schutzmassnahmen\") & ImageName, UriKind.Absolute))
         Catch ex As Exception
             Return Nothing
         End Try

@@ -1,11 +1,11 @@
 Public Class clsEingaben
 
-    Private Shared _Resourcen As ObsalixKernel.clsResourcen
+    Private Shared _Resourcen As InstromKernel.clsResourcen
 
     ''' <summary>
     ''' Must be called before TextPruefen, which takes all its messages from these resources.
     ''' </summary>
-    Public Shared Sub InitResource(ByVal Resourcen As ObsalixKernel.clsResourcen)
+    Public Shared Sub InitResource(ByVal Resourcen As InstromKernel.clsResourcen)
         _Resourcen = Resourcen
     End Sub
 

@@ -1,4 +1,3 @@
-Imports InstromKernel.clsIec60909
 
 
 

@@ -344,7 +344,7 @@ Partial Public Class dlgMessen
                 Loop
             Next
             If blnTestStr Then
-                Me.DiagrammKurven.AutoSkalierungY = WPFControls.Diagramm.enmAutoScale.Fixed
+                Me.DiagrammKurven.AutoSkalierungY = WPFControls.Diagramm.enmAutoScale.Keine
                 Me.DiagrammKurven.Phys_y_min = -100
                 Me.DiagrammKurven.Phys_y_max = +100
             Else

@@ -5,7 +5,7 @@ Imports SyviNor.clsTools
 
 Imports Netzeditor
 Imports Netzeditor.clsDef
-Imports ObsalixKernel.Anwendung
+Imports InstromKernel.Anwendung
 
 Partial Public Class dlgMotorschutz
     Private _Motorschutz As clsMotorschutz

@@ -1,5 +1,5 @@
 Imports SyviNor
-Imports ObsalixKernel
+Imports InstromKernel
 
 Public Class clsETNetz
 

@@ -1,6 +1,6 @@
 Imports System.Windows
 Imports System.Windows.Media
-Imports ObsalixKernel
+Imports InstromKernel
 Imports Netzeditor.clsDrawText
 
 Public Class clsNetzZeichnen

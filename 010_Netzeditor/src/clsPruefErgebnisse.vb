@@ -1,5 +1,5 @@
 Imports SyviNor
-Imports ObsalixKernel
+Imports InstromKernel
 Imports WPFKernel
 Imports WPFControls
 

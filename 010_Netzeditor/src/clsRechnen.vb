@@ -1,5 +1,5 @@
 Imports SyviNor
-Imports ObsalixKernel
+Imports InstromKernel
 
 ''' <summary>
 ''' Load flow by repeated sweeps over a radial net rooted at Knoten(0). Load currents are summed

@@ -3,7 +3,7 @@ Imports SyviNor
 Imports System.Windows.Media
 Imports System.Windows
 Imports WPFControls
-Imports ObsalixKernel
+Imports InstromKernel
 
 ''' <summary>
 ''' Circuit breaker with 1 to 4 poles that can be fitted as several devices. Its pole count is

@@ -1,7 +1,7 @@
 Imports System.Windows
 Imports System.Windows.Media
 Imports SyviNor
-Imports ObsalixKernel
+Imports InstromKernel
 Imports WPFControls
 
 Public Class clsSicherung

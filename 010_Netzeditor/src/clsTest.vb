@@ -1,5 +1,5 @@
 Imports System.IO
-Imports ObsalixKernel.Anwendung
+Imports InstromKernel.Anwendung
 Imports System.Windows.Media
 
 ''' <summary>
@@ -13,7 +13,7 @@ Public Class clsTest
         Try
             ' The file name carries the start time to the second, and an existing file of that
             ' name is emptied.
-            DateiName = Path.Combine(ObsalixKernel.Anwendung.Arbeitspfad, "NetzTest_" & Format(Now, "yyMMdd_hhmmss") & ".txt")
+            DateiName = Path.Combine(InstromKernel.Anwendung.Arbeitspfad, "NetzTest_" & Format(Now, "yyMMdd_hhmmss") & ".txt")
             Using SW As New StreamWriter(DateiName, False)
                 SW.Close()
             End Using

@@ -1,4 +1,3 @@
-Imports InstromKernel.VB6Kompatibilität
 Imports WPFControls
 
 Partial Public Class clsVerlaengerung

@@ -11,6 +11,19 @@ Public Class clsSchutzkennlinie
         Kennlinie
         unendlich
         sofort
+        ' Zustände der Auswertung im Wirkungsbereich: kein Fehlerstrom / noch keine berechenbare Zeit
+        Init
+        KeinBerechenbarerStrom
+        ' Weitere Namen der Aufrufer
+        Undefiniert = unbekannt
+        Normal = Kennlinie
+        Unterhalb = unendlich
+        Keine = unendlich
+        Keine_Ausloesung = unendlich
+        unendliche_Zeit = unendlich
+        Oberhalb = sofort
+        Sofortausloesung = sofort
+        Direkt = sofort
     End Enum
     Public Enum enmAusloesestrom
         unbekannt

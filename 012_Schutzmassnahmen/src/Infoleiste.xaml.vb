@@ -35,9 +35,9 @@ Public Class InfoLeiste
         Dim Fazit As String
         Dim Schaden As String = Nothing
         With Auswertung
-            ' A zero Abschaltzeit_Ta hides both measurements; the message then depends only on
+            ' Init (no fault current) hides both measurements; the message then depends only on
             ' the fault flags, with both faults outside an IT network not treated.
-            If .Abschaltzeit_Ta = 0 Then
+            If .Abschaltzeit_Ta = clsSchutzkennlinie.enmAbschaltzeit.Init Then
                 Messwert_IF.Visibility = Windows.Visibility.Collapsed
                 Messwert_tA.Visibility = Windows.Visibility.Collapsed
                 Ausloesung = ""

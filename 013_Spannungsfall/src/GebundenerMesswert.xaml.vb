@@ -160,20 +160,20 @@ Public Class GebundenerMesswert
         End Set
     End Property
 
-    Public Property FontSize1 As Integer Implements WPFControls.Messwert.IValue.FontSize1
+    Public Property FontSize1 As Double Implements WPFControls.Messwert.IValue.FontSize1
         Get
             Return Messwert.FontSize1
         End Get
-        Set(value As Integer)
+        Set(value As Double)
             Messwert.FontSize1 = value
         End Set
     End Property
 
-    Public Property FontSize2 As Integer Implements WPFControls.Messwert.IValue.FontSize2
+    Public Property FontSize2 As Double Implements WPFControls.Messwert.IValue.FontSize2
         Get
             Return Messwert.FontSize2
         End Get
-        Set(value As Integer)
+        Set(value As Double)
             Messwert.FontSize2 = value
         End Set
     End Property

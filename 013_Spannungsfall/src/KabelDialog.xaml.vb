@@ -88,7 +88,7 @@ Partial Public Class KabelDialog
         End Set
     End Property
 
-    Public Sub Init(Resourcen As ObsalixKernel.clsResourcen, Impedanz As clsImpedanzBase)
+    Public Sub Init(Resourcen As InstromKernel.clsResourcen, Impedanz As clsImpedanzBase)
 
         Me.Impedanz = Impedanz
 
@@ -108,7 +108,7 @@ Partial Public Class KabelDialog
 
     End Sub
 
-    Private Sub InitResourcen(Resourcen As ObsalixKernel.clsResourcen)
+    Private Sub InitResourcen(Resourcen As InstromKernel.clsResourcen)
 
         Me.OkButton.Content = "Ok"
         Me.CancelButton.Content = "Abbrechen"

@@ -1,5 +1,5 @@
 Imports Obsalix
-Imports ObsalixKernel
+Imports InstromKernel
 ''' <summary>
 ''' Fuse symbol for one clsSicherung. The first display shows IBemessung and the second shows a
 ''' power derived from it.

@@ -1,5 +1,5 @@
 Imports Obsalix
-Imports Obsalix.ObsalixKernel
+Imports InstromKernel
 Imports DesignerProperties = System.ComponentModel.DesignerProperties
 ''' <summary>
 ''' Cable symbol for one clsImpedanz. The three displays show Widerstand, Querschnitt and Laenge,

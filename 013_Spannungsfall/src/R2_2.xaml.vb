@@ -1,5 +1,5 @@
 Imports Obsalix
-Imports ObsalixKernel
+Imports InstromKernel
 ''' <summary>
 ''' Cable symbol for one clsImpedanz. The three displays show Widerstand, Querschnitt and Laenge,
 ''' and each one carries Titel2 as K2.

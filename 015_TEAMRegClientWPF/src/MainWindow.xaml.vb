@@ -163,7 +163,8 @@ Public Class MainWindow
             End If
 
             ' Either an exception or a Nothing result with the commercial code triggers one retry
-            ' with the residential code. An exception from the retry goes to the outer Catch.
+            ' with the residential code. An exception or a Nothing result from the retry goes to
+            ' the outer Catch.
             Try
                 licence = LicenceManager.getLicenceFromEncryptedData(s_code, Me.TextBoxlicenceString.Text, s_KEY)
                 ' Aus irgendeinem Grund kann drauf bestanden werden, dass SonarQube die Exception auch als Variable kennt.
@@ -172,6 +173,7 @@ Public Class MainWindow
             Catch ex As Exception
                 s_KEY = ProduktCodeWohnung
                 licence = LicenceManager.getLicenceFromEncryptedData(s_code, Me.TextBoxlicenceString.Text, s_KEY)
+                If licence Is Nothing Then Throw New Exception("Missbrauch von Exception-Handling!")
             End Try
 
         Catch ex As Exception
@@ -207,10 +209,7 @@ Public Class MainWindow
         Me.ButtonCancel.ToolTip = "Programm beenden"
 
         Me.statusLabel.Text = "Gültige Registrierung: " & Me.licence.getLicensee()
-        ' The product code is stored as Base64 of its bytes in the system default code page;
-        ' "IP5G" gives "SVA1Rw==".
-        Dim Licencee As String = System.Convert.ToBase64String(System.Text.Encoding.Default.GetBytes(s_KEY))
-        If LicenceManager.writeLicenceToReg(Me.licence, Licencee) Then
+        If LicenceManager.writeLicenceToReg(Me.licence, s_KEY) Then
             ' RegistrierungOk becomes True only when the registry write succeeds, not merely when
             ' the licence validates.
             _RegistrierungOk = True

@@ -256,13 +256,13 @@ Public Class VerteilerAufbauplan
                     With DirectCast(o, VAP_Verteilerfeld)
                         If .NumChildren > 0 Then
                             ' Cancel leaves the field, its devices and the list unchanged.
-                            If ObsalixKernel.Anwendung.Rueckfrage("Löschen des Verteilerfeldes", "Auch die Geräte auf dem Verteilerfeld werden entfernt.", MessageBoxButton.OKCancel, Nothing) = MessageBoxResult.Cancel Then Exit Sub
+                            If InstromKernel.Anwendung.Rueckfrage("Löschen des Verteilerfeldes", "Auch die Geräte auf dem Verteilerfeld werden entfernt.", MessageBoxButton.OKCancel, Nothing) = MessageBoxResult.Cancel Then Exit Sub
                             .Clear()
                         End If
                     End With
                 ElseIf TypeOf (o) Is VAP_Zaehlerplatz AndAlso DirectCast(o, VAP_Zaehlerplatz).HasZaehler Then
                     'Bei Zählerplätzen, auch den Zähler entfernen, sofern verbose aktiv
-                    If ObsalixKernel.Anwendung.Rueckfrage("Löschen des Zählerplatzes", "Auch der Zähler auf dem Zählerplatz wird entfernt.", MessageBoxButton.OKCancel, Nothing) = MessageBoxResult.Cancel Then Exit Sub
+                    If InstromKernel.Anwendung.Rueckfrage("Löschen des Zählerplatzes", "Auch der Zähler auf dem Zählerplatz wird entfernt.", MessageBoxButton.OKCancel, Nothing) = MessageBoxResult.Cancel Then Exit Sub
                     DirectCast(o, VAP_Zaehlerplatz).RemoveZaehler()
                 End If
             End If
@@ -546,7 +546,7 @@ Public Class VerteilerAufbauplan
     ''' <remarks></remarks>
     Public Sub AutoVerschiebenAufPlatte(ByVal ownerWindow As Window)
         ' Asks first. Any answer other than Yes leaves all elements where they are.
-        If ObsalixKernel.Anwendung.Rueckfrage("Einige Elemente des Verteilerplans sind außerhalb der Aufbaufläche platziert.", "Sollen diese Elemente automatisch in die Aufbaufläche verschoben werden?.", MessageBoxButton.YesNo, ownerWindow) <> MessageBoxResult.Yes Then Return
+        If InstromKernel.Anwendung.Rueckfrage("Einige Elemente des Verteilerplans sind außerhalb der Aufbaufläche platziert.", "Sollen diese Elemente automatisch in die Aufbaufläche verschoben werden?.", MessageBoxButton.YesNo, ownerWindow) <> MessageBoxResult.Yes Then Return
         Dim bMoved As Boolean = False
         For Each o In Me.Elemente
             ' Modular devices and meters are skipped because their position follows their field or

@@ -40,16 +40,16 @@ Partial Public Class VerteilerVerwaltungFenster
             Verteiler.Add(vp)
         Next vp
 
-        ButtonNew.Content = ObsalixKernel.Anwendung.Translate("Neu")
-        ButtonDelete.Content = ObsalixKernel.Anwendung.Translate("Löschen")
-        ButtonEdit.Content = ObsalixKernel.Anwendung.Translate("Bearbeiten")
-        ButtonOpen.Content = ObsalixKernel.Anwendung.Translate("Aktivieren")
-        ButtonCancel.Content = ObsalixKernel.Anwendung.Translate("Schließen")
+        ButtonNew.Content = InstromKernel.Anwendung.Translate("Neu")
+        ButtonDelete.Content = InstromKernel.Anwendung.Translate("Löschen")
+        ButtonEdit.Content = InstromKernel.Anwendung.Translate("Bearbeiten")
+        ButtonOpen.Content = InstromKernel.Anwendung.Translate("Aktivieren")
+        ButtonCancel.Content = InstromKernel.Anwendung.Translate("Schließen")
 
-        Column1.Header = ObsalixKernel.Anwendung.Translate("Bezeichnung")
-        Column2.Header = ObsalixKernel.Anwendung.Translate("BMK")
-        Column3.Header = ObsalixKernel.Anwendung.Translate("Hersteller")
-        Column4.Header = ObsalixKernel.Anwendung.Translate("Typbezeichnung")
+        Column1.Header = InstromKernel.Anwendung.Translate("Bezeichnung")
+        Column2.Header = InstromKernel.Anwendung.Translate("BMK")
+        Column3.Header = InstromKernel.Anwendung.Translate("Hersteller")
+        Column4.Header = InstromKernel.Anwendung.Translate("Typbezeichnung")
 
         UpdateControls()
 
@@ -85,7 +85,7 @@ Partial Public Class VerteilerVerwaltungFenster
             Dim vp As Verteilerplan = PlaeneGrid.SelectedItem
             ' The placeholder is filled by Replace after translation, so the translated text must
             ' keep "{0}" literally.
-            If (ObsalixKernel.Anwendung.Rueckfrage(ObsalixKernel.Anwendung.Translate("Soll der Verteilerplan '{0}' gelöscht werden?").Replace("{0}", vp.Bezeichnung), "", System.Windows.MessageBoxButton.YesNo, Nothing) = System.Windows.MessageBoxResult.Yes) Then
+            If (InstromKernel.Anwendung.Rueckfrage(InstromKernel.Anwendung.Translate("Soll der Verteilerplan '{0}' gelöscht werden?").Replace("{0}", vp.Bezeichnung), "", System.Windows.MessageBoxButton.YesNo, Nothing) = System.Windows.MessageBoxResult.Yes) Then
                 VerteilerplanManager.Instance.RemovePlan(vp)
                 Verteiler.Remove(vp)
             End If

@@ -65,13 +65,13 @@ Partial Public Class VerteilerplanEditDlg
 
     Private Sub VerteilerplanEditDlg_Loaded(sender As Object, e As System.Windows.RoutedEventArgs) Handles MyBase.Loaded
         If (_isNew) Then
-            Me.Title = ObsalixKernel.Anwendung.Translate("Neuer Verteilerplan")
-            ButtonAccept.Content = ObsalixKernel.Anwendung.Translate("Erstellen")
+            Me.Title = InstromKernel.Anwendung.Translate("Neuer Verteilerplan")
+            ButtonAccept.Content = InstromKernel.Anwendung.Translate("Erstellen")
         Else
-            Me.Title = ObsalixKernel.Anwendung.Translate("Verteilerplan bearbeiten")
-            ButtonAccept.Content = ObsalixKernel.Anwendung.Translate("Übernehmen")
+            Me.Title = InstromKernel.Anwendung.Translate("Verteilerplan bearbeiten")
+            ButtonAccept.Content = InstromKernel.Anwendung.Translate("Übernehmen")
         End If
-        ButtonCancel.Content = ObsalixKernel.Anwendung.Translate("Abbrechen")
+        ButtonCancel.Content = InstromKernel.Anwendung.Translate("Abbrechen")
 
         ' Fokus
         txtBezeichnung.Focus()
@@ -81,7 +81,7 @@ Partial Public Class VerteilerplanEditDlg
     Private Sub ButtonAccept_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles ButtonAccept.Click
         ' A name that is empty or only whitespace is rejected. The other fields may stay empty.
         If (String.IsNullOrWhiteSpace(txtBezeichnung.Text)) Then
-            ObsalixKernel.Anwendung.Hinweis("Sie müssen eine Bezeichnung eingeben!", "", System.Windows.MessageBoxButton.OK, Nothing)
+            InstromKernel.Anwendung.Hinweis("Sie müssen eine Bezeichnung eingeben!", "", System.Windows.MessageBoxButton.OK, Nothing)
 
             ' Fokus
             txtBezeichnung.Focus()

@@ -1,4 +1,4 @@
-Imports ObsalixKernel
+Imports InstromKernel
 Imports Netzeditor
 
 ''' <summary>

@@ -50,7 +50,8 @@ Partial Public Class Diagramm
     ''' Keine takes Phys_x_min/Phys_x_max as they are. The other modes derive the range from curves,
     ''' marker lines and the bounds passed to AchsenSkalieren. Genaue_Grenzen uses that range
     ''' exactly, Rand_5_Prozent and Rand_10_Prozent widen it by that share, and Runden_1 rounds it
-    ''' outward to one significant digit.
+    ''' outward to one significant digit. Symetrisch makes the range ±max(|min|, |max|), and Beide
+    ''' (both bounds from the data) is Genaue_Grenzen.
     ''' </summary>
     Public Enum enmAutoScale
         Keine
@@ -60,6 +61,8 @@ Partial Public Class Diagramm
         Runden_1
         Runden_2_5_10
         Runden_10
+        Symetrisch
+        Beide = Genaue_Grenzen
     End Enum
 
     Private Structure stcVLinie
@@ -1549,21 +1552,21 @@ New PropertyMetadata(""))
                               ByVal y1 As Double, _
                               ByVal x2 As Double, _
                               ByVal y2 As Double)
-        DiagrammCanvas.Children.Add(DrawLine(Me.Foreground, LiniendickeAchsen, x1, y1, x2, y2))
+        DiagrammCanvas.Children.Add(WPFKernel.clsDrawing.DrawLine(Me.Foreground, LiniendickeAchsen, x1, y1, x2, y2))
     End Sub
 
     Private Sub AddMajorLine(ByVal x1 As Double, _
                              ByVal y1 As Double, _
                              ByVal x2 As Double, _
                              ByVal y2 As Double)
-        DiagrammCanvas.Children.Add(DrawLine(New SolidColorBrush(FarbeMajor), LiniendickeMajor, x1, y1, x2, y2))
+        DiagrammCanvas.Children.Add(WPFKernel.clsDrawing.DrawLine(New SolidColorBrush(FarbeMajor), LiniendickeMajor, x1, y1, x2, y2))
     End Sub
 
     Private Sub AddMinorLine(ByVal x1 As Double, _
                              ByVal y1 As Double, _
                              ByVal x2 As Double, _
                              ByVal y2 As Double)
-        DiagrammCanvas.Children.Add(DrawLine(New SolidColorBrush(FarbeMinor), LiniendickeMinor, x1, y1, x2, y2))
+        DiagrammCanvas.Children.Add(WPFKernel.clsDrawing.DrawLine(New SolidColorBrush(FarbeMinor), LiniendickeMinor, x1, y1, x2, y2))
     End Sub
 
     Private Function x_Achse_zeichnen() As Boolean
@@ -2227,7 +2230,7 @@ New PropertyMetadata(""))
                     y = Phys_to_y(p.Key)
                     ' Lines outside the current range are not drawn.
                     If y <= yT And y >= yB Then
-                        DiagrammCanvas.Children.Add(DrawLine(.br, .Liniendicke, xL, y, xR, y, GetDashArrayClone(.StrokeDashArray)))
+                        DiagrammCanvas.Children.Add(WPFKernel.clsDrawing.DrawLine(.br, .Liniendicke, xL, y, xR, y, GetDashArrayClone(.StrokeDashArray)))
 
                         ' Die Linie wird beschriftet
                         If Not String.IsNullOrEmpty(.Format) Then
@@ -2258,7 +2261,7 @@ New PropertyMetadata(""))
                 With p.Value
                     x = Phys_to_x(p.Key)
                     If x <= xR And x >= xL Then
-                        DiagrammCanvas.Children.Add(DrawLine(.br, .Liniendicke, x, yT, x, yB, GetDashArrayClone(.StrokeDashArray)))
+                        DiagrammCanvas.Children.Add(WPFKernel.clsDrawing.DrawLine(.br, .Liniendicke, x, yT, x, yB, GetDashArrayClone(.StrokeDashArray)))
 
                         If Not String.IsNullOrEmpty(.Format) Then
                             Dim Label As TextBlock = AchsenBeschriftung_x(p.Key, .br, .Format, .Oben, .SignifikanteStellen)
@@ -2610,6 +2613,12 @@ New PropertyMetadata(""))
                     p_max = SyviNor.clsMathe.Runden_10_max(Max)
 
                     p_min = SyviNor.clsMathe.Runden_10_min(Min)
+
+                Case Diagramm.enmAutoScale.Symetrisch
+
+                    p_max = Math.Max(Math.Abs(Min), Math.Abs(Max))
+
+                    p_min = -p_max
 
             End Select
 
@@ -3121,8 +3130,8 @@ New PropertyMetadata(""))
             Dim FadenkreuzBrush As New SolidColorBrush(FadenkreuzForeground)
             Dim x As Double = Fadenkreuz_x
             Dim y As Double = Fadenkreuz_y
-            DiagrammCanvas.Children.Add(DrawLine(FadenkreuzBrush, FadenkreuzLiniendicke, xL, y, xR, y))
-            DiagrammCanvas.Children.Add(DrawLine(FadenkreuzBrush, FadenkreuzLiniendicke, x, yT, x, yB))
+            DiagrammCanvas.Children.Add(WPFKernel.clsDrawing.DrawLine(FadenkreuzBrush, FadenkreuzLiniendicke, xL, y, xR, y))
+            DiagrammCanvas.Children.Add(WPFKernel.clsDrawing.DrawLine(FadenkreuzBrush, FadenkreuzLiniendicke, x, yT, x, yB))
 
             Dim x_oben, y_rechts As Double
             Dim ha_x, ha_y As HorizontalAlignment

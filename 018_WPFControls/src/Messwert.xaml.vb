@@ -139,7 +139,7 @@ Public Class Messwert
                                                                                                            New PropertyMetadata(0R))
 
     ''' <summary> Möglicher Wert der Anzeige </summary>
-    Public Property ValueString() As String
+    Public Property ValueString() As String Implements IValue.ValueString
         Set(ByVal value As String)
             ' A non-empty ValueString takes precedence over Value in update(). Set it back to
             ' empty to show the number again.
@@ -163,7 +163,7 @@ Public Class Messwert
     End Property
 
     ''' <summary> Minimalwert </summary>
-    Public Property MinValue() As Double
+    Public Property MinValue() As Double Implements IValue.MinValue
         Set(ByVal value As Double)
             SetValue(PropertyMinValue, value)
             update()
@@ -174,7 +174,7 @@ Public Class Messwert
     End Property
 
     ''' <summary> Maximalwert </summary>
-    Public Property MaxValue() As Double
+    Public Property MaxValue() As Double Implements IValue.MaxValue
         Set(ByVal value As Double)
             SetValue(PropertyMaxValue, value)
             update()
@@ -186,7 +186,7 @@ Public Class Messwert
 
 
     ''' <summary> Format des Nullwertes </summary>
-    Public Property NullFormat() As String
+    Public Property NullFormat() As String Implements IValue.NullFormat
         Set(ByVal value As String)
             SetValue(PropertyNullFormat, value)
             update()
@@ -197,7 +197,7 @@ Public Class Messwert
     End Property
 
     ''' <summary> Grundeinheit der physikalischen Größe (SI-Einhheit) </summary>
-    Public Property MasterUnit() As String
+    Public Property MasterUnit() As String Implements IValue.MasterUnit
         Set(ByVal value As String)
             SetValue(MasterUnitProperty, value)
             update()
@@ -208,7 +208,7 @@ Public Class Messwert
     End Property
 
     ''' <summary> Operator zwischen Wert und Einheit </summary>
-    Public Property OperatorChar() As String
+    Public Property OperatorChar() As String Implements IValue.OperatorChar
         Set(ByVal value As String)
             SetValue(PropertyOperatorChar, value)
             ' update() may replace this with "<", ">" or "=" when Value lies outside MinValue or
@@ -236,7 +236,7 @@ Public Class Messwert
     End Property
 
     ''' <summary> Basiskomponente 1 </summary>
-    Public Property K1() As String
+    Public Property K1() As String Implements IValue.K1
         Set(ByVal value As String)
             SetValue(PropertyK1, value)
             txtK1.Text = value
@@ -247,7 +247,7 @@ Public Class Messwert
     End Property
 
     ''' <summary> Basiskomponente 2 </summary>
-    Public Property K2() As String
+    Public Property K2() As String Implements IValue.K2
         Set(ByVal value As String)
             SetValue(PropertyK2, value)
             txtK2.Text = value
@@ -258,7 +258,7 @@ Public Class Messwert
     End Property
 
     ''' <summary> gewählte Größe zu FontSize1 </summary>
-    Public Property FontSize1() As Double
+    Public Property FontSize1() As Double Implements IValue.FontSize1
         Set(ByVal value As Double)
             ' FontSize1 covers K1, operator, value and unit, while FontSize2 covers the smaller K2
             ' and exponent.
@@ -274,7 +274,7 @@ Public Class Messwert
     End Property
 
     ''' <summary> gewählte Größe zu FontSize2 </summary>
-    Public Property FontSize2() As Double
+    Public Property FontSize2() As Double Implements IValue.FontSize2
         Set(ByVal value As Double)
             SetValue(FontSize2Property, value)
             txtK2.FontSize = value
@@ -285,7 +285,7 @@ Public Class Messwert
         End Get
     End Property
     ''' <summary> Anzahl der signifikanten Stellen </summary>
-    Public Property SignificantDigits() As Integer
+    Public Property SignificantDigits() As Integer Implements IValue.SignificantDigits
         Set(ByVal value As Integer)
             ' Used by clsTools.FormatSignifikant both for Value and for a limit shown after "<" or
             ' ">".
@@ -297,7 +297,7 @@ Public Class Messwert
         End Get
     End Property
     ''' <summary> Abstand Kleiner </summary>
-    Public Property MarginLow() As Thickness
+    Public Property MarginLow() As Thickness Implements IValue.MarginLow
         Set(ByVal value As Thickness)
             SetValue(MarginLowProperty, value)
             txtK2.Margin = value
@@ -372,7 +372,7 @@ Public Class Messwert
     End Property
 
     ''' <summary> Mindestbreite der linken Seite </summary>
-    Public Property MinWidthLeftSide() As Double
+    Public Property MinWidthLeftSide() As Double Implements IValue.MinWidthLeftSide
         Set(ByVal value As Double)
             SetValue(MinWidthLeftSideProperty, value)
             partLeft.MinWidth = value
@@ -382,7 +382,7 @@ Public Class Messwert
         End Get
     End Property
     ''' <summary> Mindestbreite der rechten Seite </summary>
-    Public Property MinWidthRightSide() As Double
+    Public Property MinWidthRightSide() As Double Implements IValue.MinWidthRightSide
         Set(ByVal value As Double)
             SetValue(MinWidthRightSideProperty, value)
             partRight.MinWidth = value
@@ -553,10 +553,24 @@ Public Class Messwert
     End Property
 
     ''' <summary>
-    ''' Messwert.Value implements this, so setting Value through the interface also runs update().
+    ''' Messwert implements this, so setting a member through the interface also runs its setter.
     ''' </summary>
     Public Interface IValue
+        Property ValueString() As String
         Property Value() As Double
+        Property MinValue() As Double
+        Property MaxValue() As Double
+        Property NullFormat() As String
+        Property MasterUnit() As String
+        Property OperatorChar() As String
+        Property K1() As String
+        Property K2() As String
+        Property FontSize1() As Double
+        Property FontSize2() As Double
+        Property MarginLow() As Thickness
+        Property SignificantDigits() As Integer
+        Property MinWidthLeftSide() As Double
+        Property MinWidthRightSide() As Double
     End Interface
 
 End Class

@@ -363,8 +363,9 @@ Partial Public Class MesswertAnzeigeBogen
         ' The label distance beyond the axis grows with the small tick length and with the width
         ' of the MaxValue label.
         Dim radius As Double = 3 + ticksSmall * 0.3 + txtX * 0.3
-        ' The step must be positive. A step of 0 never ends the loop.
+        ' An interval of 0 draws no ticks or labels of that kind.
         For i As Double = MinValue To MaxValue Step IntervalLarge
+            If IntervalLarge = 0 Then Exit For
             kStart = Komplex.FromPolar(_radiusAchse - ticksLarge, _angleMin_rad + f * (i - MinValue))
             kEnd = Komplex.FromPolar(_radiusAchse + ticksEnd, _angleMin_rad + f * (i - MinValue))
             ' As in getPoint, the vertical part is subtracted because screen Y grows downward.
@@ -374,6 +375,7 @@ Partial Public Class MesswertAnzeigeBogen
         Next
         ' Small ticks are also drawn at the large tick positions, underneath them.
         For i As Double = MinValue To MaxValue Step IntervalSmall
+            If IntervalSmall = 0 Then Exit For
             kStart = Komplex.FromPolar(_radiusAchse - ticksSmall, _angleMin_rad + f * (i - MinValue))
             kEnd = Komplex.FromPolar(_radiusAchse + ticksEnd, _angleMin_rad + f * (i - MinValue))
             Dim pt1 As New Point(_ptCenter.X + kStart.Re, _ptCenter.Y - kStart.Im)
@@ -381,6 +383,7 @@ Partial Public Class MesswertAnzeigeBogen
             drawLine(pt1, pt2, _strokeAchse, 1)
         Next
         For i As Double = MinValue To MaxValue Step IntervalNumber
+            If IntervalNumber = 0 Then Exit For
             Dim x As Double
 
             kStart = Komplex.FromPolar(_radiusAchse + radius, _angleMin_rad + f * (i - MinValue))

@@ -41,7 +41,7 @@ Partial Public Class NumUpDown
             Return CType(MyBase.GetValue(ValueProperty), Double)
         End Get
         Set(value As Double)
-            If Double.IsNaN(value) And Double.IsNegativeInfinity(value) And Double.IsPositiveInfinity(value) Then
+            If Double.IsNaN(value) OrElse Double.IsInfinity(value) Then
                 Exit Property
             End If
 

@@ -158,8 +158,8 @@ Public Class OnlineUpdaterWnd
         ' Nothing is shown until the first progress event arrives.
         If Not _lastDownloadState Is Nothing Then
             ' 100L keeps the product from overflowing Integer. "/" gives a Double that CInt
-            ' rounds: 1 of 3 bytes gives 33.
-            Dim percent As Integer = CInt((100L * _lastDownloadState.SizeDone) / _lastDownloadState.SizeTotal)
+            ' rounds: 1 of 3 bytes gives 33. An unknown size (-1) or 0 gives 0 %.
+            Dim percent As Integer = If(_lastDownloadState.SizeTotal > 0, CInt((100L * _lastDownloadState.SizeDone) / _lastDownloadState.SizeTotal), 0)
             Me.tbSpeed.Text = SyviNor.clsTools.FormatEinheit(_lastDownloadState.Speed, "B/s", "", " ", "m", 3, 1.0E-20, 1)
             Me.tbDone.Text = SyviNor.clsTools.FormatEinheit(_lastDownloadState.SizeDone, "B", "", " ", "m", 3, 1.0E-20, 1) & " von " & SyviNor.clsTools.FormatEinheit(_lastDownloadState.SizeTotal, "B", "", " ", "m", 3, 1.0E-20, 1) & " (" & percent.ToString() & " %)"
         End If

@@ -38,7 +38,7 @@ Public Class PhyNumUpDown
     Public Shared ValueProperty As DependencyProperty = _
         DependencyProperty.Register("Value", _
                                     GetType(Double), _
-                                    GetType(Controls.UserControl), _
+                                    GetType(PhyNumUpDown), _
                                     New FrameworkPropertyMetadata(0.0, New PropertyChangedCallback(AddressOf OnValuePropertyChanged)))
 
     ''' <summary>
@@ -94,7 +94,7 @@ Public Class PhyNumUpDown
     Public Shared MinimumProperty As DependencyProperty = _
         DependencyProperty.Register("Minimum", _
                                     GetType(Double), _
-                                    GetType(Controls.UserControl), _
+                                    GetType(PhyNumUpDown), _
                                     New FrameworkPropertyMetadata(Double.NaN, New PropertyChangedCallback(AddressOf OnMinimumPropertyChanged)))
     ''' <summary>
     ''' Minimum value for the NumberUpDown-control, default = Double.NaN.
@@ -113,7 +113,7 @@ Public Class PhyNumUpDown
     Public Shared MaximumProperty As DependencyProperty = _
         DependencyProperty.Register("Maximum", _
                                     GetType(Double), _
-                                    GetType(Controls.UserControl), _
+                                    GetType(PhyNumUpDown), _
                                     New FrameworkPropertyMetadata(Double.NaN, New PropertyChangedCallback(AddressOf OnMaximumPropertyChanged)))
     ''' <summary>
     ''' Maximum value of the NumberUpDown-control, default = Double.NaN.
@@ -132,7 +132,7 @@ Public Class PhyNumUpDown
     Public Shared UnitProperty As DependencyProperty = _
         DependencyProperty.Register("Unit", _
                                     GetType(String), _
-                                    GetType(Controls.UserControl), _
+                                    GetType(PhyNumUpDown), _
                                     New FrameworkPropertyMetadata("", New PropertyChangedCallback(AddressOf OnUnitChanged)))
     ''' <summary>
     ''' basis unit, default = "".

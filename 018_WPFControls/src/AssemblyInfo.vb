@@ -1,0 +1,3 @@
+Imports System.Windows
+
+<Assembly: ThemeInfo(ResourceDictionaryLocation.None, ResourceDictionaryLocation.SourceAssembly)>
