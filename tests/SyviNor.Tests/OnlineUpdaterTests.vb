@@ -6,9 +6,31 @@ Imports System.Threading
 ''' </summary>
 Public Class OnlineUpdaterTests
 
+    ''' <summary>
+    ''' The downloader reports through the caller's context; this one runs the reports on the test
+    ''' thread while it waits, as the program's UI thread does.
+    ''' </summary>
+    Private Class UiKontext
+        Inherits SynchronizationContext
+        Private ReadOnly _Auftraege As New Concurrent.BlockingCollection(Of Action)
+        Public Overrides Sub Post(d As SendOrPostCallback, state As Object)
+            _Auftraege.Add(Sub() d(state))
+        End Sub
+        Public Function Warten(ByVal Fertig As ManualResetEventSlim) As Boolean
+            Dim Ende As Date = Now.AddSeconds(20)
+            Dim Auftrag As Action = Nothing
+            While Not Fertig.IsSet AndAlso Now < Ende
+                If _Auftraege.TryTake(Auftrag, 100) Then Auftrag()
+            End While
+            Return Fertig.IsSet
+        End Function
+    End Class
+
+    Private ReadOnly _Kontext As New UiKontext
     Private ReadOnly _Server As String = Path.Combine(Path.GetTempPath(), "upd_" & Guid.NewGuid.ToString("N"))
 
     Private Function NeuerUpdater(ByVal Info As String) As OnlineUpdater
+        SynchronizationContext.SetSynchronizationContext(_Kontext)
         Directory.CreateDirectory(_Server)
         Dim Zip As String = Path.Combine(_Server, "update.zip")
         Using a As ZipArchive = ZipFile.Open(Zip, ZipArchiveMode.Create)
@@ -25,12 +47,18 @@ Public Class OnlineUpdaterTests
         u.CreateUpdateInfo(Path.Combine(_Server, "info.xml"))
         Dim Fertig As New ManualResetEventSlim
         Dim Verfuegbar As Boolean = True
+        Dim Fehler As Exception = Nothing
         AddHandler u.UpdateCheckSuccessful, Sub(upd, available, param)
                                                 Verfuegbar = available
                                                 Fertig.Set()
                                             End Sub
+        AddHandler u.UpdateCheckFailed, Sub(ex, param)
+                                            Fehler = ex
+                                            Fertig.Set()
+                                        End Sub
         u.CheckForUpdateAsync(Nothing)
-        Assert.True(Fertig.Wait(20000))
+        Assert.True(_Kontext.Warten(Fertig))
+        Assert.Null(Fehler)
         Assert.False(Verfuegbar)
         Assert.Equal(u.UpdateInfoLocal.AppVersion, u.UpdateInfoOnline.AppVersion)
     End Sub
@@ -51,13 +79,13 @@ Public Class OnlineUpdaterTests
                                        Fertig.Set()
                                    End Sub
         u.CheckForUpdateAsync(Nothing)
-        Assert.True(Fertig.Wait(20000))
+        Assert.True(_Kontext.Warten(Fertig))
         Assert.True(Verfuegbar)
         Assert.True(u.IsUpdateAvailable)
 
         Fertig.Reset()
         u.InstallUpdateAsync(Nothing)
-        Assert.True(Fertig.Wait(20000))
+        Assert.True(_Kontext.Warten(Fertig))
         Assert.True(u.IsUpdateZipDownloaded)
         Assert.True(File.Exists(Path.Combine(Path.Combine(u.UpdateCachePath, "Update\"), "Update", "liesmich.txt")))
         Assert.Contains("Setup", Fehler.Message)
