@@ -2,11 +2,10 @@ Imports WPFControls.Messwert
 
 ''' <summary>
 ''' Holds no state of its own. Every IValue and mouse-frame member forwards to the inner Messwert or
-''' myMouseFrame, so reads return whatever those hold. Since only IValue is declared, IValue must
-''' include IMouseFrame.
+''' myMouseFrame, so reads return whatever those hold.
 ''' </summary>
 Public Class GebundenerMesswert
-    Implements IValue
+    Implements IValue, WPFControls.IMouseFrame
 
 #Region " Eigenschaften "
 
@@ -123,7 +122,7 @@ Public Class GebundenerMesswert
 
     Public Property K2 As String Implements IValue.K2
         Get
-            Return CDbl(Messwert.K2) = Value
+            Return Messwert.K2
         End Get
         Set(value As String)
             Messwert.K2 = value

@@ -133,7 +133,7 @@ Public Class KabelDialog
             Dim [Error] As String = Nothing
             ' Length is checked first. On failure the error is shown, the dialog stays open
             ' and Impedanz is left unchanged.
-            If TextPruefen(Laenge, Result, [Error], 0, Double.NaN) Then
+            If clsEingaben.TextPruefen(Laenge, Result, [Error], 0, Double.NaN) Then
                 .Laenge = Result
             Else
                 ErrorLabel.Fehler = [Error]

@@ -28,7 +28,7 @@ Partial Public Class Koerperkontakt
     End Property
     Private ReadOnly Property ImageSource(ByVal Stufe As Integer) As ImageSource
         Get
-            Return KoerperkontaktListe.Liste(Koerperkontakt_N.SelectedIndex)(Stufe)
+            Return KoerperkontaktListe.Liste(Koerperkontakt_N.SelectedIndex).Image(Stufe)
         End Get
     End Property
     Private ReadOnly Property KoerperkontaktItem() As clsKoerperkontaktItem

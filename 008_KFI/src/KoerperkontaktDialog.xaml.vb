@@ -110,7 +110,7 @@ Public Class KoerperkontaktDialog
     Private Sub OKButton_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles OkButton.Click
         Dim Result As Double
         Dim [Error] As String = Nothing
-        If TextPruefen(Widerstandswert, Result, [Error], 0, Double.NaN) Then
+        If clsEingaben.TextPruefen(Widerstandswert, Result, [Error], 0, Double.NaN) Then
             ' Stored as the item's default so the entered value reappears when this type is
             ' picked again.
             Koerperkontakte(ID).DefaultValue = Result

@@ -2,7 +2,6 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Input
 Imports System.Windows.Media.Animation
-Imports WPFControls.clsWPFTools
 Imports WPFControls
 Partial Public Class Kurzschluss
 

@@ -7,6 +7,8 @@ Public MustInherit Class clsFIBase
         Kennlinie
         unendlich
         sofort
+        ' Name the callers use for "never switches off"
+        Keine = unendlich
     End Enum
 
 

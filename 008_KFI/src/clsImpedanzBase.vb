@@ -107,7 +107,7 @@ Public MustInherit Class clsImpedanzBase
         Set(value As Double)
             ' Stored on every assignment, even when unchanged. ValueChanged fires before
             ' UpdateSystem, so listeners see the new value before the system recomputes.
-            set_Dbl(createSettingsKey("Querschnitt"), value)
+            Settings.Dbl(createSettingsKey("Querschnitt")) = value
             If value <> _Querschnitt Then
                 _Querschnitt = value
                 RaiseEvent ValueChanged()
@@ -121,7 +121,7 @@ Public MustInherit Class clsImpedanzBase
             Return _Laenge
         End Get
         Set(value As Double)
-            set_Dbl(createSettingsKey("Laenge"), value)
+            Settings.Dbl(createSettingsKey("Laenge")) = value
             If value <> _Laenge Then
                 _Laenge = value
                 RaiseEvent ValueChanged()
@@ -141,7 +141,7 @@ Public MustInherit Class clsImpedanzBase
             Return _PE_PEN_Reduziert
         End Get
         Set(value As Boolean)
-            set_Bool(createSettingsKey("PE_PEN_Reduziert"), value)
+            Settings.Bool(createSettingsKey("PE_PEN_Reduziert")) = value
             If value <> _PE_PEN_Reduziert Then
                 _PE_PEN_Reduziert = value
                 RaiseEvent ValueChanged()
@@ -178,9 +178,9 @@ Public MustInherit Class clsImpedanzBase
     ''' </summary>
     Private Sub onSettingsChanged()
         Try
-            Querschnitt = get_Dbl(createSettingsKey("Querschnitt"))
-            Laenge = get_Dbl(createSettingsKey("Laenge"))
-            PE_PEN_Reduziert = get_Bool(createSettingsKey("PE_PEN_Reduziert"))
+            Querschnitt = Settings.Dbl(createSettingsKey("Querschnitt"))
+            Laenge = Settings.Dbl(createSettingsKey("Laenge"))
+            PE_PEN_Reduziert = Settings.Bool(createSettingsKey("PE_PEN_Reduziert"))
         Catch ex As Exception
 
         End Try

@@ -24,7 +24,7 @@ Public MustInherit Class clsKoerperkontaktBase
         Set(value As Double)
             ' The settings keys carry no ID, so every instance shares them. Neither setter
             ' calls UpdateSystem.
-            set_Dbl("Koerperkontakt_Koerperwiderstand", value)
+            Settings.Dbl("Koerperkontakt_Koerperwiderstand") = value
             If value <> _Widerstand.Widerstand Then
                 _Widerstand.Widerstand = value
                 RaiseEvent ValueChanged()
@@ -36,7 +36,7 @@ Public MustInherit Class clsKoerperkontaktBase
             Return _SelectedIndex
         End Get
         Set(value As Integer)
-            set_Int("Koerperkontakt_SelectedIndex", value)
+            Settings.Int("Koerperkontakt_SelectedIndex") = value
             If value <> _SelectedIndex Then
                 _SelectedIndex = value
                 RaiseEvent ValueChanged()
@@ -66,8 +66,8 @@ Public MustInherit Class clsKoerperkontaktBase
     Private Sub onSettingsChanged()
         Try
             ' Both reads share one Try, so a failed index read also skips the resistance.
-            Me.SelectedIndex = get_Int("Koerperkontakt_SelectedIndex")
-            Me.Koerperwiderstand = get_Dbl("Koerperkontakt_Koerperwiderstand")
+            Me.SelectedIndex = Settings.Int("Koerperkontakt_SelectedIndex")
+            Me.Koerperwiderstand = Settings.Dbl("Koerperkontakt_Koerperwiderstand")
 
         Catch ex As Exception
 

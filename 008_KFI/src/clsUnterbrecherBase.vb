@@ -27,7 +27,7 @@ Public MustInherit Class clsUnterbrecherBase
         Set(value As Boolean)
             ' Stored on every assignment, even when unchanged. The event and UpdateSystem
             ' follow only on a real change.
-            set_Bool(createSettingsKey("unterbrochen"), value)
+            Settings.Bool(createSettingsKey("unterbrochen")) = value
             If value <> _unterbrochen Then
                 _unterbrochen = value
                 RaiseEvent ValueChanged()
@@ -44,7 +44,7 @@ Public MustInherit Class clsUnterbrecherBase
     ''' </summary>
     Private Sub onSettingsChanged()
         Try
-            unterbrochen = get_Bool(createSettingsKey("unterbrochen"))
+            unterbrochen = Settings.Bool(createSettingsKey("unterbrochen"))
         Catch ex As Exception
 
         End Try

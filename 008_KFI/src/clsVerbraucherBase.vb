@@ -6,6 +6,11 @@ Public MustInherit Class clsVerbraucherBase
     Public Enum enumVerbraucherTyp
         dreiphasig
         einphasig
+        ' Other names the callers use: Verbraucher for the single-phase load; Standort and TN_System
+        ' are the start types of loads a (single-phase) and b (three-phase)
+        Verbraucher = einphasig
+        Standort = einphasig
+        TN_System = dreiphasig
     End Enum
 
     Public Event ValueChanged()
@@ -32,7 +37,7 @@ Public MustInherit Class clsVerbraucherBase
         End Get
         Set(value As enumVerbraucherTyp)
             ' Persisted as its Integer value under "Verbraucher<ID>_Typ", even when unchanged.
-            set_Int(createSettingsKey("Typ"), CInt(value))
+            Settings.Int(createSettingsKey("Typ")) = CInt(value)
             If value <> _Typ Then
                 _Typ = value
                 RaiseEvent ValueChanged()
@@ -48,7 +53,7 @@ Public MustInherit Class clsVerbraucherBase
         Try
             ' CType does not check the stored integer against the enum, so an unknown value is
             ' taken as is. A failed read keeps the current Typ.
-            Typ = CType(get_Int(createSettingsKey("Typ")), KFI.clsVerbraucherBase.enumVerbraucherTyp)
+            Typ = CType(Settings.Int(createSettingsKey("Typ")), KFI.clsVerbraucherBase.enumVerbraucherTyp)
         Catch ex As Exception
 
         End Try

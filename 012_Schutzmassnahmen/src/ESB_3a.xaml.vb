@@ -1,6 +1,5 @@
 Option Strict On
 Imports System.Windows.Controls
-Imports Schutz.SEV
 
 Partial Public Class ESB_3a
     Inherits ESB_Base
@@ -36,14 +35,14 @@ Partial Public Class ESB_3a
     End Sub
 
     Private Sub Display_R1PE()
-        If NetzsystemTyp = SEV414.Netzsystemtyp.TN Then
+        If NetzsystemTyp = clsNetzsystem.enumTyp.TN Then
             Me.Canvas_R1PE.Opacity = 1.0
         Else
             Me.Canvas_R1PE.Opacity = 0.0
         End If
     End Sub
     Private Sub Display_EI_Strompfeil()
-        If NetzsystemTyp = SEV414.Netzsystemtyp.TN Then
+        If NetzsystemTyp = clsNetzsystem.enumTyp.TN Then
             Me.Canvas_ET_EI_Strompfeile.Opacity = 1.0
         Else
             Me.Canvas_ET_EI_Strompfeile.Opacity = 0.0
@@ -54,7 +53,7 @@ Partial Public Class ESB_3a
     ''' Exactly one PE current arrow shows: I_4PE for TN, Is_PE for every other network type.
     ''' </summary>
     Private Sub Display_PE_Strompfeil()
-        If NetzsystemTyp = SEV414.Netzsystemtyp.TN Then
+        If NetzsystemTyp = clsNetzsystem.enumTyp.TN Then
             Me.Canvas_4IPE_Strompfeil.Opacity = 1.0
             Me.Canvas_IsPE_Strompfeil.Opacity = 0.0
         Else

@@ -23,7 +23,7 @@ Public Class ESB_3b
     End Sub
 
     Private Sub Display_R1PE()
-        If NetzsystemTyp = Netze.TT Then
+        If NetzsystemTyp = clsNetzsystem.enumTyp.TT Then
             Canvas_R1PE.Opacity = 1
         Else
             ' Opacity 0 only hides the branch; it stays in the tree and still takes mouse input.
@@ -32,7 +32,7 @@ Public Class ESB_3b
     End Sub
 
     Private Sub Display_EI_Strompfeil()
-        If NetzsystemTyp = Netze.TT Then
+        If NetzsystemTyp = clsNetzsystem.enumTyp.TT Then
             Canvas_ET_EI_Strompfeile.Opacity = 1
         Else
             Canvas_ET_EI_Strompfeile.Opacity = 0
@@ -43,7 +43,7 @@ Public Class ESB_3b
     ''' Exactly one PE current arrow is visible: I_4PE for TT, Is_PE for every other network type.
     ''' </summary>
     Private Sub Display_PE_Strompfeil()
-        If NetzsystemTyp = Netze.TT Then
+        If NetzsystemTyp = clsNetzsystem.enumTyp.TT Then
             Canvas_4IPE_Strompfeil.Opacity = 1
             Canvas_IsPE_Strompfeil.Opacity = 0
         Else

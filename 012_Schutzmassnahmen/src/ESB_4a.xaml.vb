@@ -4,7 +4,7 @@ Public Class ESB_4a
     Inherits ESB_Base
 
     ''' <summary>
-    ''' Each step reads only NetzsystemTyp, so the order is free; any type other than TN_S hides
+    ''' Each step reads only NetzsystemTyp, so the order is free; any type other than TN hides
     ''' R1PE and the EI/ET arrows.
     ''' </summary>
     Friend Overrides Sub Display()
@@ -14,7 +14,7 @@ Public Class ESB_4a
     End Sub
 
     Private Sub Display_R1PE()
-        If NetzsystemTyp = Schutzmassnahmen.NetzsystemTypen.TN_S Then
+        If NetzsystemTyp = clsNetzsystem.enumTyp.TN Then
             Canvas_R1PE.Opacity = 1
         Else
             ' Opacity 0 hides the canvas but leaves it hit-testable.
@@ -23,7 +23,7 @@ Public Class ESB_4a
     End Sub
 
     Private Sub Display_EI_Strompfeil()
-        If NetzsystemTyp = Schutzmassnahmen.NetzsystemTypen.TN_S Then
+        If NetzsystemTyp = clsNetzsystem.enumTyp.TN Then
             Canvas_ET_EI_Strompfeile.Opacity = 1
         Else
             Canvas_ET_EI_Strompfeile.Opacity = 0
@@ -32,7 +32,7 @@ Public Class ESB_4a
 
     Private Sub Display_PE_Strompfeil()
         ' Exactly one of the two PE current arrows is visible at a time.
-        If NetzsystemTyp = Schutzmassnahmen.NetzsystemTypen.TN_S Then
+        If NetzsystemTyp = clsNetzsystem.enumTyp.TN Then
             Canvas_4IPE_Strompfeil.Opacity = 1
             Canvas_IsPE_Strompfeil.Opacity = 0
         Else

@@ -19,7 +19,7 @@ Public Class ESB_4b
 
     Private Sub Display_R1PE()
 
-        If ESB_Base.NetzsystemTyp = Netzsysteme.TN_C Then
+        If ESB_Base.NetzsystemTyp = clsNetzsystem.enumTyp.TN Then
             Canvas_R1PE.Opacity = 1
         Else
             ' Opacity 0 hides the branch but keeps it in layout and hit testing.
@@ -29,7 +29,7 @@ Public Class ESB_4b
     End Sub
     Private Sub Display_EI_Strompfeil()
 
-        If ESB_Base.NetzsystemTyp = Netzsysteme.TN_C Then
+        If ESB_Base.NetzsystemTyp = clsNetzsystem.enumTyp.TN Then
             Canvas_ET_EI_Strompfeile.Opacity = 1
         Else
             Canvas_ET_EI_Strompfeile.Opacity = 0
@@ -42,7 +42,7 @@ Public Class ESB_4b
     ''' </summary>
     Private Sub Display_PE_Strompfeil()
 
-        If ESB_Base.NetzsystemTyp = Netzsysteme.TN_C Then
+        If ESB_Base.NetzsystemTyp = clsNetzsystem.enumTyp.TN Then
             Canvas_4IPE_Strompfeil.Opacity = 1
             Canvas_IsPE_Strompfeil.Opacity = 0
         Else

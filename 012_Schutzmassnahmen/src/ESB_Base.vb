@@ -12,6 +12,18 @@ Public Class ESB_Base
     Inherits UserControl
 
     Public Shared Property WerteAnzeigen As Boolean = True
+
+    ''' <summary>
+    ''' Body-current zones as numbered by KFI.clsWirkungsbereich.GetBereich (0 below the animation
+    ''' threshold, then zones 1 to 4).
+    ''' </summary>
+    Public Enum enmKoerperstrombereich
+        Koerperstrombereich_01
+        Koerperstrombereich_1
+        Koerperstrombereich_2
+        Koerperstrombereich_3
+        Koerperstrombereich_4
+    End Enum
     Public Sub New()
         MyBase.New()
     End Sub

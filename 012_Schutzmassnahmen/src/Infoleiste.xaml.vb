@@ -104,18 +104,18 @@ Public Class InfoLeiste
                 ' An unlisted range leaves Schaden Nothing and color at its default, which is
                 ' transparent (alpha 0).
                 Select Case .KoerperstromBereich
-                    Case clsESB_Base.enmKoerperstrombereich.Koerperstrombereich_01, clsESB_Base.enmKoerperstrombereich.Koerperstrombereich_1
+                    Case ESB_Base.enmKoerperstrombereich.Koerperstrombereich_01, ESB_Base.enmKoerperstrombereich.Koerperstrombereich_1
                         Schaden = Resourcen.Text("keine Auswirkung")
                         color = Colors.Green
-                    Case clsESB_Base.enmKoerperstrombereich.Koerperstrombereich_2
+                    Case ESB_Base.enmKoerperstrombereich.Koerperstrombereich_2
                         Schaden = Resourcen.Text("keine physiologische Auswirkung")
                         color = Colors.Blue
 
-                    Case clsESB_Base.enmKoerperstrombereich.Koerperstrombereich_3
+                    Case ESB_Base.enmKoerperstrombereich.Koerperstrombereich_3
                         Schaden = Resourcen.Text("Blutdrucksteigerung, Muskelverkrampfung, Atemnot")
                         color = Colors.Orange
 
-                    Case clsESB_Base.enmKoerperstrombereich.Koerperstrombereich_4
+                    Case ESB_Base.enmKoerperstrombereich.Koerperstrombereich_4
                         Schaden = Resourcen.Text("Herzkammerflimmern")
                         color = Colors.Red
                 End Select

@@ -77,7 +77,7 @@ Partial Public Class MesswertInstrument
                 .Value = Value
                 .StrokeThicknessZeiger = 2
                 'Label unten mit Eindeutigkeitszeichen versehen:
-                Dim valText As String = FormatSignifikant(Math.Max(.MinValue, Math.Min(.MaxValue, Value)), 3, 1.0E-20)
+                Dim valText As String = FormatSignifikant(Math.Max(.MinValue, Math.Min(.MaxValue, CDbl(Value))), 3, 1.0E-20)
                 Dim eindeutigKen As String
                 If .Value = 0 Then
                     eindeutigKen = "="

@@ -1,7 +1,6 @@
 Imports System.Windows
 Imports InstromKernel
 Imports Schutz
-Imports WPFControls.clsEingaben
 
 ''' <summary>
 ''' Interaktionslogik für SicherungDialog.xaml

@@ -17,10 +17,15 @@ Partial Public Class WirkungsbereichPage
     ''' </summary>
     Private Resourcen As clsResourcen
     Private AnzahlPolyPunkte As Integer = 120
+    ''' <summary>
+    ''' The disconnection point; the Diagramm draws it as one of its own children.
+    ''' </summary>
+    Private Abschaltpunkt As New Ellipse With {.Width = 14, .Height = 14, .Fill = Brushes.Black}
 
     Public Sub New()
         ' Dieser Aufruf ist für den Designer erforderlich.
         InitializeComponent()
+        Diagramm.AddChildAfter(Abschaltpunkt)
     End Sub
 
     Public Sub InitResource(Resourcen As clsResourcen)
@@ -103,6 +108,8 @@ Partial Public Class WirkungsbereichPage
     End Function
 
     Private Sub ZeichneBereiche()
+        ' The areas are rebuilt for the current scale, so the previous ones are dropped first.
+        Diagramm.ClearChildsBefore()
         Diagramm.AddChildBefore(Bereich(1, clsWirkungsbereich.Bereich1_Brush))
         Diagramm.AddChildBefore(Bereich(2, clsWirkungsbereich.Bereich2_Brush))
         Diagramm.AddChildBefore(Bereich(3, clsWirkungsbereich.Bereich3_Brush))
@@ -271,8 +278,9 @@ Public Class clsAuswertung
 
     ''' <summary>
     ''' Takes the candidate only if its time is computable and either no time is held yet or it is
-    ''' strictly shorter. With equal times the earlier caller keeps it, so the order is I8, FI,
-    ''' I13a, I13b. Returns True so the caller can record the tripping device.
+    ''' strictly shorter; a negative time (no disconnection) never replaces a held one, and any
+    ''' real time replaces a held negative one. With equal times the earlier caller keeps it, so
+    ''' the order is I8, FI, I13a, I13b. Returns True so the caller can record the tripping device.
     ''' </summary>
     Private Function VergleicheAbschaltzeiten(ByRef Ta As Double, ByRef Abschaltzeit As clsSchutzkennlinie.enmAbschaltzeit,
                                               ByVal TaV As Double, ByRef AbschaltzeitV As clsSchutzkennlinie.enmAbschaltzeit) As Boolean
@@ -281,7 +289,7 @@ Public Class clsAuswertung
                 Ta = TaV
                 Abschaltzeit = AbschaltzeitV
                 Return True
-            ElseIf TaV < Ta Then
+            ElseIf TaV >= 0 AndAlso (Ta < 0 OrElse TaV < Ta) Then
                 Ta = TaV
                 Abschaltzeit = AbschaltzeitV
                 Return True
@@ -309,9 +317,10 @@ Public Class clsAuswertung
             Dim Abschaltzeit As clsSchutzkennlinie.enmAbschaltzeit
             Dim TaI8 As Double = Eingabedaten.IN8.Ausschaltzeit(ESB.I_F, Abschaltzeit)
             If VergleicheAbschaltzeiten(Ta, Abschaltzeit_Ta, TaI8, Abschaltzeit) Then AusloesenderSchutzorgan = "I8"
-            Dim AbschaltzeitFI As clsSchutzkennlinie.enmAbschaltzeit
+            Dim AbschaltzeitFI As KFI.clsFIBase.enmFIAbschaltzeit
             Dim TaFI As Double = Eingabedaten.FI.Ausschaltzeit(ESB.I_F, AbschaltzeitFI)
-            If VergleicheAbschaltzeiten(Ta, Abschaltzeit_Ta, TaFI, AbschaltzeitFI) Then AusloesenderSchutzorgan = "FI"
+            ' enmFIAbschaltzeit numbers its states as enmAbschaltzeit does (unbekannt to sofort).
+            If VergleicheAbschaltzeiten(Ta, Abschaltzeit_Ta, TaFI, CType(AbschaltzeitFI, clsSchutzkennlinie.enmAbschaltzeit)) Then AusloesenderSchutzorgan = "FI"
             Dim AbschaltzeitIN13 As clsSchutzkennlinie.enmAbschaltzeit
             If Eingabedaten.R_Fa.Vorhanden Then
                 Dim TaIN13a As Double = Eingabedaten.IN13a.Ausschaltzeit(ESB.I_F, AbschaltzeitIN13)

@@ -319,14 +319,13 @@ Public Class clsESB
             R_KST = KFI.clsSchaltung.Reihe(R_7aPE, R_KZPA, R_ST)
         End If
         Add("R_KST", "R'", String.Concat(K2_K, K2_ST), "Ω", R_KST)
+        ' R'_KST is R_KST parallel to Rs_EI2; the earth side R_E is R_ET parallel to Rs_EI1.
         Dim R_KSTEI2 As Double = KFI.clsSchaltung.Parallel(R_KST, Rs_EI2)
-        Dim Rs_KST As Double = KFI.clsSchaltung.Parallel(R_ET, Rs_EI1)
-        ' The ID "Rs_KST" receives R_KSTEI2, and "R_E" receives the local Rs_KST, which is R_ET
-        ' parallel to Rs_EI1.
+        Dim R_E As Double = KFI.clsSchaltung.Parallel(R_ET, Rs_EI1)
         Add("Rs_KST", "R'", String.Concat(K2_K, K2_ST), "Ω", R_KSTEI2)
-        Add("R_E", "R", "E", "Ω", Rs_KST)
+        Add("R_E", "R", "E", "Ω", R_E)
 
-        Dim R_EK As Double = KFI.clsSchaltung.Reihe(Rs_KST, R_KSTEI2)
+        Dim R_EK As Double = KFI.clsSchaltung.Reihe(R_E, R_KSTEI2)
         Add("R_EK", "R", String.Concat("E", K2_K), "Ω", R_EK)
         Dim R_R As Double = KFI.clsSchaltung.Parallel(R_EK, Rs_PE)
         Add("R_R", "R", "R", "Ω", R_R)

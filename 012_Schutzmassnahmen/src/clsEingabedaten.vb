@@ -58,9 +58,9 @@ Public Class clsEingabedaten
 
         FI = New clsFI(3 / 100, True)
 
-        R_ET = New clsWiderstand("R_ET", Resourcen.Text("Erdungswiderstand Transformator"), Resourcen.Text("Var_Subscript_ErdungTrafo"), 1.2, 0.1, 10000)
-        R_EI = New clsWiderstand("R_EI", Resourcen.Text("Erdungswiderstand Installation"), Resourcen.Text("Var_Subscript_Erdung"), 2.5, 0.1, 10000)
-        R_ST = New clsWiderstand("R_ST", Resourcen.Text("Standort Widerstand"), Resourcen.Text("Var_Subscript_Standort"), 1000.0, 0, 1000000)
+        R_ET = New clsWiderstand("R_ET", Resourcen.Text("Erdungswiderstand Transformator"), Resourcen.Text("Var_Subscript_ErdungTrafo"), 1.2, 0.1, 10000, 1, "", 3, True)
+        R_EI = New clsWiderstand("R_EI", Resourcen.Text("Erdungswiderstand Installation"), Resourcen.Text("Var_Subscript_Erdung"), 2.5, 0.1, 10000, 1, "", 3, True)
+        R_ST = New clsWiderstand("R_ST", Resourcen.Text("Standort Widerstand"), Resourcen.Text("Var_Subscript_Standort"), 1000.0, 0, 1000000, 1, "", 3, True)
         ' R_Fa and R_Fb get identical arguments and differ only in the "a" or "b" appended to the
         ' subscript.
         R_Fa = New clsWiderstand("R_Fa", Resourcen.Text("Fehlerwiderstand"), String.Concat(Resourcen.Text("Var_Subscript_Fehlerstrom"), "a"), 2.0 / 1000, 0, 10000, 1 / 1000, "m", 3, False)
@@ -96,15 +96,15 @@ Public Class clsEingabedaten
 
         IN8 = New clsSicherung("IN8", 12)
 
-        ' Each side has separate fuse, miniature-fuse and breaker instances under one name, so
-        ' changing IN13a does not change IN13b.
-        IN13a_NH = New clsSicherung("IN13a", 12)
-        IN13a_LSS = New clsSicherung("IN13a", 35)
+        ' Each side has separate fuse, miniature-fuse and breaker instances, each stored under its
+        ' own key, so changing IN13a does not change IN13b.
+        IN13a_NH = New clsSicherung("IN13a_NH", 12)
+        IN13a_LSS = New clsSicherung("IN13a_LSS", 35)
         IN13a_LS = New clsLeistungsschalter("IN13a", 100, 3, 8)
         IN13a = New clsSchutzorgan("IN13a", clsSchutzorgan.enumSchutzorganTyp.Leitungsschutzschalter, IN13a_NH, IN13a_LS, IN13a_LSS)
 
-        IN13b_NH = New clsSicherung("IN13b", 12)
-        IN13b_LSS = New clsSicherung("IN13b", 35)
+        IN13b_NH = New clsSicherung("IN13b_NH", 12)
+        IN13b_LSS = New clsSicherung("IN13b_LSS", 35)
         IN13b_LS = New clsLeistungsschalter("IN13b", 100, 3, 8)
         IN13b = New clsSchutzorgan("IN13b", clsSchutzorgan.enumSchutzorganTyp.Leitungsschutzschalter, IN13b_NH, IN13b_LS, IN13b_LSS)
 

@@ -92,7 +92,7 @@ Public Class clsLeistungsschalter
         If I_F <= _I1 Then
             Abschaltzeit = Schutz.clsSchutzkennlinie.enmAbschaltzeit.Keine
             Return -1
-        ElseIf _I3k <> -1 AndAlso I_F > _I1 * _I3k Then
+        ElseIf _I3k > 0 AndAlso I_F > _I1 * _I3k Then
             Abschaltzeit = Schutz.clsSchutzkennlinie.enmAbschaltzeit.Direkt
             Return 0.04
         Else

@@ -76,8 +76,8 @@ Public Class clsMessinstrumente
                     .Messbereiche.Add(New Messbereich(0, 50, KFI.clsWirkungsbereich.Bereich1_Brush))
                     .Messbereiche.Add(New Messbereich(50, 60, KFI.clsWirkungsbereich.Bereich4_Brush))
                     .MaxValue = 60
-                    .IntervalSmall = 10
-                    .IntervalLarge = 2
+                    .IntervalSmall = 2
+                    .IntervalLarge = 10
                     .IntervalNumber = 10
                 End If
                 ' The needle takes the magnitude, while the digital reading keeps the sign.
@@ -185,7 +185,7 @@ Public Class clsMessinstrumente
 
                 ' This reads the value already scaled to mA or A, so the needle matches the scale
                 ' unit.
-                .Value = Math.Abs(Me.IK_Messgeraet.Value)
+                .Value = Math.Abs(CDbl(Me.IK_Messgeraet.Value))
             End If
 
         End With

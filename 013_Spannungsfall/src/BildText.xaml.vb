@@ -16,8 +16,7 @@ Partial Class BildText
 
     Public Property Wert() As String
         Get
-            ' Set Wert through this property so txtWert shows it; a value set only with SetValue
-            ' updates the dependency property but leaves the TextBlock unchanged.
+            ' txtWert is bound to the dependency property, so a value set in XAML shows as well.
             Return GetValue(WertProperty)
         End Get
         Set(ByVal value As String)
@@ -26,8 +25,7 @@ Partial Class BildText
         End Set
     End Property
     ''' <summary>
-    ''' K1 and K2 follow the same rule as Wert: only this setter copies the value into its
-    ''' TextBlock.
+    ''' K1 and K2 follow the same rule as Wert: their TextBlocks are bound to them.
     ''' </summary>
     Public Property K1() As String
         Get

@@ -16,14 +16,14 @@ Partial Public Class ErgebnisDialog
 
 #Region "Form Initialisation"
     ''' <summary>
-    ''' Call before ShowDialog. Values of clsMain.SpgfallErgebnis other than 0 to 5 change no
+    ''' Call before ShowDialog. Values of clsMain.SpgfallErgebnis other than 0 to 7 change no
     ''' visibility, so every row keeps its XAML state with empty index texts.
     ''' </summary>
     Public Sub Init(ByVal du1max As Double, ByVal du2max As Double, ByVal rb1 As Boolean, ByVal rb2 As Boolean, _
                     ByVal rb3 As Boolean, ByVal rb4 As Boolean, ByVal rb5 As Boolean, ByVal rb6 As Boolean)
 
         ' 0 shows only the message; 1 shows case 1; 2 shows cases 1 and 2; 3 adds row 3 to both; 4
-        ' shows case 2 alone; 5 shows case 2 plus row 3.
+        ' shows case 2 alone; 5 shows case 2 plus row 3; 6 shows case 1 plus row 3; 7 row 3 alone.
         Select Case clsMain.SpgfallErgebnis
             Case 0
                 Ergebnis0.Visibility = Windows.Visibility.Visible
@@ -121,6 +121,35 @@ Partial Public Class ErgebnisDialog
                 Ergebnis1_Index.Text = "2"
                 Ergebnis1_2.Text = "Δul   max " & Format(du2max, "0.00") & " %"
                 Ergebnis1_2_Index.Text = "2"
+                Ergebnis2.Visibility = Windows.Visibility.Collapsed
+                Ergebnis2_Index.Visibility = Windows.Visibility.Collapsed
+                Ergebnis2_2.Visibility = Windows.Visibility.Collapsed
+                Ergebnis2_2_Index.Visibility = Windows.Visibility.Collapsed
+                Ergebnis3.Visibility = Windows.Visibility.Visible
+                Ergebnis3_2.Visibility = Windows.Visibility.Visible
+                Ergebnis3_2_Index.Visibility = Windows.Visibility.Visible
+            Case 6
+                Ergebnis0.Visibility = Windows.Visibility.Collapsed
+                Ergebnis1.Visibility = Windows.Visibility.Visible
+                Ergebnis1_Index.Visibility = Windows.Visibility.Visible
+                Ergebnis1_2.Visibility = Windows.Visibility.Visible
+                Ergebnis1_2_Index.Visibility = Windows.Visibility.Visible
+                Ergebnis1_Index.Text = "1"
+                Ergebnis1_2.Text = "Δul   max " & Format(du1max, "0.00") & " %"
+                Ergebnis1_2_Index.Text = "1"
+                Ergebnis2.Visibility = Windows.Visibility.Collapsed
+                Ergebnis2_Index.Visibility = Windows.Visibility.Collapsed
+                Ergebnis2_2.Visibility = Windows.Visibility.Collapsed
+                Ergebnis2_2_Index.Visibility = Windows.Visibility.Collapsed
+                Ergebnis3.Visibility = Windows.Visibility.Visible
+                Ergebnis3_2.Visibility = Windows.Visibility.Visible
+                Ergebnis3_2_Index.Visibility = Windows.Visibility.Visible
+            Case 7
+                Ergebnis0.Visibility = Windows.Visibility.Collapsed
+                Ergebnis1.Visibility = Windows.Visibility.Collapsed
+                Ergebnis1_Index.Visibility = Windows.Visibility.Collapsed
+                Ergebnis1_2.Visibility = Windows.Visibility.Collapsed
+                Ergebnis1_2_Index.Visibility = Windows.Visibility.Collapsed
                 Ergebnis2.Visibility = Windows.Visibility.Collapsed
                 Ergebnis2_Index.Visibility = Windows.Visibility.Collapsed
                 Ergebnis2_2.Visibility = Windows.Visibility.Collapsed

@@ -1,4 +1,3 @@
-Imports Obsalix
 Imports InstromKernel
 ''' <summary>
 ''' Fuse symbol for one clsSicherung. The first display shows IBemessung and the second shows a

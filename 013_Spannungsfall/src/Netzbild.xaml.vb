@@ -2,6 +2,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Controls.Primitives
 Imports WPFControls
 Imports InstromKernel
+Imports Spannungsfall.clsMain
 
 Public Class Netzbild
 
@@ -186,14 +187,13 @@ Public Class Netzbild
         Phase = "1-phasig"
         vPhase = Phase
 
-        ' The cable check runs before BerechnungStarten, so it compares against the previous
-        ' maximum lengths.
+        ' Recalculates first, so the cable check compares against the maximum lengths of this mode.
+        RefreshData()
+        BerechnungStarten()
+
         PruefeLeitungen()
         PruefeVerbraucher()
         PruefeSicherungen()
-        RefreshData()
-
-        BerechnungStarten()
     End Sub
 
     'Sichert die Ausgabeart in der Variable und berechnet das neue Netzbild
@@ -201,13 +201,13 @@ Public Class Netzbild
         Phase = "3-phasig"
         vPhase = Phase
 
-        ' Same order as the single-phase button: the checks use the previous L1max and L2max.
+        ' Same order as the single-phase button: recalculate, then check.
+        RefreshData()
+        BerechnungStarten()
+
         PruefeLeitungen()
         PruefeVerbraucher()
         PruefeSicherungen()
-        RefreshData()
-
-        BerechnungStarten()
     End Sub
 
     Private Sub Netzbild_LayoutUpdated(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.LayoutUpdated
@@ -380,12 +380,12 @@ Public Class Netzbild
             Eingabedaten.Verbraucher3.Leistung = vPL
         End If
 
+        RefreshData()
+        BerechnungStarten()
+
         PruefeLeitungen()
         PruefeVerbraucher()
         PruefeSicherungen()
-        RefreshData()
-
-        BerechnungStarten()
 
         If Randbedingungen(6) = True Then
             RandErgebnisse()
@@ -411,12 +411,12 @@ Public Class Netzbild
             Eingabedaten.Verbraucher2.Leistung = vPL
         End If
 
+        RefreshData()
+        BerechnungStarten()
+
         PruefeLeitungen()
         PruefeVerbraucher()
         PruefeSicherungen()
-        RefreshData()
-
-        BerechnungStarten()
 
         If Randbedingungen(6) = True Then
             RandErgebnisse()
@@ -433,14 +433,14 @@ Public Class Netzbild
 
     'Berechnnung für die angegebeben Randbedingungen ausführen
     Public Sub BerechnungStarten()
-        ' The feeder limit du1Max rises in steps with the value of the single-phase load display,
-        ' in both modes: up to 100000 gives 0.5, up to 250000 gives 1, up to 400000 gives 1.25,
-        ' and above that 1.5.
-        If Anzeige_V2.Value <= 100000 Then
+        ' The feeder limit du1Max rises in steps with the load of the active mode: up to 100000
+        ' gives 0.5, up to 250000 gives 1, up to 400000 gives 1.25, and above that 1.5.
+        Dim Last As Double = If(Phase = "1-phasig", Anzeige_V2.Value, Anzeige_V3.Value)
+        If Last <= 100000 Then
             du1Max = 0.5
-        ElseIf Anzeige_V2.Value > 100000 And Anzeige_V2.Value <= 250000 Then
+        ElseIf Last > 100000 And Last <= 250000 Then
             du1Max = 1
-        ElseIf Anzeige_V2.Value > 250000 And Anzeige_V2.Value <= 400000 Then
+        ElseIf Last > 250000 And Last <= 400000 Then
             du1Max = 1.25
         Else
             du1Max = 1.5
@@ -563,6 +563,12 @@ Public Class Netzbild
         ElseIf du1 <= du1Max And du2 > du2Max And du1 + du2 > 4.0 Then
             'Durchfall Entstörung
             SpgfallErgebnis = 5
+        ElseIf du1 > du1Max And du2 <= du2Max And du1 + du2 > 4.0 Then
+            'Durchfall Netzteil und Entstörung
+            SpgfallErgebnis = 6
+        ElseIf du1 <= du1Max And du2 <= du2Max And du1 + du2 > 4.0 Then
+            'Durchfall Entstörung allein
+            SpgfallErgebnis = 7
         End If
         Auswertung.Owner = MainWindow.GetInstance
         Auswertung.Init(du1Max, du2Max, Randbedingungen(1), Randbedingungen(2), Randbedingungen(3), Randbedingungen(4), Randbedingungen(5), Randbedingungen(6))
@@ -731,9 +737,9 @@ Public Class Netzbild
             Leitungsbelastbarkeit(Anzeige_QL1.Value, Anzeige_QL2_3.Value)
         End If
 
-        ' L1max and L2max come from the last BerechnungStarten, which the click handlers run only
-        ' after this check. Both are zero before the first calculation, so any positive length
-        ' sets the flag.
+        ' L1max and L2max come from the last BerechnungStarten, which runs before this check (the
+        ' dialogs' setters start it through clsMain.UpdateSystem). Both are zero before the first
+        ' calculation, so any positive length sets the flag.
         If Anzeige_LL1.Value > L1max Then
             Randbedingungen(4) = True
         Else

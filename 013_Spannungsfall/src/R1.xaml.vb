@@ -1,4 +1,3 @@
-Imports Obsalix
 Imports InstromKernel
 Imports DesignerProperties = System.ComponentModel.DesignerProperties
 ''' <summary>

@@ -1,4 +1,3 @@
-Imports Obsalix
 Imports InstromKernel
 ''' <summary>
 ''' Cable symbol for one clsImpedanz. The three displays show Widerstand, Querschnitt and Laenge,

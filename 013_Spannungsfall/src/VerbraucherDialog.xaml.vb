@@ -4,11 +4,12 @@ Imports InstromKernel
 
 
 ''' <summary>
-''' The phase radio buttons write clsMain.vPhase directly, so their choice persists even when the
-''' dialog is cancelled.
+''' The phase radio buttons set the chosen phase; OK writes it to clsMain.vPhase, Cancel drops it.
 ''' </summary>
 Public Class VerbraucherDialog
     Implements INotifyPropertyChanged
+
+    Private GewaehltePhase As String
 
     ''' <summary>
     ''' Der bearbeitete Verbraucher
@@ -97,7 +98,7 @@ Public Class VerbraucherDialog
         End With
 
         ' Any value other than "1-phasig" selects three-phase. Checking a button fires its Checked
-        ' handler, so vPhase is already rewritten here.
+        ' handler, which sets GewaehltePhase.
         If clsMain.vPhase = "1-phasig" Then
             cbWechsel.IsChecked = True
             cbDreh.IsChecked = False
@@ -125,6 +126,7 @@ Public Class VerbraucherDialog
                 Return
             End If
         End With
+        clsMain.vPhase = GewaehltePhase
         Me.DialogResult = True
         Me.Close()
     End Sub
@@ -139,10 +141,10 @@ Public Class VerbraucherDialog
     End Sub
 
     Private Sub cbWechsel_Checked(sender As Object, e As RoutedEventArgs) Handles cbWechsel.Checked
-        clsMain.vPhase = "1-phasig"
+        GewaehltePhase = "1-phasig"
     End Sub
 
     Private Sub cbDreh_Checked(sender As Object, e As RoutedEventArgs) Handles cbDreh.Checked
-        clsMain.vPhase = "3-phasig"
+        GewaehltePhase = "3-phasig"
     End Sub
 End Class

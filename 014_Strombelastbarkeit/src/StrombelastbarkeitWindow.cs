@@ -328,7 +328,8 @@ namespace Strombelastbarkeit
             this.berechnungsDaten.StromBerechnet = Rechner.GetStrombelastbarkeit(berechnungsDaten);
             // The computed current becomes the preset, so switching to cross-section mode starts
             // from the current just found. For example, 6 mm² giving 41 A turns into a 41 A input.
-            this.berechnungsDaten.StromVorgabe = this.berechnungsDaten.StromBerechnet;
+            // A NaN result keeps the previous preset.
+            if (!double.IsNaN(this.berechnungsDaten.StromBerechnet)) this.berechnungsDaten.StromVorgabe = this.berechnungsDaten.StromBerechnet;
             if (double.IsNaN(berechnungsDaten.Faktor_Haeuf) || double.IsNaN(berechnungsDaten.Faktor_Temp))
             {
                 setErgebnis_Fehler(Anwendung.Translate("Gemäß VDE0298-4 nicht zulässig!"));
@@ -503,8 +504,8 @@ namespace Strombelastbarkeit
 
 
         /// <summary>
-        /// Changing the standard swaps the installation method list. This handler only refreshes
-        /// the reference table, not the full Compute.
+        /// Changing the standard swaps the installation method list and then recomputes, so the
+        /// result, the arrangements, the factors and all tables follow the new method.
         /// </summary>
         private void RadioButtonVDE_Click(object sender, RoutedEventArgs e)
         {
@@ -536,8 +537,8 @@ namespace Strombelastbarkeit
             VerlegeartComboBox.SelectedItem = VerlegeartComboBox.Items.Cast<RefVerlegeart>().Where(o => o.ID == refVAID_old).FirstOrDefault();
             berechnungsDaten.RefVA = (RefVerlegeart)VerlegeartComboBox.SelectedItem;
 
-            RefVATable.UpdateTabelle(berechnungsDaten, querschnitte);
             BindEventHandler();
+            Compute();
         }
 
         private void StromPhyUpDown_ValueChanged(double newValue)
