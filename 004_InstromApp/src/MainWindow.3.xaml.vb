@@ -402,7 +402,7 @@ Partial Public Class MainWindow
                 ' tag must hold an enmClassID.
                 result = EditorCustomControl.ValidateInsertPosition(CType(CType(DragCanvas.Children(0), Image).Tag, enmClassID), e.GetPosition(EditorCustomControl), size)
                 Select Case result
-                    Case clsNetzBearbeiten.enmStatusPosition.Valid
+                    Case clsNetzBearbeiten.enmStatusPosition.ok
                         size.X -= EditorCustomControl.ViewOffset.X
                         size.Y -= EditorCustomControl.ViewOffset.Y
 
@@ -418,12 +418,12 @@ Partial Public Class MainWindow
                         _operantRect.Height = size.Height
                         DragCanvas.Children.Add(_operantRect)
 
-                    Case clsNetzBearbeiten.enmStatusPosition.InvalidObject
+                    Case clsNetzBearbeiten.enmStatusPosition.undefiniert
                         ' An invalid object hides the cursor entirely, while an invalid connection
                         ' shows the No cursor.
                         DragCanvas.Cursor = Cursors.None
 
-                    Case clsNetzBearbeiten.enmStatusPosition.InvalidConnection
+                    Case clsNetzBearbeiten.enmStatusPosition.verboten
                         DragCanvas.Cursor = Cursors.No
                 End Select
             End If

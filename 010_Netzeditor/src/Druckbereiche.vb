@@ -51,7 +51,7 @@ Public Class Druckbereiche
         End Get
     End Property
 
-    Public ReadOnly Property cx As IList(Of Druckbereich)
+    Public ReadOnly Property Druckbereiche As IList(Of Druckbereich)
         Get
             Return _Druckbereiche.AsReadOnly
         End Get

@@ -252,7 +252,7 @@ Public MustInherit Class VerteilerObjekt
             VAPBreite = Val(Param(cParam_VAP_Breite))
         End Get
         Set(ByVal value As Double)
-            Param(cParam_VAP_Breite) = clsTools.ZahlSignifikant(value)
+            Param(cParam_VAP_Breite) = Str(clsTools.ZahlSignifikant(value, 5))
             NotifyPropertyChanged("VAPBreite")
         End Set
     End Property
@@ -268,7 +268,7 @@ Public MustInherit Class VerteilerObjekt
             VAPHoehe = Val(Param(cParam_VAP_Hoehe))
         End Get
         Set(ByVal value As Double)
-            Param(cParam_VAP_Hoehe) = clsTools.ZahlSignifikant(value)
+            Param(cParam_VAP_Hoehe) = Str(clsTools.ZahlSignifikant(value, 5))
             NotifyPropertyChanged("VAPHoehe")
         End Set
     End Property
@@ -281,7 +281,7 @@ Public MustInherit Class VerteilerObjekt
             PLE = Val(Param(cParam_VAP_PLE))
         End Get
         Set(ByVal value As Double)
-            Param(cParam_VAP_PLE) = clsTools.ZahlSignifikant(value)
+            Param(cParam_VAP_PLE) = Str(clsTools.ZahlSignifikant(value, 5))
             NotifyPropertyChanged("PLE")
 
             If IsReiheneinbaumodul Then

@@ -38,6 +38,8 @@ Public Class clsAnlage
     Public Enum enmVDE_100
         VDE_1997_01
         VDE_2007_06
+        ''' <summary>Die ältere Fassung (Regel "VDE_alt").</summary>
+        VDE_2008_06 = VDE_1997_01
     End Enum
     Public Property VDE_100() As enmVDE_100
     Public Property VDE_298() As enmVDE_298
@@ -324,7 +326,7 @@ Public Class clsAnlage
 	Public Shared Function LeseAnzahlElemente(ByVal DB As clsDatabase, ByRef Anlage As clsAnlage, ByVal ClassID As clsDef.enmClassID, ByRef AnzahlElemente As Integer) As Boolean
 
 		Dim Reader As OleDbDataReader = Nothing
-		Dim SqlString As String = "Select count(*) From Objekt Where SpgFallID=" & Anlage.ProjektID & " and ClassID=" & CInt(ClassID)
+		Dim SqlString As String = "Select count(*) From Objekt Where SpgFallID=" & Anlage.AnlagenID & " and ClassID=" & CInt(ClassID)
 		' Stays -1 if the query returns no row, even though the function then returns True; on an
 		' exception it is -1 and the result is False.
 		AnzahlElemente = -1

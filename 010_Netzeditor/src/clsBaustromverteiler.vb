@@ -26,6 +26,11 @@ Public Class clsBaustromverteiler
 
         ZweigPosition = 0
 
+        ' Housing size in the distribution-board plan, as for clsZaehler; never a Reiheneinbaumodul.
+        VAPBreite = 150
+        VAPHoehe = 300
+        SetReiheneinbaumodul(False)
+
         ' The cable is created once here and is read-only, so it lives as long as the board.
         _Leitung = Netz.CreateObjekt(clsDef.enmClassID.Leitung, "", -1)
         _Leitung.Param_RefVAID = "B2"
@@ -562,7 +567,24 @@ Public Class clsBaustromverteiler
 
 
     Protected Overrides Sub UpdateVisualVAP(ByVal dc As System.Windows.Media.DrawingContext)
+        ' Housing in FillColor with a frame inset by 3, like the body of clsZaehler.
+        dc.DrawRectangle(New SolidColorBrush(FillColor), VAPPen, New Windows.Rect(0, 0, VAPBreite, VAPHoehe))
+        If VAPBreite > 6 AndAlso VAPHoehe > 6 Then
+            dc.DrawRectangle(Nothing, VAPPenLight, New Windows.Rect(3, 3, VAPBreite - 6, VAPHoehe - 6))
+        End If
 
+        ' The name on top, then one line per built-in device with its class and type text, the
+        ' load last; the equipment code at the bottom as for the other elements.
+        WPFControls.Extensions.DrawTextCentered(dc, Param_Name, New Windows.Point(0, 0.05 * VAPHoehe), VAPBreite, Windows.FontWeights.Bold, 8)
+        Dim y As Double = 0.05 * VAPHoehe + 20
+        For Each Objekt As clsObjekt In New clsObjekt() {RCD, NH, LS, Leistungsschalter, Verbraucher}
+            If Objekt IsNot Nothing Then
+                WPFControls.Extensions.DrawTextCentered(dc, clsETNetz.ClassBezeichnung(Objekt.ClassID) & " " & Objekt.TypBezeichnungImAnlagenplan, New Windows.Point(0, y), VAPBreite, Windows.FontWeights.Normal, 7)
+                y += 12
+            End If
+        Next
+
+        DrawBMK(dc, VAPHoehe - 20)
     End Sub
 
     Public Overrides ReadOnly Property SLPHasVisual As Boolean

@@ -5,10 +5,18 @@ Public Class clsBaustromverteilerTransformation
   ''' </summary>
   Private Shared BaustromverteilerPruefmodus As Boolean
 
-  Public Shared Function Transformation(ByVal Netz As clsNetz, ByVal Pruefmodus As Boolean, ByRef e As System.Exception) As Boolean
+  ''' <summary>
+  ''' Exception caught by a walk callback; Transformation and Ruecktransformation hand it out as e.
+  ''' </summary>
+  Private Shared RekursionFehler As System.Exception
+
+  Public Shared Function Transformation(ByVal Netz As clsNetz, ByVal Pruefmodus As Boolean, Optional ByRef e As System.Exception = Nothing) As Boolean
     Try
       BaustromverteilerPruefmodus = Pruefmodus
-      Return Netz.StartRecursion(Netz.ObjectRoot, AddressOf On_BaustromverteilerTransformation, 0, Nothing)
+      RekursionFehler = Nothing
+      If Netz.StartRecursion(Netz.ObjectRoot, AddressOf On_BaustromverteilerTransformation, 0, Nothing) Then Return True
+      e = RekursionFehler
+      Return False
     Catch ex As Exception
       e = ex
       Return False
@@ -18,6 +26,7 @@ Public Class clsBaustromverteilerTransformation
   Public Shared Function Ruecktransformation(ByVal Netz As clsNetz, ByRef e As System.Exception) As Boolean
     Try
       Dim Verbraucherliste As New List(Of clsVerbraucher)
+      RekursionFehler = Nothing
 
       ' During the walk the consumers are only collected. Their outgoings are deleted afterwards,
       ' in the order the consumers were collected.
@@ -42,6 +51,7 @@ Public Class clsBaustromverteilerTransformation
         Next
         Return True
       Else
+        e = RekursionFehler
         Return False
       End If
     Catch ex As Exception
@@ -113,7 +123,7 @@ Public Class clsBaustromverteilerTransformation
 
       Return True
     Catch ex As Exception
-      CType(param, clsPruefErgebnisse).e = ex
+      RekursionFehler = ex
       abbrechen = True
       Return False
     End Try
@@ -177,7 +187,7 @@ Public Class clsBaustromverteilerTransformation
 
       Return True
     Catch ex As Exception
-      CType(param, clsPruefErgebnisse).e = ex
+      RekursionFehler = ex
       abbrechen = True
       Return False
     End Try

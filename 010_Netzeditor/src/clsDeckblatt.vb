@@ -99,7 +99,7 @@ Public Class clsDeckblatt
                 ParameterListe.Add("DatumBearbeitung", .Gespeichert)
             End With
 
-            Dim count As Integer = DB.Update("Deckblatt", , ParameterListe)
+            Dim count As Integer = DB.Update("Deckblatt", "", ParameterListe)
 
             ' A count of zero or less is taken to mean that no cover sheet exists yet.
             If count <= 0 Then
@@ -126,7 +126,7 @@ Public Class clsDeckblatt
 
             ParameterListe.Add("DatumBearbeitung", Now)
 
-            Dim count As Integer = DB.Update("Deckblatt", , ParameterListe)
+            Dim count As Integer = DB.Update("Deckblatt", "", ParameterListe)
 
             Return (count > 0)
 

@@ -147,12 +147,20 @@ Public Class clsDef
 		Fehler_BMK_NichtEindeutig = 2 ^ 18
 		Fehler_BMK_FalscheAnzahl = 2 ^ 19
         Fehler_SchutzorganVerschaltungMehrdeutig = 2 ^ 20   '1048576 
+        ''' <summary>
+        ''' Kein Fehler: der Lastfluss des Zweiges wurde berechnet. AddFehler setzt dafür den Status
+        ''' nicht auf Fehler.
+        ''' </summary>
+        BerechnungPositiv = 2 ^ 21
 	End Enum
 
     Public Enum enmButtonStatus
         Edit
         Berechnung
         Pruefung
+        Bearbeiten = Edit
+        NetzAuswahl = Edit
+        normal_zeichnen = Edit
     End Enum
 
     Public Enum enmSelektivitaetStatus
@@ -310,6 +318,7 @@ Public Class clsDef
 
     Public Enum enmClassID
         unbekannt = 0
+        None = unbekannt
         Netzeinspeisung = 1
         Leitung = 2
         Verbraucher = 3
@@ -576,6 +585,7 @@ Public Class clsDef
 
         Property ParamBezugsposition As Int16
         ReadOnly Property ParameterListe As List(Of String)
+        Default Property Parameter(ByVal Name As String) As String
 
     End Interface
 

@@ -538,9 +538,8 @@ Public Class clsETNetz
                 ' Nicht am Top offset 
 
 
-            Case clsVerbraucherDef.enuSymbol.Fern_Steckdose_Einphasig,
-                 clsVerbraucherDef.enuSymbol.Fern_Steckdose_Dreiphasig,
-                 clsVerbraucherDef.enuSymbol.Steckdose
+            Case clsDef.enmVerbraucherSymbol.Steckdose,
+                 clsDef.enmVerbraucherSymbol.AllgemeinDose
 
 
                 Return 0
@@ -632,7 +631,7 @@ Public Class clsETNetz
     End Function
     ''' <summary>
     ''' Only three target classes accept a connection. Zweig accepts only Verteilung; Verteilung
-    ''' accepts Verbraucher or Leitung; Verbraucher accepts Verteilung or Leitung. Every other
+    ''' accepts Zweig or Netzeinspeisung; Verbraucher accepts Verteilung or Leitung. Every other
     ''' target, including protective devices, is rejected.
     ''' </summary>
     Private Shared Function IsValidConnectIN(ClassNach As Short, ClassVon As Short) As Boolean
@@ -641,7 +640,7 @@ Public Class clsETNetz
             Case clsDef.enmClassID.Zweig
                 Return ClassVon = clsDef.enmClassID.Verteilung
             Case clsDef.enmClassID.Verteilung
-                Return ClassVon = clsDef.enmClassID.Verbraucher Or ClassVon = clsDef.enmClassID.Leitung
+                Return ClassVon = clsDef.enmClassID.Zweig Or ClassVon = clsDef.enmClassID.Netzeinspeisung
             Case clsDef.enmClassID.Verbraucher
                 Return ClassVon = clsDef.enmClassID.Verteilung Or ClassVon = clsDef.enmClassID.Leitung
             Case Else

@@ -84,8 +84,8 @@ Partial Public Class clsLeistungsschalter
         Get
             If IstDefiniert Then
                 ' "---" when undefined, so no default currents appear in the plan.
-                Return (clsTools.FormatEinheit(Param_I_Bemessung, , , , , 3) & "/" &
-                        clsTools.FormatEinheit(Param_I_Bezug, , , , , 3) & "A")
+                Return (clsTools.FormatEinheit(Param_I_Bemessung, "", , , , 3) & "/" &
+                        clsTools.FormatEinheit(Param_I_Bezug, "", , , , 3) & "A")
             End If
             Return ("---")
         End Get

@@ -526,7 +526,7 @@ Public Class clsMotorschutz
     End Property
 
 
-    Public Function HatVerschaltungsfehler(verschaltung As Kabel.clsVerschaltung) As Boolean Implements IVerschaltbar.HatVerschaltungsfehler
+    Public Function HatVerschaltungsfehler(verschaltung As clsVerschaltung) As Boolean Implements IVerschaltbar.HatVerschaltungsfehler
 
         ' Poles times devices must cover every outer conductor. With 3 poles and 1 device, more
         ' than three phases is an error.
@@ -534,7 +534,7 @@ Public Class clsMotorschutz
 
     End Function
 
-    Public Function IsVerschaltungMehrdeutig(verschaltung As Kabel.clsVerschaltung) As Boolean Implements IVerschaltbar.IsVerschaltungMehrdeutig
+    Public Function IsVerschaltungMehrdeutig(verschaltung As clsVerschaltung) As Boolean Implements IVerschaltbar.IsVerschaltungMehrdeutig
 
         ' Ambiguous when there are more poles than phase and neutral conductors together, e.g. L+N
         ' gives 2 < 3.

@@ -361,7 +361,7 @@ Public Class clsNetz
             If (Me._selectionCache Is Nothing) Then
                 Me.UpdateSelectionCache()
             End If
-            ' The cache holds only Fehlersuche, Verschieben and Bearbeiten; any other mode throws
+            ' The cache holds only Verteiler, Drucken and Bearbeiten; any other mode throws
             ' KeyNotFoundException. Once built, it is not refreshed by selection changes or by the
             ' EditorModus setter. UpdateSelectionCache must be called, and only Neu clears it.
             Return (Me._selectionCache.Item(modus).Count > 0)
@@ -827,11 +827,11 @@ Public Class clsNetz
     Private _SelectedVerteiler As Integer
 
     ''' <summary>
-    ''' Counts elements selected in Bearbeiten mode, excluding branches themselves. ZweigElemente
+    ''' Counts elements selected in Verteiler mode, excluding branches themselves. ZweigElemente
     ''' may overlap with the type counters, while Gesamt counts each element once.
     ''' </summary>
     Private Function CountElements(Objekt As clsObjekt, Level As Short, param As Object, ByRef abbrechen As Boolean) As Boolean
-        If Objekt(InstromKernel.EditorModus.Bearbeiten) _
+        If Objekt(InstromKernel.EditorModus.Verteiler) _
          AndAlso Not TypeOf (Objekt) Is clsZweig Then
             _SelectedGesamt += 1
             If TypeOf (Objekt) Is clsLeitung Then _SelectedLeitungen += 1
@@ -853,8 +853,8 @@ Public Class clsNetz
     ''' </summary>
     Public Sub UpdateSelectionCache()
         _selectionCache = New Dictionary(Of EditorModus, List(Of clsObjekt))
-        _selectionCache(InstromKernel.EditorModus.Fehlersuche) = getSelectedObjects(InstromKernel.EditorModus.Fehlersuche)
-        _selectionCache(InstromKernel.EditorModus.Verschieben) = getSelectedObjects(InstromKernel.EditorModus.Verschieben)
+        _selectionCache(InstromKernel.EditorModus.Verteiler) = getSelectedObjects(InstromKernel.EditorModus.Verteiler)
+        _selectionCache(InstromKernel.EditorModus.Drucken) = getSelectedObjects(InstromKernel.EditorModus.Drucken)
         _selectionCache(InstromKernel.EditorModus.Bearbeiten) = getSelectedObjects(InstromKernel.EditorModus.Bearbeiten)
     End Sub
 

@@ -259,7 +259,7 @@ Public MustInherit Class clsNetzBearbeiten
     Private Function UnselectObjekt(ByVal Objekt As clsObjekt, ByVal Level As Short, ByVal param As Object, ByRef abbrechen As Boolean) As Boolean
         ' The recursion passes the mode as Object, so it is converted back here.
         Dim modus As EditorModus = CInt(param)
-        Objekt.SelectObject(modus) = False
+        Objekt.IsSelected(modus) = False
         Return True
     End Function
 
@@ -277,7 +277,7 @@ Public MustInherit Class clsNetzBearbeiten
         Dim Found As Boolean = GetObjekt(position.X, position.Y, objFound, objPositFound)
 
         If Found Then
-            objFound.SelectObject(Netz.EditorModus) = True
+            objFound.IsSelected(Netz.EditorModus) = True
 
             If Netz.EditorModus = EditorModus.Verteiler Then
                 Call ExtendVerteilerSelection(objFound)
@@ -316,21 +316,21 @@ Public MustInherit Class clsNetzBearbeiten
 
         Dim Zweig As clsZweig = objSel.Zweig
 
-        If Not Zweig.SelectObject(EditorModus.Verteiler) Then
-            Zweig.SelectObject(EditorModus.Verteiler) = True
+        If Not Zweig.IsSelected(EditorModus.Verteiler) Then
+            Zweig.IsSelected(EditorModus.Verteiler) = True
             AnzahlSelected += 1
         End If
 
         For Each Objekt As clsObjekt In Zweig.Objekte_ohne_Leitung()
-            If Not Objekt.SelectObject(EditorModus.Verteiler) Then
-                Objekt.SelectObject(EditorModus.Verteiler) = True
+            If Not Objekt.IsSelected(EditorModus.Verteiler) Then
+                Objekt.IsSelected(EditorModus.Verteiler) = True
                 AnzahlSelected += 1
             End If
         Next
 
         ' The Leitung joins the selection only when its length is not positive.
-        If Zweig.Leitung.Param_Laenge <= 0 AndAlso Not Zweig.Leitung.SelectObject(EditorModus.Verteiler) Then
-            Zweig.Leitung.SelectObject(EditorModus.Verteiler) = True
+        If Zweig.Leitung.Param_Laenge <= 0 AndAlso Not Zweig.Leitung.IsSelected(EditorModus.Verteiler) Then
+            Zweig.Leitung.IsSelected(EditorModus.Verteiler) = True
             AnzahlSelected += 1
         End If
 
@@ -342,7 +342,7 @@ Public MustInherit Class clsNetzBearbeiten
                               ByVal lst As System.Collections.Generic.IList(Of clsObjekt))
         If lst.Count = 0 Then Exit Sub
         For Each ZweigObjekt As clsObjekt In lst
-            ZweigObjekt.SelectObject(modus) = True
+            ZweigObjekt.IsSelected(modus) = True
         Next
         HandleSelectionChange()
     End Sub
@@ -365,7 +365,7 @@ Public MustInherit Class clsNetzBearbeiten
 
                     If Netz.EditorModus = EditorModus.Druckbereich Then
                         If SelectedRectangle.Contains(RasterPos) Then
-                            kvp.Value.Objekt.SelectObject(Netz.EditorModus) = True
+                            kvp.Value.Objekt.IsSelected(Netz.EditorModus) = True
                             AnzahlSelected += 1
                             If .Index_X < Min_Index_x Then
                                 Min_Index_x = .Index_X
@@ -381,13 +381,13 @@ Public MustInherit Class clsNetzBearbeiten
                             End If
 
                             If kvp.Value.Objekt.Zweig IsNot Nothing Then
-                                kvp.Value.Objekt.Zweig.SelectObject(Netz.EditorModus) = True
+                                kvp.Value.Objekt.Zweig.IsSelected(Netz.EditorModus) = True
                             End If
                         End If
 
                     ElseIf Netz.EditorModus = EditorModus.Verteiler Then
                         If SelectedRectangle.Contains(RasterPos) Then
-                            kvp.Value.Objekt.SelectObject(Netz.EditorModus) = True
+                            kvp.Value.Objekt.IsSelected(Netz.EditorModus) = True
                             AnzahlSelected += 1
                             AnzahlSelected += ExtendVerteilerSelection(kvp.Value.Objekt)
                         End If

@@ -1,4 +1,3 @@
-Imports SyviNor.clsKernel
 Imports InstromKernel
 Imports System.Windows.Input
 
@@ -272,9 +271,6 @@ Public Class clsNetzBefehle
             Dim ParamObjekt As IParam
             Dim ParameterListe As List(Of String)
             Dim AltParam As Dictionary(Of String, String)
-            ' This local ok shadows the ok field. It carries only the dialog answer, which is why
-            ' the Catch writes Me.ok.
-            Dim ok As Boolean
             Dim bNeuzeichnen As Boolean
 
             Try
@@ -467,7 +463,7 @@ Public Class clsNetzBefehle
         End Sub
 
         ''' <summary>
-        ''' Returns False once the values are written and True after a reported exception; Execute
+        ''' Returns True once the values are written and False after a reported exception; Execute
         ''' passes this on to ok as it is.
         ''' </summary>
         Private Function Parameter_Undo(ByVal AltParam As Dictionary(Of String, String)) As Boolean
@@ -487,10 +483,10 @@ Public Class clsNetzBefehle
                         .EventNetzNeuzeichnen()
                     End If
                 End With
-                Return False
+                Return True
             Catch ex As Exception
                 AppError.Message(ex, False)
-                Return True
+                Return False
             End Try
         End Function
         Private Function Parameter_Forward(ByVal NeuParam As Dictionary(Of String, String)) As Boolean
@@ -522,10 +518,10 @@ Public Class clsNetzBefehle
                     End If
                     .Undo.SendUndoInfo()
                 End With
-                Return False
+                Return True
             Catch ex As Exception
                 AppError.Message(ex, False)
-                Return True
+                Return False
             End Try
         End Function
     End Class
@@ -1505,13 +1501,14 @@ Public Class clsNetzBefehle
                             Else
                                 .Undo.Add_Forward(.EinfuegenA, srcInsert.ClassID, .BezugsObjekt, .BezugsPosition, New clsErweiterteParameter(srcInsert, enmEinfuegen.Zweig_dahinter), NetzBefehle.Drag_and_Drop_Cut_Befehl)
                             End If
+                            .Changed = True
                         End If
                         If Not .Undo_Befehl Then
                             .Undo.SendUndoInfo()
                         End If
                         Return True
                     Else
-                        Return True
+                        Return False
                     End If
                 End With
             Catch ex As Exception
@@ -1532,7 +1529,7 @@ Public Class clsNetzBefehle
                         End If
                         Return True
                     Else
-                        Return True
+                        Return False
                     End If
                 End With
             Catch ex As Exception
@@ -1554,7 +1551,7 @@ Public Class clsNetzBefehle
                         End If
                         Return True
                     Else
-                        Return True
+                        Return False
                     End If
                 End With
             Catch ex As Exception
@@ -1576,7 +1573,7 @@ Public Class clsNetzBefehle
                         End If
                         Return True
                     Else
-                        Return True
+                        Return False
                     End If
                 End With
             Catch ex As Exception
@@ -1899,7 +1896,7 @@ Public Class clsNetzBefehle
                         End If
                         Return True
                     Else
-                        Return True
+                        Return False
                     End If
                 End With
             Catch ex As Exception
@@ -1925,7 +1922,7 @@ Public Class clsNetzBefehle
                         End If
                         Return True
                     Else
-                        Return True
+                        Return False
                     End If
                 End With
             Catch ex As Exception
@@ -1951,7 +1948,7 @@ Public Class clsNetzBefehle
                         End If
                         Return True
                     Else
-                        Return True
+                        Return False
                     End If
                 End With
             Catch ex As Exception
@@ -1975,7 +1972,7 @@ Public Class clsNetzBefehle
                         End If
                         Return True
                     Else
-                        Return True
+                        Return False
                     End If
                 End With
             Catch ex As Exception

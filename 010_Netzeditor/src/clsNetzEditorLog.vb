@@ -179,6 +179,9 @@ Public Class clsNetzEditorLog
     '
     Public Function UndoLog(ByVal Kennung As String, ByVal Undo As clsUndo) As Boolean
         Try
+            ' Kennung "R" (undo) or "W" (redo), padded like BefehlLog, then the stack state
+            ' before the step as UndoStapelZustand gives it, e.g. " S=3/5".
+            BefehlListe.Add(LogBefehlTyp() & "  " & PadR(Kennung, 6, " "c) & " S=" & Undo.UndoStapelZustand())
             Return True
         Catch ex As Exception
             SyviNor.AppError.Message(ex, False)

@@ -133,7 +133,7 @@ Public Class clsNetzeinspeisung
     Private Const cParam_Netz_SKQ = "Netz_SKQ"           'Param_Netz_SKQ Name = "Netz_SKQ"
     Private Const cParam_Netz_IKQ = "Netz_IKQ"           'Param_Netz_IKQ Name = "Netz_IKQ"
     Private Const cParam_Trafo_Ur = "Trafo_Ur"           'Param_Trafo_Ur Name = "Trafo_Ur"
-    Private Const cParam_Trafo_Sr = "Trafo_Sr "          'Param_Trafo_Sr Name = "Trafo_Sr "
+    Private Const cParam_Trafo_Sr = "Trafo_Sr"           'Param_Trafo_Sr Name = "Trafo_Sr"
     Private Const cParam_Trafo_Uk = "Trafo_Uk"           'Param_Trafo_Uk Name = "Trafo_Uk"
     Private Const cParam_Trafo_Pk = "Trafo_Pk"           'Param_Trafo_Pk Name = "Trafo_Pk"
     Private Const cParam_Trafo_Anzahl = "Trafo_Anzahl"   'Param_Trafo_Anzahl Name = "Trafo_Anzahl"

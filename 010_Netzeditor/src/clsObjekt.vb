@@ -262,8 +262,9 @@ Public MustInherit Class clsObjekt
 
     Public Sub AddFehler(ByVal FehlerFlag As FlagFehlerStatus)
         ' Status must be set before the flag is ORed in: a status change clears _FehlerStatus, so
-        ' the reverse order would lose the new flag on the first error.
-        Status = enmObjektStatus.Fehler
+        ' the reverse order would lose the new flag on the first error. BerechnungPositiv is no
+        ' fault and leaves the status as it is.
+        If FehlerFlag <> FlagFehlerStatus.BerechnungPositiv Then Status = enmObjektStatus.Fehler
         _FehlerStatus = _FehlerStatus Or FehlerFlag
     End Sub
 
@@ -792,7 +793,7 @@ Public MustInherit Class clsObjekt
     ''' ignores it. Only keys already seeded (in the constructor or by a derived class) can be
     ''' written through here.
     ''' </summary>
-    Public Overridable Property Parameter(ByVal Name As String) As String
+    Public Overridable Property Parameter(ByVal Name As String) As String Implements clsDef.IParam.Parameter
         Get
             Return Param(Name)
         End Get
@@ -1067,6 +1068,7 @@ Public MustInherit Class clsObjekt
     End Interface
     Public Interface IStrom
         ReadOnly Property Ub0() As Double
+        ReadOnly Property U(ByVal Index As Short) As Komplex
         Default Property I(ByVal Index As Short) As Komplex
         ReadOnly Property P(ByVal Index As Short) As Double
         ReadOnly Property Q(ByVal Index As Short) As Double

@@ -406,8 +406,8 @@ Public Class clsProjekt
             clsProjektDB.ImportProtokollEintraege(DB, Netz, Anlage)
 
             ' The model check runs only when configured or after a load error; loading succeeds
-            ' only when CheckModell returns False.
-            If Anwendung.Programm.CheckModell OrElse Fehler > 0 Then Return Not Netz.CheckModell(Nothing)
+            ' only when CheckModell finds no error.
+            If Anwendung.Programm.CheckModell OrElse Fehler > 0 Then Return Netz.CheckModell(Nothing)
             Return True
 
         Catch ex As Exception

@@ -1449,6 +1449,56 @@ Public Class clsProjektDB
     End Function
 #End Region
 
+#Region "Zweig"
+    ''' <summary>
+    ''' T_max is the permitted disconnection time (T_zul) of the distribution at the branch output.
+    ''' </summary>
+    Public Shared Function Save(DB As clsDatabase, ByVal Zweig As clsZweig) As Boolean
+        Try
+            Dim ZweigParam As New clsDatabase.clsParameterListe
+            With Zweig
+                ZweigParam.Add("SpgFallID", .Netz.AnlagenID)
+                ZweigParam.Add("ZweigID", .ID)
+                If .Out_Verteilung IsNot Nothing Then ZweigParam.Add("T_max", .Out_Verteilung.T_zul)
+            End With
+
+            Return DB.Insert("Zweig", ZweigParam) > 0
+        Catch ex As Exception
+            AppError.Message(ex)
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' A missing row or NULL T_max leaves T_zul as it is; projects saved before the Zweig table
+    ''' existed have no rows.
+    ''' </summary>
+    Public Shared Function Load(DB As clsDatabase, ByRef Zweig As clsZweig) As Boolean
+        Dim dbRead As OleDbDataReader = Nothing
+        Dim SQL As String
+
+        SQL = "Select T_max From Zweig Where SpgFallID = ? And ZweigID = ?"
+
+        Try
+            Dim PL As New clsDatabase.clsParameterListe
+            PL.Add("SpgFallID", OleDbType.Integer, Zweig.Netz.AnlagenID)
+            PL.Add("ZweigID", OleDbType.Integer, Zweig.ID)
+            dbRead = DB.GetDataReader(SQL, PL)
+            If dbRead.Read = True AndAlso Zweig.Out_Verteilung IsNot Nothing Then
+                Zweig.Out_Verteilung.T_zul = clsDatabase.DoubleAuslesen(dbRead, "T_max", Zweig.Out_Verteilung.T_zul)
+            End If
+            Return True
+        Catch ex As Exception
+            AppError.Message(ex, SQL)
+            Return False
+        Finally
+            If dbRead IsNot Nothing Then
+                dbRead.Close()
+            End If
+        End Try
+    End Function
+#End Region
+
 #Region "Schalter"
     Public Shared Function Save(DB As clsDatabase, ByVal Schalter As clsSchalter) As Boolean
         Try

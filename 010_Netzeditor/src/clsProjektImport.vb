@@ -975,8 +975,8 @@ RCD_Prüfen:
                         .Param_Strom_zul = clsProjektDB.KabelDB.GetStrombelastbarkeit(RefVAID, Leitungen(0).Isomaterial.ID, _
                                                                         Leitungen(0).Leitungsart.ID, Leitungen(0).Leitermaterial.ID, Zweig.Verschaltung.BetriebsartID, q.Querschnitt)
                         .Param_Querschnitt = q.Querschnitt
-                        .Param_R_eine_Leitung = q.Rstrich
-                        .Param_X_eine_Leitung = q.Xstrich
+                        .Param_R_eine_Leitung = q.Rstrich / 1000.0 * .Param_Laenge
+                        .Param_X_eine_Leitung = q.Xstrich / 1000.0 * .Param_Laenge
                     End If
 
                     HinweisHinzufuegen(Zweig.Leitung, xc, False, "Die Einstellwerte der Leitung wurden auf Standardwerte gesetzt!")

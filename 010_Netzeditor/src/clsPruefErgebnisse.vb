@@ -50,6 +50,18 @@ Public Class clsPruefErgebnisse
         End Set
     End Property
 
+    ''' <summary>
+    ''' Dieselbe Ausnahme wie das Feld e.
+    ''' </summary>
+    Public Property Exception() As System.Exception
+        Get
+            Return e
+        End Get
+        Set(ByVal Value As System.Exception)
+            e = Value
+        End Set
+    End Property
+
     Public ReadOnly Property Pruefparam() As clsPruefParam
         Get
             Return _PruefParam
@@ -233,7 +245,7 @@ Public Class clsPruefParam
         End Set
     End Property
 
-    Public Property Parameter(ByVal Name As String) As String
+    Public Property Parameter(ByVal Name As String) As String Implements clsDef.IParam.Parameter
         Get
             ' The getter throws for an unknown name, while the setter ignores it. Values may be
             ' "1"/"0" or "True"/"False".
@@ -279,7 +291,7 @@ Public Class clsPruefParam
     End Function
 
 
-    Public Function Sonderpruefung(ByVal Netz As clsNetz, ByVal Projekt As clsProjekt, ByRef PruefErgebnisse As clsPruefErgebnisse, ByRef e As Exception) As Boolean
+    Public Function Sonderpruefung(ByVal Netz As clsNetz, ByVal Projekt As clsProjekt, ByRef PruefErgebnisse As clsPruefErgebnisse, Optional ByRef e As Exception = Nothing) As Boolean
         Try
             'Vorinitialisierung der Pruefung entsprechend der Parametereinstellung
             For Each i In Param

@@ -1336,6 +1336,7 @@ Friend Class clsPruefen
             If ZweigPtr.PruefenZweig.Abschaltzeit(T_zul, TempZs, FI_Abschaltung_Zweig) Then
               If Abschaltzeit = -1.0R Then
                 Abschaltzeit = TempZs
+                FI_Abschaltung = FI_Abschaltung_Zweig
               ElseIf TempZs < Abschaltzeit Then
                 Abschaltzeit = TempZs
                 FI_Abschaltung = FI_Abschaltung_Zweig

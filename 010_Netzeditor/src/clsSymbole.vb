@@ -2146,7 +2146,7 @@ Public Class clsSymbole
     Private Shared Sub SymbolDrawColorSetzen(ByVal SymbolDrawColor As Color)
 
         'Referenziert auf die im Hauptprogramm eingestellte Zeichenfarbe:
-        Dim optionen As clsSymbolOptionen
+        Dim optionen As clsDef.stcSymbolOptionen
         optionen = clsNetzZeichnen.SymbolOptionen
 
         ' The default colour maps to the frozen objects built in the shared constructor, so no new

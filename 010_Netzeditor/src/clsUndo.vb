@@ -361,7 +361,7 @@ Public Class clsUndo
             If CanUndo OrElse CanForward Then
                 Dim InfoZeile(4) As clsDef.stcInfoZeile
                 SetInfoZeile(InfoZeile(0), _
-                             Anwendung.Translate("Nr.") + " / " + Anwendung.Translate(1804), _
+                             Anwendung.Translate("Nr.") + " / " + Anwendung.Translate("Anzahl"), _
                              BefehlsNr.ToString + " / " + StapelForward.Count.ToString)
                 If CanUndo Then
                     ' Undo takes its names from StapelForward at the same index, which

@@ -652,7 +652,7 @@ Public Class clsVerbraucher
     ''' <summary>
     ''' Spannungen zwischen den einzelnen Klemmen
     ''' </summary>
-    Public Property U(ByVal Index As Short) As SyviNor.Komplex
+    Public Property U(ByVal Index As Short) As SyviNor.Komplex Implements clsObjekt.IStrom.U
         Get
             ' Unset entries read as zero, so callers never receive Nothing. Index must be 0 to 3.
             If (Me._U(Index) Is Nothing) Then

@@ -119,7 +119,7 @@ Public Class clsVerschaltung
   ''' The getter throws KeyNotFoundException for unknown names. The setter ignores unknown names, so
   ''' it never adds keys.
   ''' </summary>
-  Public Property Parameter(Name As String) As String
+  Public Property Parameter(Name As String) As String Implements clsDef.IParam.Parameter
     Get
       Return _ParamBezug.Item(Name)
     End Get
@@ -324,6 +324,7 @@ Public Class clsVerschaltung
     N_PE = 0
     PE = 1
     PEN = 2
+    enmPE = PE
   End Enum
 #End Region
 

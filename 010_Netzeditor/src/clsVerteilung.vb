@@ -429,7 +429,7 @@ Public Class clsVerteilung
         Try
             If Klemme < 1 Or Klemme > Me.Out_Objekte.Count Then Return False
             If Objekt Is Nothing Then
-                Me.Abgang_Loeschen(Klemme - 1)
+                Me.Abgang_Loeschen(Klemme)
                 Return False
             End If
             'Wenn Klemme belegt, dann raus
@@ -603,7 +603,7 @@ Public Class clsVerteilung
 #Region "Infofenster"
 
 
-    Public Property U(ByVal Index As Short) As Komplex
+    Public Property U(ByVal Index As Short) As Komplex Implements clsObjekt.IStrom.U
         Get
             ' Entries never set read as zero instead of Nothing.
             If IsNothing(Me._U(Index)) Then
@@ -670,6 +670,7 @@ Public Class clsVerteilung
         For i As Short = 0 To Me.Out_Objekte.Count - 1
             Dim abg As stcVerteiler = Me.Out_Objekte(i)
             abg.TextVisualAbgangsKlemme.Reset()
+            Me.Out_Objekte(i) = abg
         Next
     End Sub
     ''' <summary>
@@ -981,7 +982,7 @@ Public Class clsVerteilung
             ' The span starts from the node's own x, so it always covers the input as well as
             ' every outgoing terminal.
             Dim _x As Integer = SLPKoordinateX
-            For i = 0 To Out_Objekte.Count - 1
+            For i As Integer = 0 To Out_Objekte.Count - 1
                 _x = Math.Min(_x, SLPAbgangKoordinateX(i))
             Next
             Return _x
@@ -990,7 +991,7 @@ Public Class clsVerteilung
     Public ReadOnly Property SLPKoordinateXMax As Integer
         Get
             Dim _x As Integer = SLPKoordinateX
-            For i = 0 To Out_Objekte.Count - 1
+            For i As Integer = 0 To Out_Objekte.Count - 1
                 _x = Math.Max(_x, SLPAbgangKoordinateX(i))
             Next
             Return _x

@@ -12,6 +12,14 @@ Public Class clsZaehler
     Inherits VerteilerObjekt
     Implements clsObjekt.ILoadSave
 
+    ''' <summary>
+    ''' Values of Param_Typ: 0 = utility meter, 1 = intermediate meter (see Bezeichnung).
+    ''' </summary>
+    Public Enum clsZaehler_Typ
+        Laenge = 0
+        Strom = 1
+    End Enum
+
     Private Const cParam_Typ = "Typ"
     Private Const cParam_Uebersetzung = "Uebersetzung"
     Private Const cParam_BMK = "BMK"
@@ -185,7 +193,7 @@ Public Class clsZaehler
 
             ' Index 0 is not checked. Returns the first object in the branch that implements
             ' ISchutzorgan, or Nothing if there is none.
-            For I As Short = 1 To Zweig.AnzahlObjekte - 1
+            For I As Short = 1 To Zweig.AnzahlObjekte
                 Obj = Zweig.Objekt(I)
 
                 If TypeOf (Obj) Is clsDef.ISchutzorgan Then
