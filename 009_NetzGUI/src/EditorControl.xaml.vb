@@ -865,14 +865,14 @@ Public Partial Class EditorControl
     End Sub
 
     ''' <summary>
-    ''' insertPosition is in viewport pixels. Without a net, the position is reported as Besetzt, so
+    ''' insertPosition is in viewport pixels. Without a net, the position is reported as verboten, so
     ''' callers treat it as not insertable.
     ''' </summary>
     Public Function ValidateInsertPosition(ClassID As clsDef.enmClassID, insertPosition As Point, ByRef insertRect As Rect) As clsNetzBearbeiten.enmStatusPosition
         Dim pt As Point = New Point((insertPosition.X + InteractionScrollViewer.HorizontalOffset) / Zoom, (insertPosition.Y + InteractionScrollViewer.VerticalOffset) / Zoom)
 
         If _net Is Nothing Then
-            Return clsNetzBearbeiten.enmStatusPosition.Besetzt
+            Return clsNetzBearbeiten.enmStatusPosition.verboten
         Else
             Return _net.NetzBefehle.NeuStatusPosition(CInt(pt.X), CInt(pt.Y), ClassID, insertRect)
         End If
@@ -991,11 +991,11 @@ Public Partial Class EditorControl
                 result = (New dlgMotorschutz With {.Motorschutz = obj, .Owner = owner}).ShowDialog.Value
             Case clsDef.enmClassID.Netzeinspeisung
                 result = (New dlgNetzeinspeisung With {.Netzeinspeisung = obj, .Netz = netz, .Owner = owner}).ShowDialog.Value
-            Case clsDef.enmClassID.Schalter
+            Case clsDef.enmClassID.Schalter_Normal
                 result = (New dlgSchalter With {.Schalter = obj, .Owner = owner}).ShowDialog.Value
-            Case clsDef.enmClassID.Sicherung, clsDef.enmClassID.Diazedsicherung, _
-                 clsDef.enmClassID.NHsicherung, clsDef.enmClassID.LSSchalter, _
-                 clsDef.enmClassID.FI_Schalter, clsDef.enmClassID.Schmelzsicherung, clsDef.enmClassID.LastSicherung
+            Case clsDef.enmClassID.Sicherung_HAK, clsDef.enmClassID.Sicherung_F, _
+                 clsDef.enmClassID.Sicherung_FLT, clsDef.enmClassID.Sicherung_LS, _
+                 clsDef.enmClassID.Sicherung_FI, clsDef.enmClassID.Sicherung_SHLS, clsDef.enmClassID.Sicherung_LSFI
                 result = (New dlgSicherung With {.Sicherung = obj, .Owner = owner}).ShowDialog.Value
             Case clsDef.enmClassID.Verbraucher
                 result = (New dlgVerbraucher With {.Verbraucher = obj, .Owner = owner, .Netz = netz}).ShowDialog.Value
@@ -1005,7 +1005,7 @@ Public Partial Class EditorControl
                 result = (New dlgZaehler With {.Zaehler = obj, .Owner = owner}).ShowDialog.Value
             Case clsDef.enmClassID.Leistungsschalter
                 result = (New dlgleistungsschalter With {.Leistungsschalter = obj, .Owner = owner}).ShowDialog.Value
-            Case clsDef.enmClassID.BaustromverteilerKompakt
+            Case clsDef.enmClassID.Baustromverteiler
                 result = (New dlgBaustromverteiler With {.Baustromverteiler = obj, .Owner = owner}).ShowDialog.Value
         End Select
 
@@ -1067,8 +1067,8 @@ Public Partial Class EditorControl
 
     ''' <summary>
     ''' Moves every drag visual by the delta since the last move, then asks the net whether the
-    ''' current point can take the operand. Only an empty position (Leer) gets the highlighted drop
-    ''' border. For Besetzt and Operant the border stays removed.
+    ''' current point can take the operand. Only a free position (ok) gets the highlighted drop
+    ''' border. For verboten and undefiniert the border stays removed.
     ''' </summary>
     Private Sub onObjektDragMove(posInNetz As Point, offset As Point)
         If _leftMouseButtonPressed And IsDragging Then
@@ -1098,7 +1098,7 @@ Public Partial Class EditorControl
 
             Dim insertRect As Rect
             Select Case _net.NetzBefehle.Drag_and_Drop_StatusEinfuegen(posInNetz.X, posInNetz.Y, insertRect)
-                Case clsNetzBearbeiten.enmStatusPosition.Leer
+                Case clsNetzBearbeiten.enmStatusPosition.ok
                     If _dragCopy Then
                         InteractionScrollViewer.Cursor = CType(Resources("CursorDragAndDropCopy"), TextBlock).Cursor
                     Else
@@ -1114,10 +1114,10 @@ Public Partial Class EditorControl
                     _editorCanvas.AddChild(_operantBorder)
                     _editorCanvas.InvalidateVisual()
 
-                Case clsNetzBearbeiten.enmStatusPosition.Besetzt
+                Case clsNetzBearbeiten.enmStatusPosition.verboten
                     InteractionScrollViewer.Cursor = Cursors.No
 
-                Case clsNetzBearbeiten.enmStatusPosition.Operant
+                Case clsNetzBearbeiten.enmStatusPosition.undefiniert
                     If _dragCopy Then
                         InteractionScrollViewer.Cursor = CType(Resources("CursorDragAndDropCopy"), TextBlock).Cursor
                     Else

@@ -174,7 +174,7 @@ Partial Public Class dlgBaustromverteiler
                 ' A missing consumer is created and attached to the model here, before Accept, so
                 ' Cancel does not remove it. It starts with the branch's conductor layout and 1000
                 ' as nominal power.
-                .Verbraucher = .Netz.CreateObjekt(clsDef.enmClassID.clsVerbraucher, "", -1)
+                .Verbraucher = .Netz.CreateObjekt(clsDef.enmClassID.Verbraucher, "", -1)
                 .Verbraucher.Param_Baustromverteilerelement = True
                 .Verbraucher.Param_Name = Anwendung.Translate("Verteiler")
                 .Verbraucher.Verschaltung.CopyParam(.Zweig.Verschaltung)
@@ -226,7 +226,7 @@ Partial Public Class dlgBaustromverteiler
             CheckBoxL1.IsChecked = (.Param_Leiter And 1) > 0
             CheckBoxL2.IsChecked = (.Param_Leiter And 2) > 0
             CheckBoxL3.IsChecked = (.Param_Leiter And 4) > 0
-            RadioButtonNPE.IsChecked = (.Param_PEN = clsVerschaltung.enmPEN.NPE)
+            RadioButtonNPE.IsChecked = (.Param_PEN = clsVerschaltung.enmPEN.N_PE)
             RadioButtonPE.IsChecked = (.Param_PEN = clsVerschaltung.enmPEN.PE)
             RadioButtonPEN.IsChecked = (.Param_PEN = clsVerschaltung.enmPEN.PEN)
 
@@ -236,7 +236,7 @@ Partial Public Class dlgBaustromverteiler
     End Sub
     Private Sub InitResourcen()
 
-        Me.Title = clsETNetz.ClassIDName(clsDef.enmClassID.clsBaustromverteiler)
+        Me.Title = clsETNetz.ClassIDName(clsDef.enmClassID.Baustromverteiler)
 
         GroupBoxAnschluss.Header = Anwendung.Translate("Anschluss")
         GroupBoxAbgang.Header = Anwendung.Translate("Abgang")
@@ -247,14 +247,14 @@ Partial Public Class dlgBaustromverteiler
         LabelBlindleistung.Content = Anwendung.Translate("Blindleistung")
         GroupBoxSchutzorgane.Header = Anwendung.Translate("Schutzorgane")
 
-        ' The RCD is created as clsSicherungAutomat, so its tooltips use that class name.
-        ButtonFehlerstromschutzschalter.ToolTip = clsETNetz.ClassIDName(clsDef.enmClassID.clsSicherungAutomat)
-        ButtonNH.ToolTip = clsETNetz.ClassIDName(clsDef.enmClassID.clsSicherungNH)
-        ButtonLS.ToolTip = clsETNetz.ClassIDName(clsDef.enmClassID.clsSicherungLS)
-        ButtoLeistungsschalter.ToolTip = clsETNetz.ClassIDName(clsDef.enmClassID.clsLeistungsschalter)
-        CheckBoxFehlerstromschutzschalter.ToolTip = clsETNetz.ClassIDName(clsDef.enmClassID.clsSicherungAutomat)
-        CheckBoxSicherung.ToolTip = clsETNetz.ClassIDName(clsDef.enmClassID.clsSicherungNH)
-        CheckBoxLeistungsschalter.ToolTip = clsETNetz.ClassIDName(clsDef.enmClassID.clsLeistungsschalter)
+        ' The RCD is created as Sicherung_FI, so its tooltips use that class name.
+        ButtonFehlerstromschutzschalter.ToolTip = clsETNetz.ClassIDName(clsDef.enmClassID.Sicherung_FI)
+        ButtonNH.ToolTip = clsETNetz.ClassIDName(clsDef.enmClassID.Sicherung_F)
+        ButtonLS.ToolTip = clsETNetz.ClassIDName(clsDef.enmClassID.Sicherung_LS)
+        ButtoLeistungsschalter.ToolTip = clsETNetz.ClassIDName(clsDef.enmClassID.Leistungsschalter)
+        CheckBoxFehlerstromschutzschalter.ToolTip = clsETNetz.ClassIDName(clsDef.enmClassID.Sicherung_FI)
+        CheckBoxSicherung.ToolTip = clsETNetz.ClassIDName(clsDef.enmClassID.Sicherung_F)
+        CheckBoxLeistungsschalter.ToolTip = clsETNetz.ClassIDName(clsDef.enmClassID.Leistungsschalter)
 
         ButtonAccept.Content = Anwendung.Translate("Übernehmen")
         ButtonCancel.Content = Anwendung.Translate("Abbrechen")
@@ -283,9 +283,9 @@ Partial Public Class dlgBaustromverteiler
                 ' Consumer and branch get the same conductors and PEN scheme. Neither PEN nor PE
                 ' selected falls back to N+PE.
                 .Verbraucher.Verschaltung.SetLeiter(CheckBoxL1.IsChecked, CheckBoxL2.IsChecked, CheckBoxL3.IsChecked)
-                .Verbraucher.Verschaltung.Param_PEN = If(RadioButtonPEN.IsChecked, clsVerschaltung.enmPEN.PEN, If(RadioButtonPE.IsChecked, clsVerschaltung.enmPEN.PE, clsVerschaltung.enmPEN.NPE))
+                .Verbraucher.Verschaltung.Param_PEN = If(RadioButtonPEN.IsChecked, clsVerschaltung.enmPEN.PEN, If(RadioButtonPE.IsChecked, clsVerschaltung.enmPEN.PE, clsVerschaltung.enmPEN.N_PE))
                 .Zweig.Verschaltung.SetLeiter(CheckBoxL1.IsChecked, CheckBoxL2.IsChecked, CheckBoxL3.IsChecked)
-                .Zweig.Verschaltung.Param_PEN = If(RadioButtonPEN.IsChecked, clsVerschaltung.enmPEN.PEN, If(RadioButtonPE.IsChecked, clsVerschaltung.enmPEN.PE, clsVerschaltung.enmPEN.NPE))
+                .Zweig.Verschaltung.Param_PEN = If(RadioButtonPEN.IsChecked, clsVerschaltung.enmPEN.PEN, If(RadioButtonPE.IsChecked, clsVerschaltung.enmPEN.PE, clsVerschaltung.enmPEN.N_PE))
 
                 ' If the consumer cannot be adapted to the new connection, its previous conductors
                 ' and PEN are restored. The dialog stays open, and no power values or devices are
@@ -449,7 +449,7 @@ Partial Public Class dlgBaustromverteiler
     Private Sub Check_RCD()
         'FI-Schalter erzeugen
         If CheckBoxFehlerstromschutzschalter.IsChecked AndAlso Me.RCD Is Nothing Then
-            RCD = Baustromverteiler.Netz.CreateObjekt(clsDef.enmClassID.clsSicherungAutomat, "", -1)
+            RCD = Baustromverteiler.Netz.CreateObjekt(clsDef.enmClassID.Sicherung_FI, "", -1)
             ' Every device created here is flagged as a distribution board element.
             RCD.Param_Baustromverteilerelement = True
         End If
@@ -457,20 +457,20 @@ Partial Public Class dlgBaustromverteiler
     Private Sub Check_NH()
         'Sicherung (NH) erzeugen
         If CheckBoxSicherung.IsChecked AndAlso RadioButton_NH_Type.IsChecked AndAlso NH Is Nothing Then
-            NH = Baustromverteiler.Netz.CreateObjekt(clsDef.enmClassID.clsSicherungNH, "", -1)
+            NH = Baustromverteiler.Netz.CreateObjekt(clsDef.enmClassID.Sicherung_F, "", -1)
             NH.Param_Baustromverteilerelement = True
         End If
     End Sub
     Private Sub Check_Leistungsschalter()
         If CheckBoxLeistungsschalter.IsChecked AndAlso Leistungsschalter Is Nothing Then
-            Leistungsschalter = Baustromverteiler.Netz.CreateObjekt(clsDef.enmClassID.clsLeistungsschalter, "", -1)
+            Leistungsschalter = Baustromverteiler.Netz.CreateObjekt(clsDef.enmClassID.Leistungsschalter, "", -1)
             Leistungsschalter.Param_Baustromverteilerelement = True
         End If
     End Sub
     Private Sub Check_LS()
         'Sicherung (LS) erzeugen
         If CheckBoxSicherung.IsChecked AndAlso RadioButton_LS_Type.IsChecked AndAlso LS Is Nothing Then
-            LS = Baustromverteiler.Netz.CreateObjekt(clsDef.enmClassID.clsSicherungLS, "", -1)
+            LS = Baustromverteiler.Netz.CreateObjekt(clsDef.enmClassID.Sicherung_LS, "", -1)
             LS.Param_Baustromverteilerelement = True
         End If
     End Sub

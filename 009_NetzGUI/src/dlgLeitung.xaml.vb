@@ -134,7 +134,8 @@ Public Class dlgLeitung
 
         Dim dStrombelastbarkeit As Double = Strombelastbarkeit.Rechner.GetStrombelastbarkeit(_bd)           'Strombelastung berechnen -> neue Rechnersub
         _bd.StromBerechnet = dStrombelastbarkeit
-        _bd.StromVorgabe = dStrombelastbarkeit
+        ' A NaN result keeps the previous preset.
+        If Not Double.IsNaN(dStrombelastbarkeit) Then _bd.StromVorgabe = dStrombelastbarkeit
         ' The NaN factors are checked first so that the message about the standard wins over the
         ' general one.
         If Double.IsNaN(_bd.Faktor_Haeuf) OrElse Double.IsNaN(_bd.Faktor_Temp) Then
@@ -401,7 +402,7 @@ Public Class dlgLeitung
             Dim pen As clsVerschaltung.enmPEN
             ' If neither N + PE nor PE is checked, PEN is used.
             If RadioButtonNPE.IsChecked Then
-                pen = clsVerschaltung.enmPEN.N_PE_getrennt
+                pen = clsVerschaltung.enmPEN.N_PE
             ElseIf RadioButtonPE.IsChecked Then
                 pen = clsVerschaltung.enmPEN.PE
             Else
@@ -432,7 +433,7 @@ Public Class dlgLeitung
 
     Private Sub dlgLeitung_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles MyBase.Loaded
         Try
-            Me.Title = clsETNetz.ClassIDName(clsDef.enmClassID.CLSNETZOBJ_LTG)
+            Me.Title = clsETNetz.ClassIDName(clsDef.enmClassID.Leitung)
             ButtonAccept.Content = Anwendung.Translate("Übernehmen")
             ButtonCancel.Content = Anwendung.Translate("Abbrechen")
             SpezifikationGroupBox.Header = Anwendung.Translate("Spezifikationen")
@@ -489,7 +490,7 @@ Public Class dlgLeitung
 
                 RadioButtonPE.IsChecked = .Param_PEN = clsVerschaltung.enmPEN.PE
                 RadioButtonPEN.IsChecked = .Param_PEN = clsVerschaltung.enmPEN.PEN
-                RadioButtonNPE.IsChecked = .Param_PEN = clsVerschaltung.enmPEN.N_PE_getrennt
+                RadioButtonNPE.IsChecked = .Param_PEN = clsVerschaltung.enmPEN.N_PE
             End With
 
             With WPFControls.Extensions.GetScreen(Me)   'bei kleineren Bildschirmen Bauarten-Liste verkleinern

@@ -164,7 +164,7 @@ Partial Public Class dlgMessen
     End Function
 
 #Region "Kurve"
-    Private Sub RadioButtonKurveY_Click(sender As Object, e As RoutedEventArgs) Handles ButtonCancel.Click
+    Private Sub RadioButtonKurveY_Click(sender As Object, e As RoutedEventArgs)
         ' The axis title is updated before the curve values are recomputed and redrawn.
         AktualisiereKurvenbeschriftung()
         BestimmKurvenwerte()

@@ -82,7 +82,7 @@ Partial Public Class dlgMotorschutz
 
     Private Sub dlgMotorschutz_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         Try
-            Me.Title = clsETNetz.ClassIDName(enmClassID.cMotorschutz)
+            Me.Title = clsETNetz.ClassIDName(enmClassID.Motorschutz)
             GroupBoxEigenschaften.Header = Translate("Eigenschaften")
 
             CheckBoxKurzschlussschutz.Content = Translate("Kurzschlussschutz")

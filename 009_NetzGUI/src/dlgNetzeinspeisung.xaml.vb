@@ -390,7 +390,7 @@ Partial Public Class dlgNetzeinspeisung
     Private Sub PhyUpDownBetriebsspannung1_ValueChanged(ByVal newValue As Double)
         If _netz IsNot Nothing AndAlso _netzeinspeisung IsNot Nothing And InitValue = False Then
             Dim ub As Double = Math.Round(Double.Parse(Me.PhyUpDownBetriebsspannung1.Value) * Math.Sqrt(3), 1)
-            _netz.Param_Un = ub - ub * (1 - (1 + Me.SliderDifferenz.Value / 100))
+            _netz.Param_Un = ub / (1 + Me.SliderDifferenz.Value / 100)
             _netz.Param_Ub = ub
             Update()
         End If
@@ -402,7 +402,7 @@ Partial Public Class dlgNetzeinspeisung
     Private Sub PhyUpDownBetriebsspannung2_ValueChanged(ByVal newValue As Double)
         If _netz IsNot Nothing AndAlso _netzeinspeisung IsNot Nothing And InitValue = False Then
             Dim ub As Double = Double.Parse(Me.PhyUpDownBetriebsspannung2.Value)
-            _netz.Param_Un = ub - ub * (1 - (1 + Me.SliderDifferenz.Value / 100))
+            _netz.Param_Un = ub / (1 + Me.SliderDifferenz.Value / 100)
             _netz.Param_Ub = ub
             Update()
         End If

@@ -85,8 +85,8 @@ Partial Public Class dlgProjektExport
 
             ' If counting fails, the loop stops, so this and later installations keep their
             ' previous count and project name.
-            If Not ProjektExport.Projekt.LeseAnzahlElemente(ProjektAnlage.Anlage, clsDef.enmClassID.clsNetzteil, iAnzahlElementeNetz) Then Exit For
-            If Not ProjektExport.Projekt.LeseAnzahlElemente(ProjektAnlage.Anlage, clsDef.enmClassID.clsWandlerNetzteil, iAnzahlElementeBaustromverteiler) Then Exit For
+            If Not ProjektExport.Projekt.LeseAnzahlElemente(ProjektAnlage.Anlage, clsDef.enmClassID.Zweig, iAnzahlElementeNetz) Then Exit For
+            If Not ProjektExport.Projekt.LeseAnzahlElemente(ProjektAnlage.Anlage, clsDef.enmClassID.Baustromverteiler, iAnzahlElementeBaustromverteiler) Then Exit For
 
             ProjektAnlage.AnzahlElemente = iAnzahlElementeNetz + iAnzahlElementeBaustromverteiler
 
@@ -101,7 +101,7 @@ Partial Public Class dlgProjektExport
         Me.DataGridProjektAnlagen.CanUserAddRows = False
 
 
-        If clsProjektExport.Def.Typ = enmXML_Typ.TypXmlEplan Then
+        If clsProjektExport.Def.Typ = enmXML_Typ.DDS_CAD Then
             ' When a default file name is available for this type, the mode choice is hidden and
             ' the file dialogs at Start are skipped.
             If clsProjektExport.Def.DDS_DefaultFileName(DefaultFileName, "ImportFromEpInstrom.dds") Then
@@ -413,14 +413,14 @@ Partial Public Class dlgProjektExport
                     ' Bei der Elementzählung werden nicht funktionsfähige Baustromverteiler berücksichtigt, so daß es zu Übereinstimmungsfehlern der Zahlen kommt. 
                     ' Wenn möglich wird NUR die Anlege transformiert
 
-                    If Netzeditor.clsBaustromverteilerTransformation.Transformation(Netz, False) = False Then
+                    If Netzeditor.clsBaustromverteilerTransformation.Transformation(Netz, False, ErrorEx) = False Then
                         ProjektAnlage.Status = Anwendung.Translate("Fehler")
                         Exit For
                     End If
 
                     ' The shutdown-condition check runs only for the Usr export type. A failure
                     ' stops all remaining installations.
-                    If clsProjektExport.Def.Typ = enmXML_Typ.TypXmlUsr Then
+                    If clsProjektExport.Def.Typ = enmXML_Typ.ELEKTROmanager Then
                         If AbschaltbedingungPruefen(Netz) = False Then
                             ProjektAnlage.Status = Anwendung.Translate("Fehler")
                             Exit For
@@ -464,8 +464,8 @@ Partial Public Class dlgProjektExport
     End Sub
 
     ''' <summary>
-    ''' Runs only the "Abschaltbedingung" check on the loaded network. Any exception is reported and
-    ''' counted as a failed check.
+    ''' Runs only the "Abschaltbedingung" check on the loaded network. Any exception, and the reason
+    ''' the check hands back, is reported and counted as a failed check.
     ''' </summary>
     Private Function AbschaltbedingungPruefen(Netz As clsNetz) As Boolean
 
@@ -486,7 +486,10 @@ Partial Public Class dlgProjektExport
 
             Dim Projekt As clsProjekt = ProjektExport.Projekt
 
-            Return PruefParam.Sonderpruefung(Netz, Projekt, PruefErgebnisse)
+            Dim e As Exception = Nothing
+            If PruefParam.Sonderpruefung(Netz, Projekt, PruefErgebnisse, e) Then Return True
+            If e IsNot Nothing Then AppError.Message(e, False)
+            Return False
         Catch ex As Exception
             AppError.Message(ex, False)
             Return False

@@ -41,7 +41,7 @@ Class dlgleistungsschalter
 
     Private Sub InitTexte()
 
-        Me.Title = clsETNetz.ClassIDName(clsDef.enmClassID.clsLeistungsschalter)
+        Me.Title = clsETNetz.ClassIDName(clsDef.enmClassID.Leistungsschalter)
         GroupBoxKennlinie.Header = Anwendung.Translate("Kennlinie")
         GroupBoxTyp.Header = Anwendung.Translate("Typ")
         GroupBoxStrom.Header = Anwendung.Translate("Strom")
@@ -329,34 +329,34 @@ Class dlgleistungsschalter
     End Property
 
     ''' <summary>
-    ''' The two check boxes encode the four protection types. Both unchecked means nicht_definiert.
+    ''' The two check boxes encode the four protection types. Both unchecked means schutzUndefiniert.
     ''' </summary>
     Private Property SchutzTyp() As clsLeistungsschalter.enmSchutzTyp
         Get
             If cbUnabMaxStrom.IsChecked Then
                 If cbAbMaxStrom.IsChecked Then
-                    Return clsLeistungsschalter.enmSchutzTyp.UMZ_und_AMZ
+                    Return clsLeistungsschalter.enmSchutzTyp.schutzUMZ_AMZ
                 Else
-                    Return clsLeistungsschalter.enmSchutzTyp.UMZ
+                    Return clsLeistungsschalter.enmSchutzTyp.schutzUMZ
                 End If
             ElseIf cbAbMaxStrom.IsChecked Then
-                Return clsLeistungsschalter.enmSchutzTyp.AMZ
+                Return clsLeistungsschalter.enmSchutzTyp.schutzAMZ
             Else
-                Return clsLeistungsschalter.enmSchutzTyp.nicht_definiert
+                Return clsLeistungsschalter.enmSchutzTyp.schutzUndefiniert
             End If
         End Get
         Set(ByVal value As clsLeistungsschalter.enmSchutzTyp)
             Select Case value
-                Case clsLeistungsschalter.enmSchutzTyp.nicht_definiert
+                Case clsLeistungsschalter.enmSchutzTyp.schutzUndefiniert
                     cbUnabMaxStrom.IsChecked = False
                     cbAbMaxStrom.IsChecked = False
-                Case clsLeistungsschalter.enmSchutzTyp.UMZ
+                Case clsLeistungsschalter.enmSchutzTyp.schutzUMZ
                     cbUnabMaxStrom.IsChecked = True
                     cbAbMaxStrom.IsChecked = False
-                Case clsLeistungsschalter.enmSchutzTyp.AMZ
+                Case clsLeistungsschalter.enmSchutzTyp.schutzAMZ
                     cbUnabMaxStrom.IsChecked = False
                     cbAbMaxStrom.IsChecked = True
-                Case clsLeistungsschalter.enmSchutzTyp.UMZ_und_AMZ
+                Case clsLeistungsschalter.enmSchutzTyp.schutzUMZ_AMZ
                     cbUnabMaxStrom.IsChecked = True
                     cbAbMaxStrom.IsChecked = True
             End Select

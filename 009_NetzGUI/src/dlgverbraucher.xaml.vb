@@ -94,7 +94,7 @@ Partial Public Class dlgVerbraucher
 
     ''' <summary>
     ''' Everything starts collapsed. A row becomes visible only if its status is Visible or
-    ''' Editable, and AcceptChanges writes back only visible rows, so hidden values stay as stored.
+    ''' Enabled, and AcceptChanges writes back only visible rows, so hidden values stay as stored.
     ''' </summary>
     Private Sub ResetControls()
         CheckBoxSteckdose.Visibility = Windows.Visibility.Collapsed
@@ -112,25 +112,25 @@ Partial Public Class dlgVerbraucher
     End Sub
 
     ''' <summary>
-    ''' Visible shows the value read-only, and Editable also enables the control. Any other status
+    ''' Visible shows the value read-only, and Enabled also enables the control. Any other status
     ''' leaves the control as ResetControls left it and writes no value.
     ''' </summary>
     Private Sub PropertyVisible(ByVal Status As Netzeditor.clsDef.enmControlStatus, ByVal SP As StackPanel, ByVal PhyNumUpDown As WPFControls.PhyNumUpDown, ByVal Value As Double)
         Select Case Status
-            Case Netzeditor.clsDef.enmControlStatus.Visible, Netzeditor.clsDef.enmControlStatus.Editable
+            Case Netzeditor.clsDef.enmControlStatus.Visible, Netzeditor.clsDef.enmControlStatus.Enabled
                 SP.Visibility = Windows.Visibility.Visible
                 PhyNumUpDown.Value = Value
-                PhyNumUpDown.IsEnabled = Status = Netzeditor.clsDef.enmControlStatus.Editable
+                PhyNumUpDown.IsEnabled = Status = Netzeditor.clsDef.enmControlStatus.Enabled
         End Select
     End Sub
 
     Private Sub PropertyVisible(ByVal Status As Netzeditor.clsDef.enmControlStatus, ByVal cb As CheckBox, ByVal Value As Boolean)
         Select Case Status
-            Case Netzeditor.clsDef.enmControlStatus.Visible, Netzeditor.clsDef.enmControlStatus.Editable
+            Case Netzeditor.clsDef.enmControlStatus.Visible, Netzeditor.clsDef.enmControlStatus.Enabled
                 cb.Visibility = Windows.Visibility.Visible
                 cb.Visibility = Windows.Visibility.Visible
                 cb.IsChecked = Value
-                cb.IsEnabled = Status = Netzeditor.clsDef.enmControlStatus.Editable
+                cb.IsEnabled = Status = Netzeditor.clsDef.enmControlStatus.Enabled
         End Select
     End Sub
 
@@ -139,10 +139,10 @@ Partial Public Class dlgVerbraucher
     ''' </summary>
     Private Sub PropertyVisible(ByVal Status As Netzeditor.clsDef.enmControlStatus, ByVal SP As StackPanel, ByVal rb1 As RadioButton, ByVal rb2 As RadioButton, ByVal rb1_Value As Boolean)
         Select Case Status
-            Case Netzeditor.clsDef.enmControlStatus.Visible, Netzeditor.clsDef.enmControlStatus.Editable
+            Case Netzeditor.clsDef.enmControlStatus.Visible, Netzeditor.clsDef.enmControlStatus.Enabled
                 SP.Visibility = Windows.Visibility.Visible
-                rb1.IsEnabled = Status = Netzeditor.clsDef.enmControlStatus.Editable
-                rb2.IsEnabled = Status = Netzeditor.clsDef.enmControlStatus.Editable
+                rb1.IsEnabled = Status = Netzeditor.clsDef.enmControlStatus.Enabled
+                rb2.IsEnabled = Status = Netzeditor.clsDef.enmControlStatus.Enabled
                 If rb1_Value Then
                     rb1.IsChecked = True
                 Else
@@ -153,10 +153,10 @@ Partial Public Class dlgVerbraucher
 
     Private Sub PropertyVisible(ByVal Status As Netzeditor.clsDef.enmControlStatus, ByVal SP As StackPanel, ByVal cmb As ComboBox, ByVal value As String)
         Select Case Status
-            Case Netzeditor.clsDef.enmControlStatus.Visible, Netzeditor.clsDef.enmControlStatus.Editable
+            Case Netzeditor.clsDef.enmControlStatus.Visible, Netzeditor.clsDef.enmControlStatus.Enabled
                 SP.Visibility = Windows.Visibility.Visible
                 cmb.SelectedItem = value
-                cmb.IsEnabled = Status = Netzeditor.clsDef.enmControlStatus.Editable
+                cmb.IsEnabled = Status = Netzeditor.clsDef.enmControlStatus.Enabled
         End Select
     End Sub
 
@@ -231,7 +231,7 @@ Partial Public Class dlgVerbraucher
                 PropertyVisible(statWirkungsgrad, StackPanelWirkungsgrad, NumUpDownWirkungsgrad, .Param_Wirkungsgrad)
                 PropertyVisible(statSchutzpegel, StackPanelSchutzpegel, NumUpDownSchutzpegel, .Param_Schutzpegel)
                 Select Case statAnforderung
-                    Case Netzeditor.clsDef.enmControlStatus.Visible, Netzeditor.clsDef.enmControlStatus.Editable
+                    Case Netzeditor.clsDef.enmControlStatus.Visible, Netzeditor.clsDef.enmControlStatus.Enabled
                         StackPanelAnforderung.Visibility = Windows.Visibility.Visible
                         ComboBoxAnforderung.SelectedItem = _
                             (From x In ComboBoxAnforderung.Items
@@ -242,7 +242,7 @@ Partial Public Class dlgVerbraucher
                                 (From x In ComboBoxAnforderung.Items
                                 Select CStr(x)).Where(Function(x) x = "2").Select(Function(x) x).FirstOrDefault
                         End If
-                        ComboBoxAnforderung.IsEnabled = statAnforderung = Netzeditor.clsDef.enmControlStatus.Editable
+                        ComboBoxAnforderung.IsEnabled = statAnforderung = Netzeditor.clsDef.enmControlStatus.Enabled
                 End Select
             End With
             vcc.VerteilerObjekt = _verbraucher
@@ -326,7 +326,7 @@ Partial Public Class dlgVerbraucher
         drawingVisual = Netzeditor.clsSymbole.Symbol(New Netzeditor.clsDef.stcSymbolOptionen With {.Anzahl = 0, _
                                                          .SymbolDrawColor = Windows.Media.Colors.Black, _
                                                          .Text = "", _
-                                                         .ClassID = Netzeditor.clsDef.enmClassID.CID_VERBRAUCHER, _
+                                                         .ClassID = Netzeditor.clsDef.enmClassID.Verbraucher, _
                                                          .SymbolID = symbolID})
 
         transGroup = New TransformGroup
@@ -426,9 +426,9 @@ Partial Public Class dlgVerbraucher
             RadioButtonPEN.IsChecked = False
         Else
             ' Param_Leiter is a flag set. Each box is checked when its bit is present.
-            CheckBoxL1.IsChecked = (_verbraucher.Verschaltung.Param_Leiter And Netzeditor.clsVerschaltung.enmLeiter.L1) > 0
-            CheckBoxL2.IsChecked = (_verbraucher.Verschaltung.Param_Leiter And Netzeditor.clsVerschaltung.enmLeiter.L2) > 0
-            CheckBoxL3.IsChecked = (_verbraucher.Verschaltung.Param_Leiter And Netzeditor.clsVerschaltung.enmLeiter.L3) > 0
+            CheckBoxL1.IsChecked = (_verbraucher.Verschaltung.Param_Leiter And Netzeditor.clsVerschaltung.LeiterFlags.L1) > 0
+            CheckBoxL2.IsChecked = (_verbraucher.Verschaltung.Param_Leiter And Netzeditor.clsVerschaltung.LeiterFlags.L2) > 0
+            CheckBoxL3.IsChecked = (_verbraucher.Verschaltung.Param_Leiter And Netzeditor.clsVerschaltung.LeiterFlags.L3) > 0
             RadioButtonNPE.IsChecked = _verbraucher.Verschaltung.Param_PEN = Netzeditor.clsVerschaltung.enmPEN.N_PE
             RadioButtonPE.IsChecked = Netzeditor.clsVerschaltung.enmPEN.PE = _verbraucher.Verschaltung.Param_PEN
             RadioButtonPEN.IsChecked = Netzeditor.clsVerschaltung.enmPEN.PEN = _verbraucher.Verschaltung.Param_PEN

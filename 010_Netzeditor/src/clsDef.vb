@@ -174,6 +174,8 @@ Public Class clsDef
         Hidden
         Disabled
         Enabled
+        ''' <summary>Shown, not changeable (001 writes 3 for "Nicht veränderbar").</summary>
+        Visible = 3
     End Enum
 
     ''' <summary>

@@ -325,6 +325,7 @@ Public Class clsVerschaltung
     PE = 1
     PEN = 2
     enmPE = PE
+    ungeerdet = 3
   End Enum
 #End Region
 
