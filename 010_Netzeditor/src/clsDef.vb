@@ -343,6 +343,11 @@ Public Class clsDef
         Sicherung_LSFI = 18
 		Verlaengerung = 20
 		Baustromverteiler = 21
+        ' Von den Verteilerplänen (017) abgefragt; kein Objekt des Netzeditors trägt sie.
+        vbNetz = 22
+        Verzweigung = 23
+        Sammelschiene = 24
+        BE_ENDE = 25
 	End Enum
 
     ''' <summary>

@@ -326,6 +326,10 @@ Public Class clsVerschaltung
     PEN = 2
     enmPE = PE
     ungeerdet = 3
+    ' PEN-Aufschaltung, -Trennung und -Umschaltung (Stromlaufplan der Verteilerpläne)
+    Aufschaltung = 4
+    Trennung = 5
+    Umschaltung = 6
   End Enum
 #End Region
 

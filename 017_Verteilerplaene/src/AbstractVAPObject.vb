@@ -33,8 +33,8 @@ Public MustInherit Class AbstractVAPObject
     Public Const PEN_SIZE_LIGHT As Double = 0.5 ' mm
 
     Public MustOverride ReadOnly Property ClassName As String Implements IVAP_Objekt.ClassName
-    Public MustOverride ReadOnly Property ClassID As Integer Implements IVAP_Objekt.ClassID
-    Public MustOverride Property Zusatzinfo As String Implements IVAP_Objekt.Zusatzinfo
+    Public MustOverride ReadOnly Property ClassID As Integer
+    Public MustOverride Property Zusatzinfo As String
     Public MustOverride Function Edit(owner As System.Windows.Window) As Boolean Implements Netzeditor.IVAP_Objekt.Edit
     ''' <summary>
     ''' Subclasses draw relative to their own top-left corner. The VAPVisual getter pushes the
@@ -115,7 +115,7 @@ Public MustInherit Class AbstractVAPObject
 
     ' Vater
     Private _VAPParentID As Integer = -1
-    Public Property VAPParentID As Integer Implements Netzeditor.IVAP_Objekt.ParentID
+    Public Property VAPParentID As Integer Implements Netzeditor.IVAP_Objekt.VAPParentID
         Get
             Return _VAPParentID
         End Get
@@ -135,7 +135,7 @@ Public MustInherit Class AbstractVAPObject
     ''' NotifyPropertyChanged), so the cached drawing keeps its old translation until another
     ''' property changes.
     ''' </summary>
-    Public Property VAPPosition As Point Implements Netzeditor.IVAP_Objekt.Position ' Top Left corner
+    Public Property VAPPosition As Point Implements Netzeditor.IVAP_Objekt.VAPPosition ' Top Left corner
         Get
             Return _VAPPosition
         End Get
@@ -157,7 +157,7 @@ Public MustInherit Class AbstractVAPObject
     ''' OverflowException.
     ''' </summary>
     Private _VAPBreite As Integer = 100
-    Public Property VAPBreite As Double Implements Netzeditor.IVAP_Objekt.Breite
+    Public Property VAPBreite As Double Implements Netzeditor.IVAP_Objekt.VAPBreite
         Get
             Return _VAPBreite
         End Get
@@ -174,7 +174,7 @@ Public MustInherit Class AbstractVAPObject
     ''' Same Integer rounding as the width.
     ''' </summary>
     Private _VAPHoehe As Integer = 100
-    Public Property VAPHoehe As Double Implements Netzeditor.IVAP_Objekt.Höhe
+    Public Property VAPHoehe As Double Implements Netzeditor.IVAP_Objekt.VAPHoehe
         Get
             Return _VAPHoehe
         End Get
@@ -188,7 +188,7 @@ Public MustInherit Class AbstractVAPObject
     End Property
 
     Private _VAPStatus As VAPStatus = VAPStatus.Unveraendert
-    Public Property VAPStatus As VAPStatus Implements Netzeditor.IVAP_Objekt.Status
+    Public Property VAPStatus As VAPStatus Implements Netzeditor.IVAP_Objekt.VAPStatus
         Get
             Return _VAPStatus
         End Get
@@ -203,7 +203,7 @@ Public MustInherit Class AbstractVAPObject
         End Set
     End Property
 
-    Public ReadOnly Property VAPColor As System.Windows.Media.Brush Implements Netzeditor.IVAP_Objekt.Color
+    Public ReadOnly Property VAPColor As System.Windows.Media.Brush Implements Netzeditor.IVAP_Objekt.VAPColor
         Get
             ' Only Unveraendert and Geloescht are handled. Any other status throws here, and
             ' likewise in the three pen properties.
@@ -218,7 +218,7 @@ Public MustInherit Class AbstractVAPObject
         End Get
     End Property
 
-    Public ReadOnly Property VAPPen As System.Windows.Media.Pen
+    Public ReadOnly Property VAPPen As System.Windows.Media.Pen Implements IVAP_Objekt.VAPPen
         Get
             Select Case VAPStatus
                 Case VAPStatus.Unveraendert
@@ -231,7 +231,7 @@ Public MustInherit Class AbstractVAPObject
         End Get
     End Property
 
-    Public ReadOnly Property VAPPenLight As System.Windows.Media.Pen
+    Public ReadOnly Property VAPPenLight As System.Windows.Media.Pen Implements IVAP_Objekt.VAPPenLight
         Get
             Select Case VAPStatus
                 Case VAPStatus.Unveraendert
@@ -244,7 +244,7 @@ Public MustInherit Class AbstractVAPObject
         End Get
     End Property
 
-    Public ReadOnly Property VAPPenStrong As System.Windows.Media.Pen
+    Public ReadOnly Property VAPPenStrong As System.Windows.Media.Pen Implements IVAP_Objekt.VAPPenStrong
         Get
             Select Case VAPStatus
                 Case VAPStatus.Unveraendert
@@ -264,7 +264,7 @@ Public MustInherit Class AbstractVAPObject
     ''' </summary>
     Private _updateVisualRequired As Boolean = True 'Standard: immer neu zeichnen
     Private _visual As VAPVisual = Nothing
-    Public ReadOnly Overridable Property VAPVisual As VAPVisual Implements IVAP_Objekt.Visual
+    Public ReadOnly Overridable Property VAPVisual As VAPVisual Implements IVAP_Objekt.VAPVisual
         Get
             If _visual Is Nothing OrElse _updateVisualRequired Then
                 ' A new visual replaces the old one. Anything still holding the previous
@@ -286,24 +286,24 @@ Public MustInherit Class AbstractVAPObject
             Return False
         End Get
     End Property
-    Public ReadOnly Property VAP As VerteilerAufbauplan Implements Netzeditor.IVAP_Objekt.VAP
+    Public ReadOnly Property VAP As VerteilerAufbauplan
         Get
             ' The plan is looked up on every access, so changing VerteilerplanID changes what
             ' this returns.
-            Return VerteilerplanManager.Instance.Item(_VerteilerplanID).VAP
+            Return VerteilerplanManager.Instance.Plan(_VerteilerplanID).VAP
         End Get
     End Property
 
 #Region "Text für Stückliste & Auflistung"
 
     ' Für Auflistung
-    Public Overridable ReadOnly Property GroesseText As String Implements IVAP_Objekt.GroesseText
+    Public Overridable ReadOnly Property GroesseText As String
         Get
             ' Uses the rounded integer width and height held in the fields.
             Return FormatSignifikant(VAPBreite) & " x " & FormatSignifikant(VAPHoehe) & " mm²"
         End Get
     End Property
-    Public Overridable ReadOnly Property DatenText As String Implements IVAP_Objekt.DatenText
+    Public Overridable ReadOnly Property DatenText As String
         Get
             ' Whitespace-only counts as empty. The listing shows "-", while the parts list
             ' shows "Leerer Artikeltyp".
@@ -316,12 +316,12 @@ Public MustInherit Class AbstractVAPObject
     End Property
 
     ' Für Stücklistenkomponenten
-    Public Overridable ReadOnly Property StuecklisteTyp As String Implements IVAP_Objekt.StuecklisteTyp
+    Public Overridable ReadOnly Property StuecklisteTyp As String
         Get
             Return ClassName
         End Get
     End Property
-    Public Overridable ReadOnly Property StuecklisteDaten As String Implements IVAP_Objekt.StuecklisteDaten
+    Public Overridable ReadOnly Property StuecklisteDaten As String
         Get
             If String.IsNullOrWhiteSpace(Artikeltyp) Then
                 Return "Leerer Artikeltyp"

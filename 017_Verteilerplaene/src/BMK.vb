@@ -132,20 +132,20 @@ Public Class BMK
 
                 For i = 0 To UBound(parsed)
                     If String.IsNullOrWhiteSpace(parsed(i)) Then
-                        v.AddFehler(Netzeditor.clsDef.FlagFehlerStatus.BMKLeer)
+                        v.AddFehler(Netzeditor.clsDef.FlagFehlerStatus.Fehler_BMK_Undefiniert)
                         errorCounter += 1
                     ElseIf toCount(parsed(i)) > 1 Then
-                        v.AddFehler(Netzeditor.clsDef.FlagFehlerStatus.BMKDuplikat)
+                        v.AddFehler(Netzeditor.clsDef.FlagFehlerStatus.Fehler_BMK_NichtEindeutig)
                         errorCounter += 1
                     Else
-                        v.Status = Netzeditor.clsDef.enmObjektStatus.unbestimmt
+                        v.Status = Netzeditor.clsDef.enmObjektStatus.Undefiniert
                     End If
                 Next
 
                 ' anzahl comes from ParseBMKs and must match the device count, else the notation
                 ' is flagged.
                 If anzahl <> v.Param_AnzahlGeraete Then
-                    v.AddFehler(Netzeditor.clsDef.FlagFehlerStatus.BMKSchreibweisenFehler)
+                    v.AddFehler(Netzeditor.clsDef.FlagFehlerStatus.Fehler_BMK_FalscheAnzahl)
                 End If
 
             End If

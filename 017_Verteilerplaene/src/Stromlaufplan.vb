@@ -376,7 +376,7 @@ Public Class Stromlaufplan
 
         Select Case Objekt.ClassID
 
-            Case clsDef.enmClassID.Verteiler
+            Case clsDef.enmClassID.Verteilung
                 If Objekt.VerteilerplanID <> Verteilerplan.ID Then
                     'Objekt gehört nicht zum Verteilerplan: Abgang
                     zweigIsPlanAbgang = True
@@ -595,7 +595,7 @@ Public Class Stromlaufplan
 
                 Return x0 + 1
 
-            Case clsDef.enmClassID.Einspeisung
+            Case clsDef.enmClassID.Netzeinspeisung
                 Dim cOut As clsObjekt = Nothing
                 ' The feed itself gets no cell; its output starts one row below and runs
                 ' downwards.
@@ -646,7 +646,7 @@ Public Class Stromlaufplan
 
         Select Case Objekt.ClassID
 
-            Case clsDef.enmClassID.Verteiler
+            Case clsDef.enmClassID.Verteilung
                 ' The shift stops at objects of other plans, so their coordinates stay untouched.
                 If Objekt.VerteilerplanID <> Verteilerplan.ID Then Exit Sub  'Objekt gehört nicht zum Verteilerplan (Abgang)
 
@@ -680,7 +680,7 @@ Public Class Stromlaufplan
                 Objekt.SLPKoordinateX += deltaX
                 Objekt.SLPKoordinateY += deltaY
 
-            Case clsDef.enmClassID.Einspeisung
+            Case clsDef.enmClassID.Netzeinspeisung
                 Dim cOut As clsObjekt = Nothing
                 If CType(Objekt, clsObjekt.IConnectOUT).Get_ConnectionOUT(cOut, 1) Then
                     verschiebePositionenRek(cOut, deltaX, deltaY)
@@ -699,7 +699,7 @@ Public Class Stromlaufplan
         ' Integer.MinValue.
         For Each Objekt In Verteilerplan.Elemente
             'Keine eigenen Positionen für Einspeisungen und Zweige
-            If Objekt.ClassID <> clsDef.enmClassID.Zweig AndAlso Objekt.ClassID <> clsDef.enmClassID.Einspeisung Then
+            If Objekt.ClassID <> clsDef.enmClassID.Zweig AndAlso Objekt.ClassID <> clsDef.enmClassID.Netzeinspeisung Then
 
                 Dim tmpX As Integer
                 Dim tmpY As Integer
@@ -791,7 +791,7 @@ Public Class Stromlaufplan
 
         Select Case root.ClassID
 
-            Case clsDef.enmClassID.Einspeisung
+            Case clsDef.enmClassID.Netzeinspeisung
                 If CType(root, clsObjekt.IConnectOUT).Get_ConnectionOUT(ObjektOut, 1) Then
                     'iNrVz: Abgang OUT (array)
                     checkZusammenhangRek(ObjektOut, tmpInRegion, regionCount)
@@ -812,7 +812,7 @@ Public Class Stromlaufplan
                     End If
                 End With
 
-            Case clsDef.enmClassID.Verteiler
+            Case clsDef.enmClassID.Verteilung
                 With CType(root, clsVerteilung)
                     'Alle Ausgänge absuchen:
                     For i As Short = 1 To .Anzahl_Out
@@ -840,7 +840,7 @@ Public Class Stromlaufplan
         For Each o In Elemente
             Select Case o.ClassID
 
-                Case clsDef.enmClassID.Verteiler
+                Case clsDef.enmClassID.Verteilung
                     With CType(o, clsVerteilung)
                         Dim inObj As SLPAbstractSelection = Nothing
                         Dim outObj As SLPAbstractSelection = Nothing
@@ -951,7 +951,7 @@ Public Class Stromlaufplan
         abbrechen = False
 
         Select Case Objekt.ClassID
-            Case clsDef.enmClassID.Verteiler
+            Case clsDef.enmClassID.Verteilung
                 'Nur von Verteilerplan gehörige Objekte:
                 If Objekt.VerteilerplanID <> Verteilerplan.ID Then Return True
 

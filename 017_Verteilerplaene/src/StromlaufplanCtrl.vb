@@ -222,12 +222,12 @@ Public Class StromlaufplanCtrl
                 'bei geändertem Selection den Text aktualisieren
 
                 If TypeOf sel_element Is SLPSimpleSelection Then
-                    obj.GetInfo(SLPInfo.Allgemein, InfoZeile)
+                    obj.GetInfo(0, InfoZeile)
                 ElseIf TypeOf sel_element Is SLPEingangSelection Then
-                    obj.GetInfo(SLPInfo.Allgemein, InfoZeile)
+                    obj.GetInfo(0, InfoZeile)
                 ElseIf TypeOf sel_element Is SLPAusgangSelection Then
                     Dim knot As Short = CType(sel_element, SLPAusgangSelection).Ausgang + 1
-                    obj.GetInfo(SLPInfo.AusgangInfo_, InfoZeile)
+                    obj.GetInfo(knot, InfoZeile)
                 End If
 
                 _CurObjectInfo.Clear()

@@ -5,6 +5,8 @@ Imports InstromKernel
 
 Partial Public Class VAP_ZaehlerplatzDlg
 
+    Private _platz As VAP_Zaehlerplatz
+
     Public Property Zaehlerplatz As VAP_Zaehlerplatz
         Get
             Return _platz

@@ -219,7 +219,7 @@ Public Class VerteilerAufbauplan
 
         If o.IsReiheneinbaumodul Then
             bAdded = PlaceReiheneinbaumodul(o, pt)
-        ElseIf o.ClassID = Netzeditor.clsDef.enmClassID.clsZaehler Then
+        ElseIf o.ClassID = Netzeditor.clsDef.enmClassID.Zaehler Then
             'Bei Zählern prüfen wir zunächst, ob an der Position schon ein Zählerplatz ist
             Dim objects As List(Of Netzeditor.IVAP_Objekt) = Me.FindByPosition(ptMidPoint.X, ptMidPoint.Y, True, False)
             For Each oFound As Netzeditor.IVAP_Objekt In objects
@@ -289,6 +289,15 @@ Public Class VerteilerAufbauplan
     End Sub
     Private Sub NotifyPropertyChanged(ByVal prop As String)
         RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(prop))
+    End Sub
+    ''' <summary>
+    ''' Stellt das Element an den Anfang der Liste, sodass es hinter allen anderen gezeichnet wird.
+    ''' </summary>
+    Public Sub Zurueckstellen(ByVal o As Netzeditor.IVAP_Objekt)
+        If _elements.Remove(o) Then
+            _elements.Insert(0, o)
+            NotifyPropertyChanged("Elemente")
+        End If
     End Sub
     Public Function Contains(ByVal o As Netzeditor.IVAP_Objekt) As Boolean
         If o Is Nothing Then Return False
@@ -417,7 +426,7 @@ Public Class VerteilerAufbauplan
     Public Function LoadObjectsFromDB(ByVal DB As SyviNor.clsDatabase)
         'Objekte aus VAPObjekt laden
         Dim strSQL As String = "SELECT * FROM VAPObjekt WHERE SpgFallID = " & Me.Verteilerplan.Anlagenplan.AnlagenID & " AND PlanID = " & Me.Verteilerplan.ID
-        Dim rd As Data.OleDb.OleDbDataReader = DB.GetDataReader(strSQL)
+        Dim rd As System.Data.OleDb.OleDbDataReader = DB.GetDataReader(strSQL)
         'Erstmal Objekte alle Objektes initialisieren
         Dim objects As New List(Of AbstractVAPObject)
         Try

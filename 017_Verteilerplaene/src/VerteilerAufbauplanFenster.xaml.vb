@@ -104,6 +104,7 @@ Class VerteilerAufbauplanFenster
         _Projekt = projekt
         Me.PlanCtrl.VAP = p
         _Befehle = New VAP_Befehle(p, Me)
+        Me.PlanCtrl.DataContext = _Befehle
 
         ' These handlers keep the tree and drawing in step with changes made outside this window,
         ' for example through the dialogs.
@@ -139,7 +140,7 @@ Class VerteilerAufbauplanFenster
     Private Function AddItem(ByVal parentItem As VAPTreeItem, ByVal obj As Netzeditor.clsObjekt, ByVal klemme As Integer) As VAPTreeItem
         Dim title As String
 
-        If obj.ClassID = Netzeditor.clsDef.enmClassID.BE_VERT Then
+        If obj.ClassID = Netzeditor.clsDef.enmClassID.Verteilung Then
             'Ist ein Verteilersymbol
             title = obj.ClassName & " [" & klemme & "]"
             ' For example, with Param_Name "Q1", ClassName "V" and terminal 3 the title is "Q1 [3]
@@ -153,7 +154,7 @@ Class VerteilerAufbauplanFenster
         End If
 
         Dim newItem As VAPTreeItem
-        If obj.ClassID = Netzeditor.clsDef.enmClassID.BE_VERT Then
+        If obj.ClassID = Netzeditor.clsDef.enmClassID.Verteilung Then
             newItem = New VAPVerteilungTreeItem With {.Title = title}
         Else
             ' Every non-distribution object that reaches this point must be a VerteilerObjekt,
@@ -181,20 +182,12 @@ Class VerteilerAufbauplanFenster
 
         'Rekursionsabbruch bei passenden Klassen
         Select Case root.ClassID
-            Case Netzeditor.clsDef.enmClassID.BE_KNO
+            Case Netzeditor.clsDef.enmClassID.Netzeinspeisung
                 'Passantenknoten sind unsichtbar --> Überspringen
                 If DirectCast(root, Netzeditor.clsObjekt.IConnectOUT).Get_ConnectionOUT(neuesObjekt, 1) Then ConstructTree(neuesObjekt, klemme, parentItem)
                 Exit Sub
 
-            Case Netzeditor.clsDef.enmClassID.BE_NORMAL
-                'Normales Objekt, untersuchen, ob es auf den Plan passt
-                If root.VerteilerplanID <> Me.Verteilerplan.ID Then Exit Sub
-                ' Recursion stops at normal objects and their successors are not visited. An
-                ' object already placed on the plan is left out of the tree.
-                If Me.VAP.Contains(CType(root, Netzeditor.IVAP_Objekt)) Then Exit Sub  'Schon vorhanden, nichts tun!
-                AddItem(parentItem, root, klemme)
-
-            Case Netzeditor.clsDef.enmClassID.BE_VERT
+            Case Netzeditor.clsDef.enmClassID.Verteilung
                 'Verteileinheit: untere Ebene wie Zweig behandeln
                 Dim anzahlOut As Short = CType(root, Netzeditor.clsVerteilung).Anzahl_Out()
                 For klemmeNr As Short = 1 To anzahlOut
@@ -216,7 +209,7 @@ Class VerteilerAufbauplanFenster
                     End If
                 Next
 
-            Case Netzeditor.clsDef.enmClassID.BE_ZWEIG
+            Case Netzeditor.clsDef.enmClassID.Zweig
                 'Zweig überprüfen.
                 Dim zweig As Netzeditor.clsZweig = DirectCast(root, Netzeditor.clsZweig)
 
@@ -239,6 +232,15 @@ Class VerteilerAufbauplanFenster
 
             Case Netzeditor.clsDef.enmClassID.BE_ENDE
                 Exit Sub
+
+            Case Else
+                'Normales Objekt, untersuchen, ob es auf den Plan passt
+                If TypeOf root IsNot Netzeditor.VerteilerObjekt Then Exit Sub
+                If root.VerteilerplanID <> Me.Verteilerplan.ID Then Exit Sub
+                ' Recursion stops at normal objects and their successors are not visited. An
+                ' object already placed on the plan is left out of the tree.
+                If Me.VAP.Contains(CType(root, Netzeditor.IVAP_Objekt)) Then Exit Sub  'Schon vorhanden, nichts tun!
+                AddItem(parentItem, root, klemme)
 
         End Select
     End Sub
@@ -405,15 +407,15 @@ Class VerteilerAufbauplanFenster
     Private Sub SpeichernButton_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
         ' Saving only works if the manager has set this delegate. Otherwise the click does
         ' nothing.
-        If AnlagenplanSpeichern IsNot Nothing Then AnlagenplanSpeichern()
+        If AnlagenplanSpeichern IsNot Nothing Then AnlagenplanSpeichern.Invoke()
     End Sub
 
     Private Sub StuecklisteButton_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
-        VerteilerplanManager.Instance.DruckeAufbauplanKomponenten(Me.Verteilerplan, _Projekt)
+        VerteilerplanManager.Instance.DruckeAufbauplanKomponenten.Invoke(Me.Verteilerplan, _Projekt)
     End Sub
 
     Private Sub DruckenButton_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
-        VerteilerplanManager.Instance.DruckeAufbauplan(Me.Verteilerplan, _Projekt)
+        VerteilerplanManager.Instance.DruckeAufbauplan.Invoke(Me.Verteilerplan, _Projekt)
     End Sub
 
     Private Sub BMKNeuZuweisenButton_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)

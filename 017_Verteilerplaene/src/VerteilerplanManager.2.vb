@@ -463,7 +463,7 @@ Public Class VerteilerplanManager
             If verbose Then
                 'In der Liste enthaltene Objekte müssen entfernt und dem korrekten Verteilerplan zugeordnet werden.
                 Dim idstr As String = ""
-                For Each id In invalid_ids
+                For Each id As Integer In invalid_ids
                     idstr &= id.ToString & ", "
                 Next
                 ' Strips the trailing separator, e.g. "3, 7, " becomes "3, 7".
@@ -488,7 +488,7 @@ Public Class VerteilerplanManager
         'Probleme beheben
         If has_inconsistent_problem Then
             If repair Then
-                For Each id In invalid_ids
+                For Each id As Integer In invalid_ids
                     'Objekt in der Anlage lokalisieren
                     Dim obj As clsObjekt = (From x In all Where x.ID = id).First
 

@@ -1,0 +1,46 @@
+Imports InstromKernel
+
+''' <summary>
+''' Texte des Aufbauplanfensters; VerteilerAufbauplanFenster.xaml liest sie mit x:Static,
+''' übersetzt beim ersten Zugriff.
+''' </summary>
+Public Class VerteilerAufbauplanVLanguage
+    Public Shared ReadOnly Property menuAufbauplan As String = Anwendung.Translate("Aufbauplan")
+    Public Shared ReadOnly Property menuSpeichern As String = Anwendung.Translate("Speichern")
+    Public Shared ReadOnly Property menuEigenschaften As String = Anwendung.Translate("Eigenschaften...")
+    Public Shared ReadOnly Property menuClose As String = Anwendung.Translate("Schließen")
+    Public Shared ReadOnly Property menuAnsicht As String = Anwendung.Translate("Ansicht")
+    Public Shared ReadOnly Property menuAchsenAusrichten As String = Anwendung.Translate("Achsen zeigen")
+    Public Shared ReadOnly Property menuZoomFenstergroesse As String = Anwendung.Translate("Fenstergröße")
+    Public Shared ReadOnly Property menuZoomFensterbreite As String = Anwendung.Translate("Fensterbreite")
+    Public Shared ReadOnly Property menuZoomFensterhoehe As String = Anwendung.Translate("Fensterhöhe")
+    Public Shared ReadOnly Property menuZoomVergroessern As String = Anwendung.Translate("Vergrößern")
+    Public Shared ReadOnly Property menuZoomVerkleinern As String = Anwendung.Translate("Verkleinern")
+    Public Shared ReadOnly Property menuZoom50 As String = Anwendung.Translate("50 %")
+    Public Shared ReadOnly Property menuZoom75 As String = Anwendung.Translate("75 %")
+    Public Shared ReadOnly Property menuZoom100 As String = Anwendung.Translate("100 %")
+    Public Shared ReadOnly Property menuZoom150 As String = Anwendung.Translate("150 %")
+    Public Shared ReadOnly Property menuZoom200 As String = Anwendung.Translate("200 %")
+    Public Shared ReadOnly Property menuZoom300 As String = Anwendung.Translate("300 %")
+    Public Shared ReadOnly Property menuRaster As String = Anwendung.Translate("Raster")
+    Public Shared ReadOnly Property menuRasterToggle As String = Anwendung.Translate("Raster anzeigen")
+    Public Shared ReadOnly Property menuRasterSnap As String = Anwendung.Translate("Am Raster ausrichten")
+    Public Shared ReadOnly Property menuRasterConfig As String = Anwendung.Translate("Raster einstellen...")
+    Public Shared ReadOnly Property objVerteilerfeld As String = Anwendung.Translate("Verteilerfeld")
+    Public Shared ReadOnly Property objZaehlerplatz As String = Anwendung.Translate("Zählerplatz")
+    Public Shared ReadOnly Property objPENKlemmen As String = Anwendung.Translate("PE/N Klemmen")
+    Public Shared ReadOnly Property objKabelkanal As String = Anwendung.Translate("Kabelkanal")
+    Public Shared ReadOnly Property objSonstiges As String = Anwendung.Translate("Sonstiges")
+    Public Shared ReadOnly Property objVAPPruefen As String = Anwendung.Translate("Aufbauplan prüfen")
+    Public Shared ReadOnly Property objVAPSpeichern As String = Anwendung.Translate("Speichern")
+    Public Shared ReadOnly Property objStuecklisteDruck As String = Anwendung.Translate("Stückliste drucken")
+    Public Shared ReadOnly Property objVAPDruck As String = Anwendung.Translate("Aufbauplan drucken")
+    Public Shared ReadOnly Property objBMKNeuzuweisen As String = Anwendung.Translate("BMK neu zuweisen")
+    Public Shared ReadOnly Property objVerteilerfeldAusrichten As String = Anwendung.Translate("Verteilerfeld ausrichten")
+    Public Shared ReadOnly Property objInfoTree As String = Anwendung.Translate("Strukturbaum")
+    Public Shared ReadOnly Property cmdVAPObjektSelectHeader As String = Anwendung.Translate("Auswählen")
+    Public Shared ReadOnly Property cmdVAPObjektEigenschaftenHeader As String = Anwendung.Translate("Eigenschaften")
+    Public Shared ReadOnly Property cmdVerteilerfeldEigenschaftenHeader As String = Anwendung.Translate("Verteilerfeld-Eigenschaften")
+    Public Shared ReadOnly Property cmdVerteilerfeldAutoAusrichtenHeader As String = Anwendung.Translate("Elemente ausrichten")
+    Public Shared ReadOnly Property cmdZurueckstellenHeader As String = Anwendung.Translate("Zurückstellen")
+End Class
