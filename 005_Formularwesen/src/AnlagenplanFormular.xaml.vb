@@ -83,7 +83,7 @@ Partial Public Class AnlagenplanFormular
 
     Public ReadOnly Property PageSize As Size Implements IFormular.PageSize
         Get
-            Return SeitenMasse(Me.FormularGruppe.Format, Me.FormularGruppe.Ausrichtung)
+            Return Formulare.SeitenMasse(Me.FormularGruppe.Format, Me.FormularGruppe.Ausrichtung)
         End Get
     End Property
 
@@ -166,7 +166,7 @@ Partial Public Class AnlagenplanFormular
 
             While (x <= curRaster.XMax)
 
-                Dim tempNewFormular As New AnlagenplanFormular(KonfigurationGruppe, curRaster, Titel, partCol, partRow, x, y)
+                Dim tempNewFormular As New AnlagenplanFormular(KonfigurationGruppe, curRaster, Titel, partRow, partCol, x, y)
 
                 If (Not tempNewFormular.IstLeer) Then
                     FormularListe.Add(tempNewFormular)
@@ -258,7 +258,7 @@ Partial Public Class AnlagenplanFormular
         tempNewSection.XMin = _StartCellX
         tempNewSection.YMin = _StartCellY
 
-        Dim Plan As clsProjektanlagenplan = Me.FormularGruppe.Anlagenplan
+        Dim Plan As clsNetz = Me.FormularGruppe.Anlagenplan
         Dim Format As Druckbereich = CType(Me.FormularGruppe.Parameter, Druckbereich)
 
         Dim maxCellsX As Integer

@@ -1,7 +1,6 @@
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Media
-Imports Netzeditor.mathFormat
 Imports Verteilerplaene
 
 Public Class AufbauplanFormular

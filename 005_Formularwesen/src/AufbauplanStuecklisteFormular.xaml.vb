@@ -4,7 +4,6 @@ Imports System.Windows.Data
 Imports System.Windows.Markup
 Imports InstromKernel
 Imports Verteilerplaene
-Imports Netzeditor.clsVerteilerUnterverteilerPanel
 
 
 ''' <summary>

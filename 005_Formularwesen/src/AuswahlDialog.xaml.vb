@@ -5,7 +5,7 @@ Imports System.Collections.ObjectModel
 
 ''' <summary>
 ''' Offers each distinct configuration group of the given form groups once, and closes with
-''' DialogResult True only if at least one of them is still enabled.
+''' DialogResult True only if at least one of them is selected (FormularDialog shows only those).
 ''' </summary>
 Public Class AuswahlDialog
 
@@ -67,10 +67,10 @@ Public Class AuswahlDialog
 
         Dim Counter As Integer = 0
 
-        ' IsEnabled is read from the same KonfigurationsGruppe entries the grid is bound to, so
-        ' unchecking a row in the grid counts here.
+        ' IsSelected is read from the same KonfigurationsGruppe entries the grid is bound to, so
+        ' checking a row in the grid counts here.
         For Each _KonfigurationsGruppe As KonfigurationsGruppe In Me._KonfigListe
-            If _KonfigurationsGruppe.IsEnabled Then
+            If _KonfigurationsGruppe.IsSelected Then
                 Counter = Counter + 1
             End If
         Next

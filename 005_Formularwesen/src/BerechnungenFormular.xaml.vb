@@ -44,7 +44,7 @@ Partial Public Class BerechnungenFormular
         Set(ByVal value As FormularGruppe)
             _FormularGruppe = value
 
-            Dim FormatFaktor As Double = A4FormatFaktorWidth(_FormularGruppe.Format, _FormularGruppe.Ausrichtung)
+            Dim FormatFaktor As Double = Formulare.A4FormatFaktorWidth(_FormularGruppe.Format, _FormularGruppe.Ausrichtung)
 
             Select Case _FormularGruppe.Ausrichtung
                 Case Formulare.Ausrichtung.hoch

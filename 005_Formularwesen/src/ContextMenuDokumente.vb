@@ -1,5 +1,4 @@
 Imports Netzeditor.clsDef
-Imports Netzeditor.CommonCommands
 Imports System.Windows
 Imports System.Windows.Input
 Imports InstromKernel
@@ -86,16 +85,16 @@ Public Class ContextMenuDokumente
         If Netz.Druckbereiche.SelectedDruckbereich Is Nothing Then
             Item = New Controls.MenuItem
             Item.Header = "Gesamte Anlage"
-            Item.Command = New CommandAusgabe With {.Netz = Netz, .Projekt = Projekt, .Auswahltyp = Netzeditor.clsDef.enmDokumentAuswahltyp.DokumentTotal}
+            Item.Command = New CommandAusgabe With {.Netz = Netz, .Projekt = Projekt, .Auswahltyp = Netzeditor.clsDef.enmDokumentAuswahltyp.Gesamt}
             SubMenu.Items.Add(Item)
             Item = New Controls.MenuItem
             Item.Header = "Alle Bereiche"
-            Item.Command = New CommandAusgabe With {.Netz = Netz, .Projekt = Projekt, .Auswahltyp = Netzeditor.clsDef.enmDokumentAuswahltyp.EntryBereich}
+            Item.Command = New CommandAusgabe With {.Netz = Netz, .Projekt = Projekt, .Auswahltyp = Netzeditor.clsDef.enmDokumentAuswahltyp.Alle}
             SubMenu.Items.Add(Item)
         Else
             Item = New Controls.MenuItem
             Item.Header = "Aktiver Bereich"
-            Item.Command = New CommandAusgabe With {.Netz = Netz, .Projekt = Projekt, .Auswahltyp = Netzeditor.clsDef.enmDokumentAuswahltyp.ActiveBereich}
+            Item.Command = New CommandAusgabe With {.Netz = Netz, .Projekt = Projekt, .Auswahltyp = Netzeditor.clsDef.enmDokumentAuswahltyp.Aktiv}
             SubMenu.Items.Add(Item)
         End If
 

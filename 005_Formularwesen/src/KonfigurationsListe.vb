@@ -44,15 +44,15 @@ Public Class KonfigurationsListe
         ' configurations are enabled.
         _StandardGruppenListe = CreateGruppenListe(netz, Projekt, Auswahltyp)
         Select Case Auswahltyp
-            Case Netzeditor.clsDef.enmDokumentAuswahltyp.GesamteAnlage
+            Case Netzeditor.clsDef.enmDokumentAuswahltyp.Gesamt
                 _DialogTitel = InstromKernel.Anwendung.Translate("Gesamte Anlage")
                 _DialogTitelHintergrundfarbe = System.Windows.Media.Colors.White
-            Case Netzeditor.clsDef.enmDokumentAuswahltyp.AlleSeitenDruckbereich
+            Case Netzeditor.clsDef.enmDokumentAuswahltyp.Aktiv
                 ' The area name is inserted before translation, so the whole formatted text is
                 ' passed to Translate.
                 _DialogTitel = InstromKernel.Anwendung.Translate(String.Format("Bereich {0}", netz.Druckbereiche.SelectedDruckbereich.Name))
                 _DialogTitelHintergrundfarbe = netz.Druckbereiche.SelectedDruckbereich.HintergrundFarbe
-            Case Netzeditor.clsDef.enmDokumentAuswahltyp.AlleDruckbereiche
+            Case Netzeditor.clsDef.enmDokumentAuswahltyp.Alle
                 _DialogTitel = InstromKernel.Anwendung.Translate("Alle Bereiche")
                 _DialogTitelHintergrundfarbe = System.Windows.Media.Colors.White
         End Select
@@ -162,9 +162,9 @@ Public Class KonfigurationsListe
         Next
 
         Select Case AuswahlTyp
-            Case Netzeditor.clsDef.enmDokumentAuswahltyp.AlleSeitenDruckbereich
+            Case Netzeditor.clsDef.enmDokumentAuswahltyp.Aktiv
                 Return AddStandardgruppen(Netz, projekt, AuswahlTyp, Netz.Druckbereiche.SelectedDruckbereich)
-            Case Netzeditor.clsDef.enmDokumentAuswahltyp.AlleDruckbereiche
+            Case Netzeditor.clsDef.enmDokumentAuswahltyp.Alle
                 Dim L As New List(Of FormularGruppe)
                 ' Every print area gets a full set of groups. Groups with the same title
                 ' across areas share one configuration.
@@ -172,7 +172,7 @@ Public Class KonfigurationsListe
                     L.AddRange(AddStandardgruppen(Netz, projekt, AuswahlTyp, Druckbereich))
                 Next
                 Return L
-            Case Netzeditor.clsDef.enmDokumentAuswahltyp.GesamteAnlage
+            Case Netzeditor.clsDef.enmDokumentAuswahltyp.Gesamt
                 ' No print area is passed here, so the providers receive Nothing as their
                 ' parameter.
                 Return AddStandardgruppen(Netz, projekt, AuswahlTyp)
@@ -194,21 +194,22 @@ Public Class KonfigurationsListe
         AddGruppe(GruppenListe, "Stücklisten (Gesamt)", AddressOf StandardProvider.ProviderStuecklisteGesamt, Netz, projekt, param)
         AddGruppe(GruppenListe, "Stücklisten (nach Anlagen)", AddressOf StandardProvider.ProviderStuecklisteAnlagen, Netz, projekt, param)
         ' Parts lists per distribution board are offered only for the whole plant.
-        If AuswahlTyp = Netzeditor.clsDef.enmDokumentAuswahltyp.GesamteAnlage Then
+        If AuswahlTyp = Netzeditor.clsDef.enmDokumentAuswahltyp.Gesamt Then
             AddGruppe(GruppenListe, "Stücklisten (nach Verteilern)", AddressOf StandardProvider.ProviderStuecklisteNachVerteilern, Netz, projekt, param)
         End If
         AddGruppe(GruppenListe, "Selektivität", AddressOf StandardProvider.ProviderSelektivitaet, Netz, projekt, param)
         AddGruppe(GruppenListe, "Zweige", AddressOf StandardProvider.ProviderZweige, Netz, projekt, param)
         AddGruppe(GruppenListe, "Verbraucher", AddressOf StandardProvider.ProviderVerbraucher, Netz, projekt, param)
 
-        ' Calculation results need both a non-basic edition and a network that can be
-        ' calculated. Test results below need only the second.
+        ' Calculation results need both a non-basic edition and a network that has been
+        ' calculated or checked (outside edit mode no results exist). Test results below need
+        ' only the second.
         If Not InstromKernel.Anwendung.IstBasisversion Then
-            If Netz.ButtonStatus <> Netzeditor.clsDef.enmButtonStatus.Unberechenbar Then
+            If Netz.ButtonStatus <> Netzeditor.clsDef.enmButtonStatus.Edit Then
                 AddGruppe(GruppenListe, "Ergebnisse Berechnung", AddressOf StandardProvider.ProviderErgebnisseBerechnung, Netz, projekt, param)
             End If
         End If
-        If Netz.ButtonStatus <> Netzeditor.clsDef.enmButtonStatus.Unberechenbar Then
+        If Netz.ButtonStatus <> Netzeditor.clsDef.enmButtonStatus.Edit Then
             AddGruppe(GruppenListe, "Ergebnisse Prüfung", AddressOf StandardProvider.ProviderErgebnissePruefung, Netz, projekt, param)
         End If
 
@@ -220,7 +221,7 @@ Public Class KonfigurationsListe
 
         ' Board layout plans, component lists and circuit diagrams are added only for the
         ' whole plant, not per print area.
-        If AuswahlTyp = Netzeditor.clsDef.enmDokumentAuswahltyp.GesamteAnlage Then
+        If AuswahlTyp = Netzeditor.clsDef.enmDokumentAuswahltyp.Gesamt Then
             ' Verteilerplan Aufbaupläne
             Dim g As FormularGruppe = AddGruppe(GruppenListe, "Verteiler-Aufbaupläne", AddressOf StandardProvider.ProviderAufbauplaene, Netz, projekt, param)
             g.Konfig.HasLegende = True

@@ -422,7 +422,7 @@ Public Class StandardProvider
     ''' It appends them to FormularListe and gives them Formularname as title. At least one page is
     ''' always added, even for an empty list.
     ''' </summary>
-    Public Shared Function CreateListenFormulare(Of T As {New, Formularwesen.IListenFormular})(ByVal Gruppe As FormularGruppe, ByVal Formularname As String, ByVal FormularListe As List(Of IFormular)) As Boolean
+    Public Shared Function CreateListenFormulare(Of T As {New, Formularwesen.IListenFormular, Formularwesen.IFormular})(ByVal Gruppe As FormularGruppe, ByVal Formularname As String, ByVal FormularListe As List(Of IFormular)) As Boolean
         Try
             Dim lastY = 0.0R
             Dim groupBegin = False

@@ -13,6 +13,7 @@ Imports System.Collections.ObjectModel
 Public Class VisualContainerCanvas : Inherits Canvas
 
     Private _drawingVisuals As ObservableCollection(Of DrawingVisual)
+    Private _angehaengteVisuals As New List(Of Visual) ' die als Kinder angehängten Visuals (für Reset)
     Public ReadOnly Property DrawingVisuals As ObservableCollection(Of DrawingVisual)
         Get
             Return _drawingVisuals
@@ -51,12 +52,17 @@ Public Class VisualContainerCanvas : Inherits Canvas
                 For Each drawingVisual As DrawingVisual In e.NewItems
                     AddVisual(drawingVisual)
                 Next drawingVisual
-            Case Specialized.NotifyCollectionChangedAction.Remove, Specialized.NotifyCollectionChangedAction.Reset
+            Case Specialized.NotifyCollectionChangedAction.Remove
                 ' A DrawingVisual was removed from the collection, so 
                 ' find remove it from our VisualCollection.
                 For Each drawingVisual As DrawingVisual In e.OldItems
                     RemoveVisual(drawingVisual)
                 Next drawingVisual
+            Case Specialized.NotifyCollectionChangedAction.Reset
+                ' Reset (Clear) brings no OldItems, so every visual still attached is removed.
+                For Each visual As Visual In _angehaengteVisuals.ToArray()
+                    RemoveVisual(visual)
+                Next visual
             Case Specialized.NotifyCollectionChangedAction.Replace
                 ' Replace the visuals in our VisualCollection.
                 For Each drawingVisual As DrawingVisual In e.OldItems
@@ -82,11 +88,13 @@ Public Class VisualContainerCanvas : Inherits Canvas
     Private Sub AddVisual(ByRef visual As Visual)
         AddLogicalChild(visual)
         AddVisualChild(visual)
+        _angehaengteVisuals.Add(visual)
 
     End Sub
 
     Private Sub RemoveVisual(ByRef visual As Visual)
         RemoveLogicalChild(visual)
         RemoveVisualChild(visual)
+        _angehaengteVisuals.Remove(visual)
     End Sub
 End Class

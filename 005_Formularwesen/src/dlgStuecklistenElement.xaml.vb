@@ -4,23 +4,7 @@ Imports System.Windows.Controls
 Imports Microsoft.Win32
 Imports System.Xml.XPath
 Imports System.Windows.Threading
-Imports SyviNor.XMLTools
-Imports SyviNor.DetailTools
 Imports InstromKernel
-Imports Netzeditor.BaseDefinitions
-Imports Netzeditor.ElementDefinitions
-Imports Verteilerplaene.Plaene
-Imports Verteilerplaene.Kabelplan
-Imports Verteilerplaene.TextDokument
-Imports Verteilerplaene.EignerlisteDokument
-Imports Verteilerplaene.Kabelliste
-Imports Verteilerplaene.Stringtabelle
-Imports Verteilerplaene.Legende
-Imports Verteilerplaene.Symbole
-Imports Verteilerplaene.Ablageort
-Imports Verteilerplaene.Stromlaufplaene
-Imports Verteilerplaene.Baustruktur
-Imports Verteilerplaene.Klemmenplaene
 
 ''' <summary>
 ''' Interaction logic for dlgStuecklistenElement.xaml
