@@ -55,6 +55,15 @@ Partial Public Class AnlagenImport
     End Sub
 
     ''' <summary>
+    ''' Dateidialog für die Projektdatei, aus der eine Anlage importiert wird
+    ''' </summary>
+    Public Shared Sub OeffnenDialogInitialisieren(ByVal ofd As Microsoft.Win32.OpenFileDialog)
+        ofd.InitialDirectory = InstromKernel.Anwendung.Projektpfad
+        ofd.Filter = InstromKernel.Anwendung.Translate("Projektdatei") & "|*.mdb"
+        ofd.Title = InstromKernel.Anwendung.Translate("Anlage importieren")
+    End Sub
+
+    ''' <summary>
     ''' Setzen aller beschriftungen
     ''' </summary>
     ''' <param name="sender"></param>

@@ -98,9 +98,9 @@ Class AnlagenInfoWindow
         ' Each pair sits in its own panel, so each pair forms its own radio group. Both buttons of
         ' a pair are set explicitly so that exactly one is checked.
         Me.RadioButtonWohn.IsChecked = Not Me.RadioButtonGewerbe.IsChecked
-        ' Only VDE_100_030 selects the old standard. Any other value shows as DIN VDE 0100 and is
-        ' saved as DIN_VDE_0100 on Accept.
-        Me.RadioButtonVDE1.IsChecked = (_Anlage.VDE_100 = Netzeditor.clsAnlage.enmVDE_100.VDE_100_030)
+        ' Only VDE_1997_01 selects the old standard. Any other value shows as DIN VDE 0100 and is
+        ' saved as VDE_2007_06 on Accept.
+        Me.RadioButtonVDE1.IsChecked = (_Anlage.VDE_100 = Netzeditor.clsAnlage.enmVDE_100.VDE_1997_01)
         Me.RadioButtonVDE2.IsChecked = Not Me.RadioButtonVDE1.IsChecked
         ' Only Veraltet selects the old rating. Any other value shows as current and is saved as
         ' Aktuell on Accept.
@@ -156,7 +156,7 @@ Class AnlagenInfoWindow
         Me.TextBoxBearbeiter.Text = _Anlage.Anwender
         Me.RadioButtonGewerbe.IsChecked = _Anlage.Gewerbe
         Me.RadioButtonWohn.IsChecked = Not _Anlage.Gewerbe
-        Me.RadioButtonVDE1.IsChecked = (_Anlage.VDE_100 = Netzeditor.clsAnlage.enmVDE_100.VDE_100_030)
+        Me.RadioButtonVDE1.IsChecked = (_Anlage.VDE_100 = Netzeditor.clsAnlage.enmVDE_100.VDE_1997_01)
         Me.RadioButtonVDE2.IsChecked = Not Me.RadioButtonVDE1.IsChecked
         Me.RadioButtonVDE3.IsChecked = (_Anlage.VDE_298 = Kabel.enmVDE_298.Veraltet)
         Me.RadioButtonVDE4.IsChecked = Not Me.RadioButtonVDE3.IsChecked
@@ -211,9 +211,9 @@ Class AnlagenInfoWindow
         _Anlage.Gewerbe = CBool(Me.RadioButtonGewerbe.IsChecked)
         ' A Nothing value from IsChecked counts as unchecked here and selects the second option.
         If Me.RadioButtonVDE1.IsChecked = True Then
-            _Anlage.VDE_100 = Netzeditor.clsAnlage.enmVDE_100.VDE_100_030
+            _Anlage.VDE_100 = Netzeditor.clsAnlage.enmVDE_100.VDE_1997_01
         Else
-            _Anlage.VDE_100 = Netzeditor.clsAnlage.enmVDE_100.DIN_VDE_0100
+            _Anlage.VDE_100 = Netzeditor.clsAnlage.enmVDE_100.VDE_2007_06
         End If
         If Me.RadioButtonVDE3.IsChecked = True Then
             _Anlage.VDE_298 = Kabel.enmVDE_298.Veraltet

@@ -35,7 +35,7 @@ Class Application
         If e.Exception.InnerException IsNot Nothing Then Details = e.Exception.InnerException.Message
 
         Dim Meldung As New dlgMeldung(dlgMeldung.enmMeldungsdialog.Fehler, "Exception", e.Exception.Message, Details, System.Windows.MessageBoxButton.OK)
-        Meldung.Show()
+        Meldung.ShowDialog()
 
     End Sub
 

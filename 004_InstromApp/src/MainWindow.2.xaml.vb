@@ -13,7 +13,7 @@ Imports SyviNor
 Imports InstromKernel
 Imports Verteilerplaene
 Imports Netzeditor
-Imports Netzeditor.clsDruckbereiche
+Imports Netzeditor.Druckbereiche
 Imports Formularwesen
 Imports Netz_GUI
 Imports Microsoft.Win32
@@ -343,12 +343,12 @@ Partial Public Class MainWindow
           BerechnenMenuButton.IsChecked = False
           ToolBarPruefen.Visibility = Visibility.Collapsed
           ToolBarRechnen.Visibility = Visibility.Collapsed
-        Case clsDef.enmButtonStatus.Pruefen
+        Case clsDef.enmButtonStatus.Pruefung
           PruefenMenuButton.IsChecked = True
           BerechnenMenuButton.IsChecked = False
           ToolBarPruefen.Visibility = Visibility.Visible
           ToolBarRechnen.Visibility = Visibility.Collapsed
-        Case clsDef.enmButtonStatus.Berechnen
+        Case clsDef.enmButtonStatus.Berechnung
           PruefenMenuButton.IsChecked = False
           BerechnenMenuButton.IsChecked = True
           ToolBarPruefen.Visibility = Visibility.Collapsed

@@ -84,23 +84,23 @@ Partial Public Class MainWindow
         AbgangButton.ToolTip = Translate("Verteilung")
         ' Component tooltips come from clsETNetz.ClassIDName so they match the names used for the
         ' same class IDs there.
-        ZweigButton.ToolTip = clsETNetz.ClassIDName(enmClassID.ZweigID)
-        VerlaengerungButton.ToolTip = clsETNetz.ClassIDName(enmClassID.VerlaengerungsID)
-        BaumstromverteilerButton.ToolTip = clsETNetz.ClassIDName(enmClassID.BaumstromverteilerID)
-        KlemmeButton.ToolTip = clsETNetz.ClassIDName(enmClassID.KlemmeID)
-        ZaehlerButton.ToolTip = clsETNetz.ClassIDName(enmClassID.ZaehlerID)
-        KommentarButton.ToolTip = clsETNetz.ClassIDName(enmClassID.KommentarID)
-        HAKButton.ToolTip = clsETNetz.ClassIDName(enmClassID.HAKID)
-        SchalterButton.ToolTip = clsETNetz.ClassIDName(enmClassID.SchalterID)
-        SchmelzeinsatzButton.ToolTip = clsETNetz.ClassIDName(enmClassID.SicherungID)
-        SicherungslasttrennerButton.ToolTip = clsETNetz.ClassIDName(enmClassID.SicherungslasttrennerID)
-        LeistungsschalterButton.ToolTip = clsETNetz.ClassIDName(enmClassID.LeistungsschalterID)
-        FehlerstromschutzschalterButton.ToolTip = clsETNetz.ClassIDName(enmClassID.FILSID)
-        KombinierterFILSButton.ToolTip = clsETNetz.ClassIDName(enmClassID.KombiFILSID)
-        VerbraucherButton.ToolTip = clsETNetz.ClassIDName(enmClassID.VerbraucherID)
-        SelektiverHauptleitungsschutzButton.ToolTip = clsETNetz.ClassIDName(enmClassID.LSSHauptleitung)
-        LeistungsschutzschalterButton.ToolTip = clsETNetz.ClassIDName(enmClassID.LSSMCB)
-        MotorschutzschalterButton.ToolTip = clsETNetz.ClassIDName(enmClassID.LSSMotor)
+        ZweigButton.ToolTip = clsETNetz.ClassIDName(enmClassID.Zweig)
+        VerlaengerungButton.ToolTip = clsETNetz.ClassIDName(enmClassID.Verlaengerung)
+        BaumstromverteilerButton.ToolTip = clsETNetz.ClassIDName(enmClassID.Baustromverteiler)
+        KlemmeButton.ToolTip = clsETNetz.ClassIDName(enmClassID.Klemme)
+        ZaehlerButton.ToolTip = clsETNetz.ClassIDName(enmClassID.Zaehler)
+        KommentarButton.ToolTip = clsETNetz.ClassIDName(enmClassID.Kommentar)
+        HAKButton.ToolTip = clsETNetz.ClassIDName(enmClassID.Sicherung_HAK)
+        SchalterButton.ToolTip = clsETNetz.ClassIDName(enmClassID.Schalter_Normal)
+        SchmelzeinsatzButton.ToolTip = clsETNetz.ClassIDName(enmClassID.Sicherung_F)
+        SicherungslasttrennerButton.ToolTip = clsETNetz.ClassIDName(enmClassID.Sicherung_FLT)
+        LeistungsschalterButton.ToolTip = clsETNetz.ClassIDName(enmClassID.Leistungsschalter)
+        FehlerstromschutzschalterButton.ToolTip = clsETNetz.ClassIDName(enmClassID.Sicherung_FI)
+        KombinierterFILSButton.ToolTip = clsETNetz.ClassIDName(enmClassID.Sicherung_LSFI)
+        VerbraucherButton.ToolTip = clsETNetz.ClassIDName(enmClassID.Verbraucher)
+        SelektiverHauptleitungsschutzButton.ToolTip = clsETNetz.ClassIDName(enmClassID.Sicherung_SHLS)
+        LeistungsschutzschalterButton.ToolTip = clsETNetz.ClassIDName(enmClassID.Sicherung_LS)
+        MotorschutzschalterButton.ToolTip = clsETNetz.ClassIDName(enmClassID.Motorschutz)
 
         ModusEditButton.ToolTip = Translate("Ermöglicht das Bearbeiten des Anlagenplans")
         ModusVerteilerButton.ToolTip = Translate("Erstellung von Verteilerplänen")
@@ -212,11 +212,11 @@ Partial Public Class MainWindow
                     Case MessageBoxResult.Yes
                         ' A plan that was never saved first goes through the modal info dialog.
                         ' The Anlage it hands back is what gets saved, and True is passed only on
-                        ' this path.
+                        ' this path. Cancelling the dialog saves nothing and keeps the plan loaded.
                         If _projektVerwaltung.Projekt.Anlage.IstNeu Then
                             Dim anlage = _projektVerwaltung.Projekt.Anlage
                             Dim infoWindow As New AnlagenInfoWindow(_projektVerwaltung, anlage, False) With {.Owner = Me}
-                            infoWindow.ShowDialog()
+                            If Not infoWindow.ShowDialog().GetValueOrDefault Then Return False
                             anlage = infoWindow.Anlage
                             _projektVerwaltung.AnlagenplanSpeichern(True, anlage)
                         Else
@@ -456,62 +456,62 @@ Partial Public Class MainWindow
 
                 Select Case CType(CType(sender, System.Windows.Controls.Button).Tag, enmClassID)
                     'ClassID des Elementes setzen
-                    Case enmClassID.ZaehlerID
-                        optionen.ClassID = enmClassID.ZaehlerID
+                    Case enmClassID.Zaehler
+                        optionen.ClassID = enmClassID.Zaehler
                         imageDrawing = clsSymbole.Symbol(optionen)
-                    Case enmClassID.FILSID
-                        optionen.ClassID = enmClassID.FILSID
+                    Case enmClassID.Sicherung_FI
+                        optionen.ClassID = enmClassID.Sicherung_FI
                         imageDrawing = clsSymbole.Symbol(optionen)
-                    Case enmClassID.SchalterID
-                        optionen.ClassID = enmClassID.SchalterID
+                    Case enmClassID.Schalter_Normal
+                        optionen.ClassID = enmClassID.Schalter_Normal
                         imageDrawing = clsSymbole.Symbol(optionen)
-                    Case enmClassID.LeistungsschalterID
-                        optionen.ClassID = enmClassID.LeistungsschalterID
+                    Case enmClassID.Leistungsschalter
+                        optionen.ClassID = enmClassID.Leistungsschalter
                         imageDrawing = clsSymbole.Symbol(optionen)
-                    Case enmClassID.KlemmeID
-                        optionen.ClassID = enmClassID.KlemmeID
+                    Case enmClassID.Klemme
+                        optionen.ClassID = enmClassID.Klemme
                         imageDrawing = clsSymbole.Symbol(optionen)
-                    Case enmClassID.LSSMotor
-                        optionen.ClassID = enmClassID.LSSMotor
+                    Case enmClassID.Motorschutz
+                        optionen.ClassID = enmClassID.Motorschutz
                         imageDrawing = clsSymbole.Symbol(optionen)
-                    Case enmClassID.KommentarID
-                        optionen.ClassID = enmClassID.KommentarID
+                    Case enmClassID.Kommentar
+                        optionen.ClassID = enmClassID.Kommentar
                         imageDrawing = clsSymbole.Symbol(optionen)
-                    Case enmClassID.HAKID
-                        optionen.ClassID = enmClassID.HAKID
+                    Case enmClassID.Sicherung_HAK
+                        optionen.ClassID = enmClassID.Sicherung_HAK
                         imageDrawing = clsSymbole.Symbol(optionen)
-                    Case enmClassID.SicherungID
-                        optionen.ClassID = enmClassID.SicherungID
+                    Case enmClassID.Sicherung_F
+                        optionen.ClassID = enmClassID.Sicherung_F
                         imageDrawing = clsSymbole.Symbol(optionen)
-                    Case enmClassID.SicherungslasttrennerID
-                        optionen.ClassID = enmClassID.SicherungslasttrennerID
+                    Case enmClassID.Sicherung_FLT
+                        optionen.ClassID = enmClassID.Sicherung_FLT
                         imageDrawing = clsSymbole.Symbol(optionen)
-                    Case enmClassID.LSSMCB
-                        optionen.ClassID = enmClassID.LSSMCB
+                    Case enmClassID.Sicherung_LS
+                        optionen.ClassID = enmClassID.Sicherung_LS
                         imageDrawing = clsSymbole.Symbol(optionen)
-                    Case enmClassID.KombiFILSID
-                        optionen.ClassID = enmClassID.KombiFILSID
+                    Case enmClassID.Sicherung_LSFI
+                        optionen.ClassID = enmClassID.Sicherung_LSFI
                         imageDrawing = clsSymbole.Symbol(optionen)
-                    Case enmClassID.LSSHauptleitung
-                        optionen.ClassID = enmClassID.LSSHauptleitung
+                    Case enmClassID.Sicherung_SHLS
+                        optionen.ClassID = enmClassID.Sicherung_SHLS
                         imageDrawing = clsSymbole.Symbol(optionen)
-                    Case enmClassID.ZweigID
-                        optionen.ClassID = enmClassID.ZweigID
+                    Case enmClassID.Zweig
+                        optionen.ClassID = enmClassID.Zweig
                         imageDrawing = clsSymbole.Symbol(optionen)
-                    Case enmClassID.VerlaengerungsID
-                        optionen.ClassID = enmClassID.VerlaengerungsID
+                    Case enmClassID.Verlaengerung
+                        optionen.ClassID = enmClassID.Verlaengerung
                         imageDrawing = clsSymbole.Symbol(optionen)
-                    Case enmClassID.BareAbgang
+                    Case enmClassID.Verteilung
                         'Abgang 4-polig (verdrahtet mit Anschlussmöglichkeit)
                         optionen.SymbolID = 0
-                        optionen.ClassID = enmClassID.BareAbgang
+                        optionen.ClassID = enmClassID.Verteilung
                         imageDrawing = clsSymbole.Symbol(optionen)
-                    Case enmClassID.BaumstromverteilerID
-                        optionen.ClassID = enmClassID.BaumstromverteilerID
+                    Case enmClassID.Baustromverteiler
+                        optionen.ClassID = enmClassID.Baustromverteiler
                         imageDrawing = clsSymbole.Symbol(optionen)
-                    Case enmClassID.VerbraucherID
+                    Case enmClassID.Verbraucher
                         optionen.SymbolID = 999
-                        optionen.ClassID = enmClassID.VerbraucherID
+                        optionen.ClassID = enmClassID.Verbraucher
                         imageDrawing = clsSymbole.Symbol(optionen)
                     ' Tags without a symbol return before anything is added, so no drag starts and
                     ' the press is not marked handled.

@@ -158,7 +158,7 @@ Partial Public Class MainWindow
                     ' The recent list is updated only after the project was created successfully.
                     ProjektListe.Add(dco.FileName)
                     UpdateProjektMenu()
-                    NotifyPropertyChanged("IsProjektliste")
+                    NotifyPropertyChanged("IsProjektListe")
                 End If
             End If
 
@@ -193,15 +193,15 @@ Partial Public Class MainWindow
 #Region "   Projekt: Im- / Export"
 
     Private Sub MenuProjektExportMeBeDo_Click(sender As Object, e As RoutedEventArgs) Handles MenuProjektExportMeBeDo.Click
-        ProjektExport(New clsXDoc(enmXML_Typ.Me_BE_DO))
+        ProjektExport(New clsXDoc(enmXML_Typ.ELEKTROmanager))
     End Sub
 
     Private Sub MenuProjektExportDDS_Click(sender As Object, e As RoutedEventArgs) Handles MenuProjektExportDDS.Click
-        ProjektExport(New clsXDoc(enmXML_Typ.DDS))
+        ProjektExport(New clsXDoc(enmXML_Typ.DDS_CAD))
     End Sub
 
     Private Sub MenuProjektExportGMC_Click(sender As Object, e As RoutedEventArgs) Handles MenuProjektExportGMC.Click
-        ProjektExport(New clsXDoc(enmXML_Typ.GMC))
+        ProjektExport(New clsXDoc(enmXML_Typ.GMC_Profitest))
     End Sub
 
     Private Sub MenuProjektExportSonel_Click(sender As Object, e As RoutedEventArgs) Handles MenuProjektExportSonel.Click
@@ -233,15 +233,15 @@ Partial Public Class MainWindow
 
 
     Private Sub MenuProjektImportMeBeDo_Click(sender As Object, e As RoutedEventArgs) Handles MenuProjektImportMeBeDo.Click
-        ProjektImport(New clsXDoc(enmXML_Typ.Me_BE_DO))
+        ProjektImport(New clsXDoc(enmXML_Typ.ELEKTROmanager))
     End Sub
 
     Private Sub MenuProjektImportDDS_Click(sender As Object, e As RoutedEventArgs) Handles MenuProjektImportDDS.Click
-        ProjektImport(New clsXDoc(enmXML_Typ.DDS))
+        ProjektImport(New clsXDoc(enmXML_Typ.DDS_CAD))
     End Sub
 
     Private Sub MenuProjektImportGMC_Click(sender As Object, e As RoutedEventArgs) Handles MenuProjektImportGMC.Click
-        ProjektImport(New clsXDoc(enmXML_Typ.GMC))
+        ProjektImport(New clsXDoc(enmXML_Typ.GMC_Profitest))
     End Sub
 
     Private Sub ProjektImport(ByVal Def As clsXDoc)
@@ -261,7 +261,7 @@ Partial Public Class MainWindow
             dlg.InitialDirectory = Anwendung.Exportpfad  '01.04.2012
             dlg.Multiselect = False
 
-            If Def.Typ = enmXML_Typ.DDS Then
+            If Def.Typ = enmXML_Typ.DDS_CAD Then
                 '19.10.2012, beim Import eines DDS_XML-Files aus epINSTROM heraus
                 '            automatisch die Datei ExportForEpInstrom.dds laden, wenn 
                 '            das DDS-Projekt auch noch existiert
@@ -429,7 +429,7 @@ Partial Public Class MainWindow
                 If dlg.Reloaded Then
 
                     ' For GMC the exported target file is passed on after the dialog closes.
-                    If Def.Typ = enmXML_Typ.GMC Then
+                    If Def.Typ = enmXML_Typ.GMC_Profitest Then
                         '18.03.2013, Export als GMC-Projekt
                         Export.KommunikationGMC(Export.DateinameZiel)
                     End If
@@ -483,7 +483,7 @@ Partial Public Class MainWindow
             ' local name.
             ProjektListe.Add(_projektVerwaltung.ProjektDateiname)
             UpdateProjektMenu()
-            NotifyPropertyChanged("IsProjektliste")
+            NotifyPropertyChanged("IsProjektListe")
 
             Return _projektVerwaltung.Projekt
         End If
@@ -544,7 +544,7 @@ Partial Public Class MainWindow
                 ' 2. Anlagendaten
 
                 ' 13.12.2010, letzte Anlage öffnen
-                If Not LetzteAnlageOeffnen(clsAnlage.enmSortierNach.letzteAktualisierung) Then
+                If Not LetzteAnlageOeffnen(clsAnlage.enmSortierNach.ZuletztGespeichert) Then
                     ' LetzteAnlageOeffnen returns True as soon as the project has any plan, even
                     ' if none could be loaded. A new plan is therefore created only for a project
                     ' without plans.
@@ -562,7 +562,7 @@ Partial Public Class MainWindow
 
                 ProjektListe.Add(FileName)
                 UpdateProjektMenu()
-                NotifyPropertyChanged("IsProjektliste")
+                NotifyPropertyChanged("IsProjektListe")
             End If
 
         Catch ex As Exception
@@ -576,7 +576,7 @@ Partial Public Class MainWindow
     Private Function LetzteAnlageOeffnen(ByVal Sortiert As clsAnlage.enmSortierNach) As Boolean
         Dim AnlagenListe As List(Of clsAnlage)
 
-        If Sortiert = clsAnlage.enmSortierNach.letzteAktualisierung Then
+        If Sortiert = clsAnlage.enmSortierNach.ZuletztGespeichert Then
             AnlagenListe = _projektVerwaltung.AnlagenZuletztGespeichert()
         Else
             'HINWEIS: nicht tauschen, da eine zweite Sortierung entfällt, 
@@ -634,7 +634,7 @@ Partial Public Class MainWindow
                 _projektVerwaltung.ProjektDateiname = dco.FileName
                 ProjektListe.Add(_projektVerwaltung.ProjektDateiname)
                 UpdateProjektMenu()
-                NotifyPropertyChanged("IsProjektliste")
+                NotifyPropertyChanged("IsProjektListe")
 
                 Erfolg = True
             Else
@@ -743,8 +743,8 @@ Partial Public Class MainWindow
 
             ' In a TT network the shutdown-time display uses its own label type. The toggle
             ' comparison below uses the replaced type, so a second click switches it off again.
-            If labelTyp = clsDef.enmLabel.Abschaltzeit And EditorCustomControl.Net.Param_NetzSystem.Equals("TT") Then
-                labelTyp = clsDef.enmLabel.AbschaltzeitTT
+            If labelTyp = clsDef.enmLabel.ta And EditorCustomControl.Net.Param_NetzSystem.Equals("TT") Then
+                labelTyp = clsDef.enmLabel.Iausl
             End If
 
             ' Clicking the button of the active label type switches labels off (Keine). So this
@@ -753,7 +753,7 @@ Partial Public Class MainWindow
                 EditorCustomControl.Net.NetzZeichnen.LabelTyp = labelTyp
                 button.IsChecked = True
             Else
-                EditorCustomControl.Net.NetzZeichnen.LabelTyp = clsDef.enmLabel.Keine
+                EditorCustomControl.Net.NetzZeichnen.LabelTyp = clsDef.enmLabel.Kein
                 button.IsChecked = False
             End If
 
@@ -785,7 +785,7 @@ Partial Public Class MainWindow
             If EditorCustomControl.Net.NetzZeichnen.LabelTyp <> labelTyp Then
                 EditorCustomControl.Net.NetzZeichnen.LabelTyp = labelTyp
             Else
-                EditorCustomControl.Net.NetzZeichnen.LabelTyp = clsDef.enmLabel.Keine
+                EditorCustomControl.Net.NetzZeichnen.LabelTyp = clsDef.enmLabel.Kein
             End If
 
             ' The button shows the state the click gave it, not the resulting LabelTyp. Unlike

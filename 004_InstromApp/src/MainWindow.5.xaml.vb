@@ -41,7 +41,8 @@ Partial Public Class MainWindow
             If (_projektVerwaltung.Projekt.Anlage.IstNeu) Then
                 Dim wndAnlagenInfo As New AnlagenInfoWindow(_projektVerwaltung, anlage, False)
                 wndAnlagenInfo.Owner = Me
-                wndAnlagenInfo.ShowDialog()
+                ' Cancelling the info dialog saves nothing.
+                If Not wndAnlagenInfo.ShowDialog().GetValueOrDefault Then Exit Sub
                 anlage = wndAnlagenInfo.Anlage
 
                 ' The wait cursor is set only after ShowDialog returns. Mouse.OverrideCursor
@@ -207,17 +208,17 @@ Partial Public Class MainWindow
     End Sub
     ''' <summary>Dokumente für die Gesamte Anlage drucken</summary>
     Private Sub MenuDokumenteGesamteAnlage_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles MenuDokumenteGesamteAnlage.Click
-        Call Formularwesen.KonfigurationsListe.StandardDialog(clsDef.enmDokumentAuswahltyp.GesamteAnlage, _projektVerwaltung.Projekt, _projektVerwaltung.Netz)
+        Call Formularwesen.KonfigurationsListe.StandardDialog(clsDef.enmDokumentAuswahltyp.Gesamt, _projektVerwaltung.Projekt, _projektVerwaltung.Netz)
     End Sub
 
     ''' <summary>Dokumente für den aktiven Bereich drucken</summary>
     Private Sub MenuDokumenteAktiverBereich_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles MenuDokumenteAktiverBereich.Click
-        Call Formularwesen.KonfigurationsListe.StandardDialog(clsDef.enmDokumentAuswahltyp.AktiverBereich, _projektVerwaltung.Projekt, _projektVerwaltung.Netz)
+        Call Formularwesen.KonfigurationsListe.StandardDialog(clsDef.enmDokumentAuswahltyp.Aktiv, _projektVerwaltung.Projekt, _projektVerwaltung.Netz)
     End Sub
 
     ''' <summary>Dokumente für alle Bereiche drucken</summary>
     Private Sub MenuDokumenteAllebereiche_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles MenuDokumenteAlleBereiche.Click
-        Call Formularwesen.KonfigurationsListe.StandardDialog(clsDef.enmDokumentAuswahltyp.AlleBereiche, _projektVerwaltung.Projekt, _projektVerwaltung.Netz)
+        Call Formularwesen.KonfigurationsListe.StandardDialog(clsDef.enmDokumentAuswahltyp.Alle, _projektVerwaltung.Projekt, _projektVerwaltung.Netz)
     End Sub
 
     Private Sub MenuDokumente_SubmenuOpened(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles MenuDokumente.SubmenuOpened
@@ -344,7 +345,6 @@ Partial Public Class MainWindow
                     Case -4 'Verkleinern
                         EditorControl.Zoom -= EditorControl.MOUSEWHEELSTEP
                 End Select
-                EditorCustomControl.Zoom = _zoomValue
             End If
 
         Catch ex As Exception
@@ -432,13 +432,13 @@ Partial Public Class MainWindow
         Try
             Mouse.OverrideCursor = Cursors.Wait
 
-            EditorCustomControl.Net.NetzZeichnen.LabelTyp = clsDef.enmLabel.Bemessungsstroeme
-            ' The check button toggles. From bearbeiten or Pruefen it runs the check, and in
-            ' Status_Anzeigen a second click returns to edit mode.
+            EditorCustomControl.Net.NetzZeichnen.LabelTyp = clsDef.enmLabel.Kein
+            ' The check button toggles. From bearbeiten or Berechnung it runs the check, and in
+            ' Pruefung a second click returns to edit mode.
             Select Case EditorCustomControl.Net.ButtonStatus
-                Case clsDef.enmButtonStatus.bearbeiten, clsDef.enmButtonStatus.Pruefen
+                Case clsDef.enmButtonStatus.bearbeiten, clsDef.enmButtonStatus.Berechnung
                     AnlageplanPruefen(New clsPruefErgebnisse(pruefParameter))
-                Case clsDef.enmButtonStatus.Status_Anzeigen
+                Case clsDef.enmButtonStatus.Pruefung
                     ResetToEditModus()
             End Select
         Finally
@@ -448,7 +448,7 @@ Partial Public Class MainWindow
 
     Private Function AnlageplanPruefen(ByVal pruefErgebnisse As clsPruefErgebnisse) As Boolean
         Try
-            Dim pp As clsPruefungsParameter = Netz_GUI.EditorControl.Einstellungen.PruefParameter
+            Dim pp As clsPruefParam = pruefParameter
             Dim wndPruefung As dlgPruefung
             Mouse.OverrideCursor = Cursors.Wait
 
@@ -467,7 +467,7 @@ Partial Public Class MainWindow
             End If
             ' The calculation overlays are unchecked so the check results are not mixed with an
             ' earlier display.
-            EditorCustomControl.Net.ButtonStatus = clsDef.enmButtonStatus.Status_Anzeigen
+            EditorCustomControl.Net.ButtonStatus = clsDef.enmButtonStatus.Pruefung
             SpannungsfallMenuButton.IsChecked = False
             StrombegrenzungMenuButton.IsChecked = False
             MinKurzschlussstromButton.IsChecked = False
@@ -499,17 +499,17 @@ Partial Public Class MainWindow
 
             Try
                 Mouse.OverrideCursor = Cursors.Wait
-                EditorCustomControl.Net.NetzZeichnen.LabelTyp = clsDef.enmLabel.Bemessungsstroeme
+                EditorCustomControl.Net.NetzZeichnen.LabelTyp = clsDef.enmLabel.Kein
                 EditorCustomControl.Net.NetzBefehle.EventNetzNeuzeichnen()
 
 
-                ' Calculation toggles the same way. Success sets Pruefen, which lets the check
-                ' button run on the calculated net, and a click while in Pruefen returns to edit
+                ' Calculation toggles the same way. Success sets Berechnung, which lets the check
+                ' button run on the calculated net, and a click while in Berechnung returns to edit
                 ' mode.
                 Select Case EditorCustomControl.Net.ButtonStatus
-                    Case clsDef.enmButtonStatus.bearbeiten, clsDef.enmButtonStatus.Status_Anzeigen
+                    Case clsDef.enmButtonStatus.bearbeiten, clsDef.enmButtonStatus.Pruefung
                         If pruefParameter.Berechnung(EditorCustomControl.Net) Then
-                            EditorCustomControl.Net.ButtonStatus = clsDef.enmButtonStatus.Pruefen
+                            EditorCustomControl.Net.ButtonStatus = clsDef.enmButtonStatus.Berechnung
 
                             SpannungAnzeigenMenuButton.IsChecked = False
                             StroemeAnzeigenMenuButton.IsChecked = False
@@ -523,7 +523,7 @@ Partial Public Class MainWindow
                             BerechnenMenuButton.IsChecked = False
                             ResetToEditModus()
                         End If
-                    Case clsDef.enmButtonStatus.Pruefen
+                    Case clsDef.enmButtonStatus.Berechnung
                         ResetToEditModus()
                 End Select
             Finally
@@ -636,7 +636,7 @@ Partial Public Class MainWindow
 
         ResetSubButtonsCheckedState()
 
-        EditorCustomControl.Net.NetzZeichnen.LabelTyp = clsDef.enmLabel.Bemessungsstroeme
+        EditorCustomControl.Net.NetzZeichnen.LabelTyp = clsDef.enmLabel.Kein
         EditorCustomControl.Net.ButtonStatus = clsDef.enmButtonStatus.bearbeiten
         Me.StatusBearbeitenPruefenBerechnen()
         EditorCustomControl.Net.NetzBefehle.EventNetzNeuzeichnen()

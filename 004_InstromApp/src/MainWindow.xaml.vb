@@ -13,7 +13,6 @@ Imports System.Windows.Controls.Primitives
 Imports System.Windows.Media
 Imports System.Windows.Shapes
 
-<Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
 Partial Public Class MainWindow
     Inherits Window
     Implements INotifyPropertyChanged
@@ -58,6 +57,8 @@ Partial Public Class MainWindow
 #End Region
 
 #Region "Controls"
+    ' Hand copy of the fields the XAML compiler generates from MainWindow.xaml; out of the build.
+#If False Then
 
     ''' <summary>
     ''' These fields are declared WithEvents, so a handler with a Handles clause is attached when
@@ -210,6 +211,7 @@ Partial Public Class MainWindow
     ''' draws 100 units as 150, and a value of 1 leaves the size unchanged.
     ''' </summary>
     Friend WithEvents DragCanvasScale As ScaleTransform
+#End If
 
 #End Region
 

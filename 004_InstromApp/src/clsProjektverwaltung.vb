@@ -290,7 +290,7 @@ Public Class clsProjektverwaltung
     Public Function AnlagenZuletztGespeichert() As List(Of clsAnlage)
         Dim alist As List(Of clsAnlage) = New List(Of clsAnlage)
         If clsProjekt.IsOpen Then
-            Projekt.AnlagenListe(alist, clsAnlage.enmSortierNach.Gespeichert)
+            Projekt.AnlagenListe(alist, clsAnlage.enmSortierNach.ZuletztGespeichert)
         End If
         Return alist
     End Function

@@ -173,8 +173,8 @@ Public Class dlgInfo
             GetInstance = Nothing
 
             ' MainWindow was created hidden in _timerInit_Tick; closing the startup dialog, by
-            ' timer or by hand, is what shows it.
-            Application.Current.MainWindow.Show()
+            ' timer or by hand, is what shows it. Closed before that, there is no MainWindow yet.
+            If Application.Current.MainWindow IsNot Me Then Application.Current.MainWindow.Show()
         End If
     End Sub
 
