@@ -10,7 +10,7 @@ Namespace My
 
         Public Shared ReadOnly [Default] As MySettings = CType(Synchronized(New MySettings), MySettings)
 
-        <ApplicationScopedSetting(), DefaultSettingValue("epINSTROM")>
+        <ApplicationScopedSetting(), DefaultSettingValue("InstromApp")>
         Public ReadOnly Property ApplicationName As String
             Get
                 Return CStr(Me("ApplicationName"))
