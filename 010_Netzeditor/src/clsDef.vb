@@ -343,10 +343,11 @@ Public Class clsDef
         Sicherung_LSFI = 18
 		Verlaengerung = 20
 		Baustromverteiler = 21
-        ' Von den Verteilerplänen (017) abgefragt; kein Objekt des Netzeditors trägt sie.
+        ' Von den Verteilerplänen (017) abgefragt: Verzweigung ist der Knoten, Sammelschiene der Zweig;
+        ' vbNetz und BE_ENDE trägt kein Objekt des Netzeditors.
         vbNetz = 22
-        Verzweigung = 23
-        Sammelschiene = 24
+        Verzweigung = Verteilung
+        Sammelschiene = Zweig
         BE_ENDE = 25
 	End Enum
 

@@ -2,7 +2,6 @@ Imports System.Windows.Controls
 Imports System.Windows.Controls.Primitives
 Imports WPFControls
 Imports InstromKernel
-Imports Spannungsfall.clsMain
 
 Public Class Netzbild
 

@@ -205,8 +205,8 @@ Public MustInherit Class AbstractVAPObject
 
     Public ReadOnly Property VAPColor As System.Windows.Media.Brush Implements Netzeditor.IVAP_Objekt.VAPColor
         Get
-            ' Only Unveraendert and Geloescht are handled. Any other status throws here, and
-            ' likewise in the three pen properties.
+            ' Unveraendert (= keiner, Bewegen) and Geloescht (= Fehler) are the two values of VAPStatus;
+            ' a value outside the enum throws here, and likewise in the three pen properties.
             Select Case VAPStatus
                 Case VAPStatus.Unveraendert
                     Return Brushes.Black

@@ -113,9 +113,10 @@ Public Class LicenceManager
     End Function
 
     ''' <summary>
-    ''' Starts no demo: nothing is stored.
+    ''' Starts no demo: nothing is stored, so the store is refused.
     ''' </summary>
     Public Shared Sub startDemoMode(ByVal product As String)
+        iERROR = 4
     End Sub
 
     Public Shared Function readLicenceFromReg(ByVal product As String) As Licence
