@@ -105,9 +105,9 @@ Partial Public Class MainWindow
     Set(value As InstromKernel.EditorModus)
       ' Assigning the current mode does nothing: no redraw and no change notifications.
       If value <> _editorModus Then
-        ' Switching away from Bearbeiten while a distribution-plan window is open throws before
-        ' any state changes, so the mode stays as it was.
-        If _editorModus = InstromKernel.EditorModus.Bearbeiten AndAlso VerteilerplanManager.Instance.IsFensterOffen Then
+        ' Entering Bearbeiten while a distribution-plan window is open throws before any state
+        ' changes, so the mode stays as it was.
+        If value = InstromKernel.EditorModus.Bearbeiten AndAlso VerteilerplanManager.Instance.IsFensterOffen Then
           Throw New ArgumentException("Der Edit-Modus darf nicht aktiviert werden, wenn ein Verteilerplan-Fenster geöffnet ist.")
         End If
         _editorModus = value
@@ -248,6 +248,8 @@ Partial Public Class MainWindow
     MenuAnlagenplanInfo.IsEnabled = geladen
     MenuAnlagenplanStueckliste.IsEnabled = geladen
     MenuVerteilerplan.IsEnabled = geladen AndAlso IsModusVerteiler
+    AufbauplanButton.IsEnabled = geladen AndAlso IsModusVerteiler AndAlso VerteilerplanManager.Instance.SelectedPlan IsNot Nothing
+    StromlaufplanButton.IsEnabled = AufbauplanButton.IsEnabled
     MenuAnlagenplanPruefungsparameter.IsEnabled = geladen
     VerwaltungOeffnenMenuButton.IsEnabled = geladen
     RueckgaenigMenuButton.IsEnabled = geladen AndAlso IsModusBearbeiten

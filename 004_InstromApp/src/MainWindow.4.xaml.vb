@@ -177,10 +177,11 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub MenuProjektSpeichern_Click(sender As Object, e As RoutedEventArgs) Handles MenuProjektSpeichern.Click
-        ' Save writes a new project file first. The plan is saved into it, and the title is
-        ' updated, only if that succeeded.
+        ' Save writes a new project file first. The plan is saved into it (a new plan as new), and
+        ' the title is updated, only if that succeeded.
         If ProjektSpeichernUnter(True) Then
-            _projektVerwaltung.AnlagenplanSpeichern(True, Nothing)
+            Dim anlage As clsAnlage = _projektVerwaltung.Projekt.Anlage
+            _projektVerwaltung.AnlagenplanSpeichern(True, If(anlage.IstNeu, anlage, Nothing))
             SetWindowTitel()
         End If
     End Sub

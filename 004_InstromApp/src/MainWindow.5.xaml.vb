@@ -115,7 +115,7 @@ Partial Public Class MainWindow
             End If
 
             projektDB = New clsDatabase
-            If Not projektDB.Open(ofd.FileName) Then Exit Sub
+            If Not projektDB.Open(ofd.FileName, Anwendung.Gruppendatei, Anwendung.Benutzer, Anwendung.Passwort) Then Exit Sub
 
             Dim ai As New AnlagenImport(projektDB, _projektVerwaltung)
             ai.ShowDialog()
@@ -644,6 +644,8 @@ Partial Public Class MainWindow
 
     Private Sub OnEditiermodusAktivieren()
         Call ResetSubButtonsCheckedState()
+        ' While a plan window is open the mode stays, as ModusEditButton_Click refuses it.
+        If VerteilerplanManager.Instance.IsFensterOffen Then Exit Sub
         Me.ResetToEditModus()
     End Sub
 

@@ -158,7 +158,6 @@ Public Class ProjektdatenWindow
                 ' Edit a local copy and assign it back below. Without that assignment the edits
                 ' reach the project only if Benutzerdaten returns a shared reference.
                 With Benutzer
-                    .Firma = Me.TextBoxFirma.Text
                     .Strasse = Me.TextBoxStrasse.Text
                     .Hausnummer = Me.TextBoxHausnummer.Text
                     .PLZ = Me.TextBoxPLZ.Text
