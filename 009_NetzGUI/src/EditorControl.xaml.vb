@@ -946,7 +946,7 @@ Public Partial Class EditorControl
         NetzZeichnen()
     End Sub
 
-    Private Sub Messen(verteilung As clsVerteilung)
+    Private Sub Messen(verteilung As clsObjekt.IStrom)
         Try
             Dim dlg As dlgMessen = New dlgMessen With {.Verteilung = verteilung, .Owner = GetParentWindow()}
             Dim result As Boolean = dlg.ShowDialog().Value

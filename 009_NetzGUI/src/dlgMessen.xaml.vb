@@ -8,7 +8,7 @@ Partial Public Class dlgMessen
     Inherits System.Windows.Window
 
 #Region "Variablen"
-    Private _Verteilung As clsVerteilung
+    Private _Verteilung As clsObjekt.IStrom
     Private _vetreil As Object
     ''' <summary>
     ''' Index 0 is the neutral conductor N, and 1 to 3 are L1 to L3. The same colour per index is
@@ -56,8 +56,8 @@ Partial Public Class dlgMessen
         aCol(3) = Colors.Magenta
         aCol(0) = Colors.Blue
     End Sub
-    Public Property Verteilung() As clsVerteilung
-        Set(value As clsVerteilung)
+    Public Property Verteilung() As clsObjekt.IStrom
+        Set(value As clsObjekt.IStrom)
             _Verteilung = value
             Update()
         End Set

@@ -376,7 +376,7 @@ Partial Public Class dlgProjektExport
 
             ' The error is returned rather than thrown so that DoWork can set the row status and
             ' stop the loop.
-            If Not Projekt.AnlagenplanLaden(ExportAnlage.Anlage.AnlagenID, Netz, Projekt.DB) Then
+            If Not Projekt.AnlagenplanLaden(ExportAnlage.Anlage.ProjektID, Netz, Projekt.DB) Then
                 Return New Exception(String.Format(Anwendung.Translate("Fehler beim Laden des Projekts {0}"), ExportAnlage.AnlageQuelle))
             End If
             Return Nothing

@@ -9,10 +9,6 @@ Public Class PruefenZweig
     ''' Widerstand bei 70 °C bezogen auf 20 °C: 1 + 0,004 1/K · 50 K.
     ''' </summary>
     Private Const Faktor_70C As Double = 1.2R
-    ''' <summary>
-    ''' cos φ für den Spannungsfall, wenn er nicht bekannt ist (DIN VDE 0100-520 Anhang G).
-    ''' </summary>
-    Private Const CosPhi As Double = 0.8R
 
     Private ReadOnly Zweig As clsZweig
     Private ReadOnly _I(3) As Komplex
@@ -283,7 +279,7 @@ Public Class PruefenZweig
 
 #Region "Spannungsfall"
     ''' <summary>
-    ''' Spannungsfall der Leitung in % nach DIN VDE 0100-520 Anhang G mit cos φ = 0,8.
+    ''' Spannungsfall der Leitung in % aus ihrem Widerstand allein, wie im Spannungsfall-Werkzeug.
     ''' Methode 1: größter Zweigstrom aus dem Lastfluss; Methode 2: Strombegrenzung_out.
     ''' Drehstrom bezogen auf Un0, zwei Außenleiter (Hin- und Rückleiter) auf Un, ein Außenleiter
     ''' mit Rückleiter auf Un0.
@@ -298,7 +294,7 @@ Public Class PruefenZweig
         ElseIf Strombegrenzung_out.HasValue Then
             Strom = Strombegrenzung_out.Value
         End If
-        Dim Z As Double = Zweig.Leitung.Param_R * CosPhi + Zweig.Leitung.Param_X * Math.Sqrt(1 - CosPhi * CosPhi)
+        Dim Z As Double = Zweig.Leitung.Param_R
         With Zweig.Netz
             Select Case Zweig.Verschaltung.AnzahlAussenleiter
                 Case 3

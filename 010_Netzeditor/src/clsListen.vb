@@ -2262,12 +2262,12 @@ Public Class clsListen
         ''' <remarks></remarks>
         Public ReadOnly Property Col4_Abschaltzeit() As String
             Get
-                If _Knoten.PruefenVerteilung.Abschaltzeit < 0.01 Then
-                    Return "< 0.01 s"
-                ElseIf _Knoten.PruefenVerteilung.Abschaltzeit > 0 Then
-                    Return SyviNor.clsTools.FormatSignifikant(_Knoten.PruefenVerteilung.Abschaltzeit, 2, 0.001) & " s"
-                Else
+                If _Knoten.PruefenVerteilung.Abschaltzeit <= 0 Then
                     Return ""
+                ElseIf _Knoten.PruefenVerteilung.Abschaltzeit < 0.01 Then
+                    Return "< 0.01 s"
+                Else
+                    Return SyviNor.clsTools.FormatSignifikant(_Knoten.PruefenVerteilung.Abschaltzeit, 2, 0.001) & " s"
                 End If
             End Get
         End Property

@@ -17,7 +17,7 @@ Public Class clsNetzBefehle
     ''' itself after the event, so only changes written into the object count.
     ''' </summary>
     Public Event ObjektBearbeiten(ByVal ParamObjekt As IParam, ByRef ok As Boolean)
-    Public Event MessenAusfuehren(ByVal verteilung As clsVerteilung)
+    Public Event MessenAusfuehren(ByVal verteilung As clsObjekt.IStrom)
     Public Event EditiermodusAktivieren()
     ''' <summary>
     ''' Info is passed ByRef, so a handler may replace the array.
@@ -37,7 +37,7 @@ Public Class clsNetzBefehle
     Public Sub EventObjektMarkiert(ByVal MarkiertesObjekt As IParam)
         RaiseEvent ObjektMarkiert(MarkiertesObjekt)
     End Sub
-    Public Sub EventMessenAusfuehren(ByVal verteilung As clsVerteilung)
+    Public Sub EventMessenAusfuehren(ByVal verteilung As clsObjekt.IStrom)
         RaiseEvent MessenAusfuehren(verteilung)
     End Sub
     Public Sub EventEditiermodusAktivieren()
@@ -552,9 +552,9 @@ Public Class clsNetzBefehle
 
         Public Sub Execute(ByVal parameter As Object) Implements System.Windows.Input.ICommand.Execute
             Try
-                ' BezugsObjekt is converted to clsVerteilung for the event. Nothing passes
-                ' through; any other type fails the conversion and is reported with Befehl_ok
-                ' False.
+                ' BezugsObjekt is converted to clsObjekt.IStrom (Verbraucher, Verteilung) for the
+                ' event. Nothing passes through; any other type fails the conversion and is reported
+                ' with Befehl_ok False.
                 NetzBefehle.EventMessenAusfuehren(NetzBefehle.BezugsObjekt)
                 ok = True
             Catch ex As Exception

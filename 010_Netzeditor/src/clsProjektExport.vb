@@ -113,13 +113,13 @@ Public Class clsProjektExport
     End Function
 
     ''' <summary>
-    ''' Only the first project child whose Name1 equals VerteilerEbene1 is replaced; otherwise xa is
-    ''' appended. Errors are returned rather than thrown.
+    ''' Only the first board of the project whose Name equals VerteilerEbene1 is replaced; otherwise xa
+    ''' is appended. Errors are returned rather than thrown.
     ''' </summary>
     Private Function AnlageEinfuegen(xp As Xml.Linq.XElement, VerteilerEbene1 As String, xa As Xml.Linq.XElement) As System.Exception
         Try
-            Dim xaOld As Xml.Linq.XElement = (From el In xp.Elements(Def.Element_Projekt)
-                                              Where clsXDoc.GetAttributeString(el, Def.Property_Name1, Nothing) = VerteilerEbene1
+            Dim xaOld As Xml.Linq.XElement = (From el In xp.Elements(Def.Element_Anlage)
+                                              Where clsXDoc.GetAttributeString(el, Def.Property_Name, Nothing) = VerteilerEbene1
                                               Select el).FirstOrDefault
             If xaOld Is Nothing Then
                 xp.Add(xa)
@@ -1313,7 +1313,7 @@ Public Class clsProjektExport
                 ' ansonsten haben wir keine Id und gehen von 1 aus.
                 If UCase(Left(D(0), 3)) = "ID=" Then
                     id = Mid(D(0), 4)
-                    Name = Mid(Auftraggeber, Len(D(0)) + 1)
+                    Name = Trim(Mid(Auftraggeber, Len(D(0)) + 1))
                 Else
                     id = "1"
                     Name = Auftraggeber

@@ -127,9 +127,10 @@ Public Class clsZweig
     End Function
 
     ''' <summary>
-    ''' Nur Zweigelemente; eine zweite Leitung und ein zweiter Baustromverteiler sind nicht zulässig.
+    ''' Ein Zweig und Zweigelemente; eine zweite Leitung und ein zweiter Baustromverteiler sind nicht zulässig.
     ''' </summary>
     Public Function ObjektZulaessig(ByVal ClassID As enmClassID) As Boolean
+        If ClassID = enmClassID.Zweig Then Return True
         If Not clsETNetz.IstZweigElement(ClassID) OrElse ClassID = enmClassID.Leitung Then Return False
         Return ClassID <> enmClassID.Baustromverteiler OrElse FindClassObjekt(ClassID) Is Nothing
     End Function
