@@ -586,6 +586,7 @@ Public Class clsESB
 
         'Schritt 3b
         Dim R_PEEIKZPA As Double = KFI.clsSchaltung.Parallel(R_7aPE, Rs_EIKZPA)
+        Add("Rs_7aPE", "R'", "7aPE", "Ω", R_PEEIKZPA)
         ' R_7aPE in parallel with the body path, then R_7bPE in series.
         Dim R_R As Double = KFI.clsSchaltung.Reihe(R_PEEIKZPA, R_7bPE) 'Fehlt in Dokumentation
         Dim R_V As Double = KFI.clsSchaltung.Reihe(R_2T, R_147)        'Fehlt in Dokumentation

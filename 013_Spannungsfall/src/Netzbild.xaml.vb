@@ -533,7 +533,6 @@ Public Class Netzbild
         Anzeige_L1max.Wert = " = " & Format(L1max, "0.0") & " m"
         Anzeige_L2max.Wert = " = " & Format(L2max, "0.0") & " m"
 
-        I_Messgeraet.Value = Strom
         U_Messgeraet.Value = VerbSpannung
     End Sub
 

@@ -129,7 +129,8 @@ Public Class clsMessinstrumente
                     ' Only the 1000 A range gets extra text space.
                     .ExtraTextSpace = 2
                 End If
-                .Value = Math.Abs(Strom)
+                ' The needle reads the value already scaled to mA or A, so it matches the scale.
+                .Value = Math.Abs(CDbl(I_Messgeraet.Value))
             End If
         End With
     End Sub

@@ -129,6 +129,8 @@ Public Class BMK
             If TypeOf o Is Netzeditor.VerteilerObjekt Then
                 Dim v = CType(o, Netzeditor.VerteilerObjekt)
                 Dim parsed = v.ParseBMKs(anzahl)
+                ' Set once: the Status setter clears the error flags added below.
+                v.Status = Netzeditor.clsDef.enmObjektStatus.Undefiniert
 
                 For i = 0 To UBound(parsed)
                     If String.IsNullOrWhiteSpace(parsed(i)) Then
@@ -137,8 +139,6 @@ Public Class BMK
                     ElseIf toCount(parsed(i)) > 1 Then
                         v.AddFehler(Netzeditor.clsDef.FlagFehlerStatus.Fehler_BMK_NichtEindeutig)
                         errorCounter += 1
-                    Else
-                        v.Status = Netzeditor.clsDef.enmObjektStatus.Undefiniert
                     End If
                 Next
 

@@ -59,20 +59,6 @@ Public Class VAP_Befehle
         End Get
     End Property
 
-    Private _VAPObjektSelect As VAPObjektSelect
-    Public ReadOnly Property cmdVAPObjektSelect As VAPObjektSelect
-        Get
-            Return Me._VAPObjektSelect
-        End Get
-    End Property
-
-    Private _VAPObjektZurueckstellen As VAPObjektZurueckstellen
-    Public ReadOnly Property cmdVAPObjektZurueckstellen As VAPObjektZurueckstellen
-        Get
-            Return Me._VAPObjektZurueckstellen
-        End Get
-    End Property
-
     '+++ Methoden
     Public Sub New(p As VerteilerAufbauplan, wnd As VerteilerAufbauplanFenster)
         If p Is Nothing Then
@@ -84,8 +70,6 @@ Public Class VAP_Befehle
             Me._ElementLoeschen = New ElementLoeschen(Me)
             Me._VAPObjektHinzufuegen = New VAPObjektHinzufuegen(Me)
             Me._VerteilerfeldAutoAusrichten = New VerteilerfeldAutoAusrichten(Me)
-            Me._VAPObjektSelect = New VAPObjektSelect(Me)
-            Me._VAPObjektZurueckstellen = New VAPObjektZurueckstellen(Me)
         End If
     End Sub
 
@@ -162,8 +146,6 @@ Public Class VAP_Befehle
         Me._ElementBearbeiten.UpdateCanExecute()
         Me._VerteilerfeldAutoAusrichten.UpdateCanExecute()
         Me._ElementLoeschen.UpdateCanExecute()
-        Me._VAPObjektSelect.UpdateCanExecute()
-        Me._VAPObjektZurueckstellen.UpdateCanExecute()
     End Sub
 
     ''' <summary>
@@ -271,54 +253,6 @@ Public Class VAP_Befehle
                 DirectCast(Me._Befehle.VAPFenster.SelectedObjekt, VAP_Verteilerfeld).AutoAusrichtung()
                 ' The plan control is redrawn so that the new positions become visible.
                 Me._Befehle.VAPFenster.PlanCtrl.Refresh()
-            Catch ex As Exception
-                AppError.Message(ex, False)
-            End Try
-        End Sub
-    End Class
-
-    ''' <summary>
-    ''' Wählt das nächste Element des Aufbauplans aus (Tab); ohne Auswahl das erste.
-    ''' </summary>
-    Public Class VAPObjektSelect
-        Inherits TeamCommand
-        Private _Befehle As VAP_Befehle
-        Public Sub New(b As VAP_Befehle)
-            Me._Befehle = b
-        End Sub
-
-        Public Overrides Function CanExecute(parameter As Object) As Boolean
-            Return _Befehle.VAP.Elemente.Count > 0
-        End Function
-
-        Public Overrides Sub Execute(parameter As Object)
-            Try
-                Dim l As IList(Of Netzeditor.IVAP_Objekt) = _Befehle.VAP.Elemente
-                Me._Befehle.VAPFenster.SelectedObjekt = l((l.IndexOf(Me._Befehle.VAPFenster.SelectedObjekt) + 1) Mod l.Count)
-            Catch ex As Exception
-                AppError.Message(ex, False)
-            End Try
-        End Sub
-    End Class
-
-    ''' <summary>
-    ''' Stellt das ausgewählte Element hinter alle anderen (Bild ab).
-    ''' </summary>
-    Public Class VAPObjektZurueckstellen
-        Inherits TeamCommand
-        Private _Befehle As VAP_Befehle
-        Public Sub New(b As VAP_Befehle)
-            Me._Befehle = b
-        End Sub
-
-        Public Overrides Function CanExecute(parameter As Object) As Boolean
-            Dim o As Netzeditor.IVAP_Objekt = Me._Befehle.VAPFenster.SelectedObjekt
-            Return o IsNot Nothing AndAlso _Befehle.VAP.Contains(o)
-        End Function
-
-        Public Overrides Sub Execute(parameter As Object)
-            Try
-                Me._Befehle.VAP.Zurueckstellen(Me._Befehle.VAPFenster.SelectedObjekt)
             Catch ex As Exception
                 AppError.Message(ex, False)
             End Try

@@ -290,15 +290,6 @@ Public Class VerteilerAufbauplan
     Private Sub NotifyPropertyChanged(ByVal prop As String)
         RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(prop))
     End Sub
-    ''' <summary>
-    ''' Stellt das Element an den Anfang der Liste, sodass es hinter allen anderen gezeichnet wird.
-    ''' </summary>
-    Public Sub Zurueckstellen(ByVal o As Netzeditor.IVAP_Objekt)
-        If _elements.Remove(o) Then
-            _elements.Insert(0, o)
-            NotifyPropertyChanged("Elemente")
-        End If
-    End Sub
     Public Function Contains(ByVal o As Netzeditor.IVAP_Objekt) As Boolean
         If o Is Nothing Then Return False
         Return _elements.Contains(o)

@@ -104,7 +104,6 @@ Class VerteilerAufbauplanFenster
         _Projekt = projekt
         Me.PlanCtrl.VAP = p
         _Befehle = New VAP_Befehle(p, Me)
-        Me.PlanCtrl.DataContext = _Befehle
 
         ' These handlers keep the tree and drawing in step with changes made outside this window,
         ' for example through the dialogs.
