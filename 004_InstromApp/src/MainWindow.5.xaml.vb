@@ -631,7 +631,8 @@ Partial Public Class MainWindow
     ''' and button status set before it.
     ''' </summary>
     Private Sub ResetToEditModus()
-        EditorModus = InstromKernel.EditorModus.Bearbeiten
+        ' While a plan window is open the mode stays, as ModusEditButton_Click refuses it.
+        If Not VerteilerplanManager.Instance.IsFensterOffen Then EditorModus = InstromKernel.EditorModus.Bearbeiten
         EditorCustomControl.EditorModus = EditorModus
 
         ResetSubButtonsCheckedState()
@@ -644,8 +645,6 @@ Partial Public Class MainWindow
 
     Private Sub OnEditiermodusAktivieren()
         Call ResetSubButtonsCheckedState()
-        ' While a plan window is open the mode stays, as ModusEditButton_Click refuses it.
-        If VerteilerplanManager.Instance.IsFensterOffen Then Exit Sub
         Me.ResetToEditModus()
     End Sub
 
