@@ -80,6 +80,7 @@ namespace Verbraucher
 		public bool InitTiteliste()
 		{
 			string sql = "Select distinct ID, NAME From VERBRAUCHER order by ID";
+			OleDbDataReader reader = null;
 
 			try
 			{
@@ -87,7 +88,7 @@ namespace Verbraucher
 				Titelliste = new Dictionary<int, string>();
 
 				//''Datensätze holen 
-				OleDbDataReader reader = DB.GetDataReader(sql);
+				reader = DB.GetDataReader(sql);
 
 				while (reader.Read())
 				{
@@ -105,6 +106,13 @@ namespace Verbraucher
 			{
 				AppError.Message(ex, sql, false);
 				return false;
+			}
+			finally
+			{
+				if (reader != null)
+				{
+					reader.Close();
+				}
 			}
 		}
 
