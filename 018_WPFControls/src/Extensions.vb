@@ -70,22 +70,22 @@ Public Module Extensions
         ' ArcTo can take two arcs between the same end points, and this flag picks the longer one
         ' for sweeps beyond 180°.
         Dim isLargeArc As Boolean = System.Math.Abs(sweepDeg) > 180
-        ' A negative sweep maps to 0 (Counterclockwise), any other to 1 (Clockwise). The y axis
+        ' A negative sweep runs counterclockwise, any other clockwise. The y axis
         ' points down, so clockwise is as seen on screen.
-        Dim direction As SweepDirection = CType(If(sweepDeg < 0, 0, 1), SweepDirection)
-        Dim x As Point
-        Dim y As Point
+        Dim direction As SweepDirection = If(sweepDeg < 0, SweepDirection.Counterclockwise, SweepDirection.Clockwise)
+        Dim startPoint As Point
+        Dim endPoint As Point
         Dim arcGeometry As StreamGeometry
 
         ' A point on the ellipse is the centre plus cos·halfW and sin·halfH. For Rect(0,0,100,50)
         ' at 0° this is (100,25), and at 90° it is (50,50).
-        x = New Point(rct.X + halfW + Math.Cos(radStart) * halfW, rct.Y + halfH + Math.Sin(radStart) * halfH)
-        y = New Point(rct.X + halfW + Math.Cos(radStart + radSweep) * halfW, rct.Y + halfH + Math.Sin(radStart + radSweep) * halfH)
+        startPoint = New Point(rct.X + halfW + Math.Cos(radStart) * halfW, rct.Y + halfH + Math.Sin(radStart) * halfH)
+        endPoint = New Point(rct.X + halfW + Math.Cos(radStart + radSweep) * halfW, rct.Y + halfH + Math.Sin(radStart + radSweep) * halfH)
         arcGeometry = New StreamGeometry
         Using path As StreamGeometryContext = arcGeometry.Open
             ' The figure is open and unfilled, so the arc renders as a stroke.
-            path.BeginFigure(x, False, False)
-            path.ArcTo(y, New Size(halfW, halfH), 0, isLargeArc, direction, True, False)
+            path.BeginFigure(startPoint, False, False)
+            path.ArcTo(endPoint, New Size(halfW, halfH), 0, isLargeArc, direction, True, False)
         End Using
         Return New GeometryDrawing With {.Geometry = arcGeometry}
     End Function
