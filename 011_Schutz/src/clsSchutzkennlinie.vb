@@ -271,18 +271,18 @@ Public Class clsSchutzkennlinie
 
         Try
             intRow = 0
-            For Each Strom_struc_max As stcStuetzpunkt In Stuezpunkte_min
+            For Each Strom_struc_min As stcStuetzpunkt In Stuezpunkte_min
                 ReDim Preserve udtKennlinie.S_min.dblX(intRow)
                 ReDim Preserve udtKennlinie.S_min.dblY(intRow)
                 ReDim Preserve udtKennlinie.S_min.dblQ(intRow)
                 ReDim Preserve udtKennlinie.p_min(intRow)
                 udtKennlinie.p_min(intRow).blnX = True
                 udtKennlinie.p_min(intRow).blnY = True
-                udtKennlinie.p_min(intRow).dblIp = Strom_struc_max.I
-                udtKennlinie.p_min(intRow).dblT = Strom_struc_max.t
+                udtKennlinie.p_min(intRow).dblIp = Strom_struc_min.I
+                udtKennlinie.p_min(intRow).dblT = Strom_struc_min.t
                 ' Log10 gives negative infinity for 0 and NaN for negative values; neither throws.
-                udtKennlinie.S_min.dblY(intRow) = Math.Log10(Strom_struc_max.t)
-                udtKennlinie.S_min.dblX(intRow) = Math.Log10(Strom_struc_max.I)
+                udtKennlinie.S_min.dblY(intRow) = Math.Log10(Strom_struc_min.t)
+                udtKennlinie.S_min.dblX(intRow) = Math.Log10(Strom_struc_min.I)
 
                 If intRow = 0 Then
                     udtKennlinie.S_min.dblQ(0) = 0
@@ -300,17 +300,17 @@ Public Class clsSchutzkennlinie
             Interpolation(udtKennlinie.S_min)
 
             intRow = 0
-            For Each Strom_struc_min As stcStuetzpunkt In Stuezpunkte_max
+            For Each Strom_struc_max As stcStuetzpunkt In Stuezpunkte_max
                 ReDim Preserve udtKennlinie.S_max.dblX(intRow)
                 ReDim Preserve udtKennlinie.S_max.dblY(intRow)
                 ReDim Preserve udtKennlinie.S_max.dblQ(intRow)
                 ReDim Preserve udtKennlinie.p_max(intRow)
                 udtKennlinie.p_max(intRow).blnX = True
                 udtKennlinie.p_max(intRow).blnY = True
-                udtKennlinie.p_max(intRow).dblIp = Strom_struc_min.I
-                udtKennlinie.p_max(intRow).dblT = Strom_struc_min.t
-                udtKennlinie.S_max.dblY(intRow) = Math.Log10(Strom_struc_min.t)
-                udtKennlinie.S_max.dblX(intRow) = Math.Log10(Strom_struc_min.I)
+                udtKennlinie.p_max(intRow).dblIp = Strom_struc_max.I
+                udtKennlinie.p_max(intRow).dblT = Strom_struc_max.t
+                udtKennlinie.S_max.dblY(intRow) = Math.Log10(Strom_struc_max.t)
+                udtKennlinie.S_max.dblX(intRow) = Math.Log10(Strom_struc_max.I)
 
                 If intRow = 0 Then
                     udtKennlinie.S_max.dblQ(0) = 0
