@@ -20,10 +20,7 @@ Public Class Temperaturfaktor
                 Return _UmgTemp
             End Get
         End Property
-        ''' <summary>
-        ''' The property is named bx but returns the factor passed as tempFaktor.
-        ''' </summary>
-        Public ReadOnly Property bx As Double
+        Public ReadOnly Property TempFaktor As Double
             Get
                 Return _TempFaktor
             End Get

@@ -23,7 +23,7 @@ namespace Strombelastbarkeit.Controls
             List<Kabel.Strombelastbarkeit> werte = bd.RefVA == null ? null : DatenManager.Instance.GetStrombelastbarkeiten(bd.RefVA, bd.Leitungsbauart, bd.Betriebsart);
             faktoren = faktoren == null ? new List<Temperaturfaktor>() : faktoren.OrderBy(o => o.Umgebungstemperatur).ToList();
             TabellenAnsicht.Fuellen(Tabelle, faktoren.Select(o => o.Umgebungstemperatur + " °C").ToList(), querschnitte,
-                (s, q) => TabellenAnsicht.Imax30(werte, q) * faktoren[s].bx,
+                (s, q) => TabellenAnsicht.Imax30(werte, q) * faktoren[s].TempFaktor,
                 faktoren.FindIndex(o => o.Umgebungstemperatur == (int)bd.Umgebungstemperatur), bd.Querschnitt);
         }
     }
