@@ -219,12 +219,12 @@ namespace Strombelastbarkeit
 
             // The circuit counts offered depend on the selected arrangement. Without an
             // arrangement the combo is emptied and disabled.
-            int idOld = ((Anordnung)((ComboBoxItem)AnordnungComboBox.SelectedItem).Tag).ID;
+            int anordnungID = ((Anordnung)((ComboBoxItem)AnordnungComboBox.SelectedItem).Tag).ID;
             int value = -1;
             if (cbAnzahlStromkreise.SelectedIndex != -1) value = (int)cbAnzahlStromkreise.SelectedValue;
 
 
-            cbAnzahlStromkreise.ItemsSource = DatenManager.Instance.KabelDB.GetAnzahlStromkreise(idOld);
+            cbAnzahlStromkreise.ItemsSource = DatenManager.Instance.KabelDB.GetAnzahlStromkreise(anordnungID);
             cbAnzahlStromkreise.IsEnabled = true;
 
             if (value != -1)
@@ -545,7 +545,7 @@ namespace Strombelastbarkeit
         {
             // The entered current defines the minimum cross-section directly. Compute then runs
             // the cross-section mode path, which repeats this lookup with freshly fetched factors.
-            berechnungsDaten.StromVorgabe = (double)StromPhyUpDown.Value;
+            berechnungsDaten.StromVorgabe = StromPhyUpDown.Value;
             berechnungsDaten.Querschnitt = DatenManager.Instance.GetMinQuerschnittFromBelastung(this.berechnungsDaten);
             Compute();
         }
