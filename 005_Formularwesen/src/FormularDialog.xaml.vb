@@ -732,7 +732,7 @@ Public Class FormularDialog : Inherits System.Windows.Window : Implements System
 
         Public Overrides Property PageSize() As Size
             Get
-                Return CType(_pageSize, Size)
+                Return _pageSize
             End Get
             Set(ByVal value As Size)
                 _pageSize = value

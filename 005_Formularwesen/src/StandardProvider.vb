@@ -304,10 +304,10 @@ Public Class StandardProvider
             ' Prüfen ob es sich um ein Verteilerobjekt handelt
             If TypeOf obj Is Netzeditor.VerteilerObjekt AndAlso obj.IstZweigObjekt Then
                 Dim vkObj = CType(obj, Netzeditor.VerteilerObjekt)
-                Dim lbmk As String = Nothing
+                Dim bez As String = Nothing
                 Dim sdaten As String = Nothing
                 Dim anzahl As Double
-                If vkObj.StuecklisteDaten_mit_Menge(lbmk, sdaten, anzahl) Then
+                If vkObj.StuecklisteDaten_mit_Menge(bez, sdaten, anzahl) Then
                     ' Dann die liste nach diesen Daten abklopfen
                     Dim gefunden = False
                     For Each element In stueckListe
@@ -315,13 +315,13 @@ Public Class StandardProvider
                         ' their quantities add up. Two objects with the same key and quantities 1
                         ' and 2 give one entry with 3. The search is linear, so cost grows with
                         ' the square of the distinct entries.
-                        If element.Daten = sdaten AndAlso element.Bezeichnung = lbmk AndAlso element.ClassID = vkObj.ClassID Then
+                        If element.Daten = sdaten AndAlso element.Bezeichnung = bez AndAlso element.ClassID = vkObj.ClassID Then
                             element.AnzahlMenge += anzahl
                             gefunden = True
                             Exit For
                         End If
                     Next
-                    If Not gefunden Then stueckListe.Add(New Netzeditor.clsListen.clsStueckListeEintrag(vkObj.ClassID, lbmk, sdaten, anzahl))
+                    If Not gefunden Then stueckListe.Add(New Netzeditor.clsListen.clsStueckListeEintrag(vkObj.ClassID, bez, sdaten, anzahl))
                 End If
             End If
         Next
