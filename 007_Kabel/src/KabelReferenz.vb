@@ -392,7 +392,7 @@ Public Class KabelReferenz
                 Dim bild As String = DB.StringAuslesen(DR, 2, "")
                 Dim erl As String = DB.StringAuslesen(DR, 3, "")
                 Dim erl2 As String = DB.StringAuslesen(DR, 4, "")
-                Dim bz As String = DB.IntegerAuslesen(DR, 5).Value
+                Dim bz As Integer = DB.IntegerAuslesen(DR, 5).Value
                 RefVAList.Add(New RefVerlegeart(ID, Bez, erl, erl2, bild, bz))
             End While
 

@@ -418,7 +418,6 @@ Public Class clsKabelDB
             DBReader = DB.GetDataReader(SQL, TempParameterListe)
 
             While DBReader.Read()
-                Dim v As Type = DBReader(0).GetType
                 Bauart.BauartID = clsDatabase.StringAuslesen(DBReader, 0, "")
                 Bauart.Bezeichnung = clsDatabase.StringAuslesen(DBReader, 1, "")
                 Bauart.Erlaeuterung = clsDatabase.StringAuslesen(DBReader, 2, "")
