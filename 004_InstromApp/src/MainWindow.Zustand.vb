@@ -67,7 +67,7 @@ Partial Public Class MainWindow
 
     ' If the protection service cannot be initialised, the process ends and the cable data is
     ' never loaded.
-    If Not Schutz.clsSchutzService.GetInstanz.Init("D",
+    If Not Schutz.clsSchutzService.GetInstanz.Init(Anwendung.Land_SchutzDB,
                                                 InstromKernel.Anwendung.Sicherungstypen,
                                                 True) Then
 
@@ -78,7 +78,7 @@ Partial Public Class MainWindow
     'Kabeldaten Laden
     Kabel.KabelReferenz.Laden(Anwendung.KabelDatenbank,
                                   Anwendung.Gruppendatei,
-                                  Anwendung.Benutzer, Anwendung.Passwort, "D")
+                                  Anwendung.Benutzer, Anwendung.Passwort, Anwendung.Land_KabelDB)
 
   End Sub
 
@@ -92,7 +92,7 @@ Partial Public Class MainWindow
       'Titelleiste veranpassen
       Dim s As String = _projektVerwaltung.ProjektDateiname.Substring(_projektVerwaltung.ProjektDateiname.LastIndexOf("\") + 1)
       ' Keeps the part after the last backslash and drops its last four characters, e.g.
-      ' "C:\Daten\Werk1.xyz" gives "Werk1".
+      ' "C:\Daten\Werk1.mdb" gives "Werk1".
       s = s.Substring(0, s.Length - 4 )
       Me.Title = Me.Title + "     " + s
     End If

@@ -309,7 +309,7 @@ Public Class clsProjektverwaltung
     Public Sub SaveProjektFile(ByVal ProjektDateiname_alt As String, ByVal ProjektDateiname_neu As String)
         Dim doSave As Boolean = False
         Dim createBackupFile As Boolean = False
-        ' For C:\P\Haus.xyz the conversion backup is C:\P\Haus.convert.<Extension_BackupFile>.
+        ' For C:\P\Haus.mdb the conversion backup is C:\P\Haus.convert.<Extension_BackupFile>.
         Dim BackupFileNameExtension As String = ".convert." & Anwendung.Extension_BackupFile
         If Not IsProjectConverted Then
             doSave = True

@@ -391,7 +391,7 @@ Public Class Anwendung
             ' Folders and databases are set up before the resources object is created and before
             ' settings are read from the INI file in the working folder.
             If CheckDatenPath() Then
-                Resources = New clsResourcen(Modul_epINSTROM, Sprache, False)
+                Resources = New clsResourcen(Modul_epINSTROM, Sprache, IsEntwicklungsmodus)
 
                 ' A data path warning from the start parameter is held back until here, so it
                 ' appears with the translated title and the given owner.
@@ -660,7 +660,7 @@ Public Class Anwendung
     End Function
 
     ''' <summary>
-    ''' The backup stays next to the project: "Anlage.xyz" becomes "Anlage.bak". Empty input gives
+    ''' The backup stays next to the project: "Anlage.mdb" becomes "Anlage.bak". Empty input gives
     ''' Nothing.
     ''' </summary>
     Public Shared Function ProjektBackupFileName(ByVal DateiName As String) As String
@@ -1308,10 +1308,10 @@ Public Class Anwendung
 
             FileArray = Directory.GetFiles(QuellPfad)
 
-            Dim Progressmax As Integer = FileArray.GetLowerBound(0)
+            Dim ersterIndex As Integer = FileArray.GetLowerBound(0)
 
             Dim ZeichenFile As FileInfo
-            For cpt = Progressmax To FileArray.GetUpperBound(0)
+            For cpt = ersterIndex To FileArray.GetUpperBound(0)
                 ZeichenFile = New FileInfo(FileArray(cpt))
                 QuellDatei = FileArray(cpt)
                 ZielDatei = ZielPfad + "\" + ZeichenFile.Name

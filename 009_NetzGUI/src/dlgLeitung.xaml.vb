@@ -464,7 +464,7 @@ Public Class dlgLeitung
 
             ' Opened here and closed in Unloaded. All fill methods need it, which is why Compute
             ' waits for IsLoaded.
-            KabelDB = New clsKabelDB(Anwendung.KabelDatenbank, Anwendung.Gruppendatei, Anwendung.Benutzer, Anwendung.Passwort, "D", True)
+            KabelDB = New clsKabelDB(Anwendung.KabelDatenbank, Anwendung.Gruppendatei, Anwendung.Benutzer, Anwendung.Passwort, Anwendung.Land_KabelDB, True)
             UmgTempCombo.ItemsSource = KabelDB.GetUmgebungstemperaturen
 
             ' The handlers bound in BindEventHandler are not attached yet, so these selections do

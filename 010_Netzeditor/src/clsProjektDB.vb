@@ -1350,7 +1350,7 @@ Public Class clsProjektDB
 #Region "Leitung"
     Public Shared Function OpenKabelDB() As Boolean
         Try
-            KabelDB = New clsKabelDB(Anwendung.KabelDatenbank, Anwendung.Gruppendatei, Anwendung.Benutzer, Anwendung.Passwort, "D", True)
+            KabelDB = New clsKabelDB(Anwendung.KabelDatenbank, Anwendung.Gruppendatei, Anwendung.Benutzer, Anwendung.Passwort, Anwendung.Land_KabelDB, True)
             Return True
         Catch ex As Exception
             AppError.Message(ex)
