@@ -40,11 +40,11 @@ Partial Public Class AnlagenImport
         _projektVerwaltung = projektVerwaltung
         _DB_Quelle = DB_Quelle
         ' Liste mit allen vorhanden Anlagen aufbauen
-        Dim x As New List(Of clsAnlage)
+        Dim anlagenListe As New List(Of clsAnlage)
         ' The list comes back sorted by name and is copied into the observable collection once, so
         ' later changes in the source database are not shown.
-        clsAnlage.AnlagenListe(DB_Quelle, Nothing, x, clsAnlage.enmSortierNach.Bezeichnung)
-        For Each a As clsAnlage In x
+        clsAnlage.AnlagenListe(DB_Quelle, Nothing, anlagenListe, clsAnlage.enmSortierNach.Bezeichnung)
+        For Each a As clsAnlage In anlagenListe
             _anlagen.Add(a)
         Next
 

@@ -318,7 +318,6 @@ Partial Public Class MainWindow
                 EditorCustomControl.Zoom = _zoomValue
             Else
                 'Platz der EditorCustomControl
-                Dim _editorRenderSize As Size = EditorCustomControl.DesiredSize()
                 Dim _editorSize As Double = EditorControl.ActualWidth
                 ' Visible width over plan width plus 50; for example, 900 over a plan 250 wide
                 ' gives 900 / 300 = 3.0.
@@ -537,8 +536,6 @@ Partial Public Class MainWindow
 
 
     Private Sub InfoButton_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles InfoButton.Click
-        Dim infoToggle As Global.System.Windows.Controls.Primitives.ToggleButton = DirectCast(sender, Global.System.Windows.Controls.Primitives.ToggleButton)
-
         ' The info toggle reuses the splitter's double-click handler, so that handler must accept
         ' Nothing for both sender and e.
         GridSplitterInfo_MouseDoubleClick(Nothing, Nothing)

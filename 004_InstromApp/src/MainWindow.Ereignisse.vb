@@ -510,7 +510,7 @@ Partial Public Class MainWindow
                         optionen.ClassID = enmClassID.Baustromverteiler
                         imageDrawing = clsSymbole.Symbol(optionen)
                     Case enmClassID.Verbraucher
-                        optionen.SymbolID = 999
+                        optionen.SymbolID = enmVerbraucherSymbol.Dummy
                         optionen.ClassID = enmClassID.Verbraucher
                         imageDrawing = clsSymbole.Symbol(optionen)
                     ' Tags without a symbol return before anything is added, so no drag starts and

@@ -827,9 +827,9 @@ Partial Public Class MainWindow
             ' since each Remove shifts the rest forward.
             While (cm.Items.Count > 0)
                 'Lösen erzwingen 
-                Dim e As Object = cm.Items.Item(0)
-                cm.Items.Remove(e)
-                MenuBearbeiten.Items.Add(e)
+                Dim eintrag As Object = cm.Items.Item(0)
+                cm.Items.Remove(eintrag)
+                MenuBearbeiten.Items.Add(eintrag)
             End While
         End If
     End Sub
@@ -859,16 +859,16 @@ Partial Public Class MainWindow
         If Liste.Count = 0 Then Exit Sub
 
         For i As Integer = Liste.Count - 1 To 0 Step -1
-            Dim sender As New MenuItem
+            Dim eintrag As New MenuItem
             ' The list is walked from its end, so the last stored file gets number 1. With 3
             ' entries, i=2 gives "1" and i=0 gives "3". Underscores become hyphens because WPF
             ' reads "_" in a header as an access-key marker and would hide it.
-            sender.Header = CStr(Liste.Count - i) & " " & _
+            eintrag.Header = CStr(Liste.Count - i) & " " & _
                             Replace(ProjektListe.GetShortFileName(Liste.Item(i), 50), "_", "-")
             ' The full path goes in Tag. MenuProjekt_ProjektLaden_Click reads it back from there.
-            sender.Tag = Liste.Item(i)
-            AddHandler sender.Click, AddressOf MenuProjekt_ProjektLaden_Click
-            MenuProjektliste.Items.Add(sender)
+            eintrag.Tag = Liste.Item(i)
+            AddHandler eintrag.Click, AddressOf MenuProjekt_ProjektLaden_Click
+            MenuProjektliste.Items.Add(eintrag)
         Next
     End Sub
 

@@ -125,24 +125,24 @@ Public Class dlgFolderBrowser
         ' TreeView löschen
         Me.tvFolders.Items.Clear()
         ' neuen Knoten erzeugen
-        Dim TreeView As Controls.TreeViewItem = New Controls.TreeViewItem
+        Dim wurzelKnoten As Controls.TreeViewItem = New Controls.TreeViewItem
         ' neuen Knoten die selektierte Festplatte zuweisen
-        TreeView.Header = Drive.RootDirectory
-        TreeView.Items.Add("*")
+        wurzelKnoten.Header = Drive.RootDirectory
+        wurzelKnoten.Items.Add("*")
         ' TreeView mit dem neuen Knoten füllen
-        Me.tvFolders.Items.Add(TreeView)
+        Me.tvFolders.Items.Add(wurzelKnoten)
         ' Content sortieren
         Me.tvFolders.Items.SortDescriptions.Add(New System.ComponentModel.SortDescription("Header.Name", System.ComponentModel.ListSortDirection.Ascending))
         ' Neuen Knoten expandieren
         Try
             ' Expanding raises the Expanded handler, which loads the first folder level.
-            TreeView.IsExpanded = True
+            wurzelKnoten.IsExpanded = True
         Catch ex As Exception
         End Try
 
         ' Selecting the root sets the title and enables OK, so the drive root itself can be
         ' chosen.
-        TreeView.IsSelected = True
+        wurzelKnoten.IsSelected = True
         Me.tvFolders.UpdateLayout()
     End Sub
 

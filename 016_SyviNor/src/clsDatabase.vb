@@ -579,7 +579,7 @@ Public Class clsDatabase
         End Try
     End Function
 
-    ' gibt zurueck, auch wenn das Feld zu kurz ist (also eine ExceptionxError ausloest)
+    ' gibt zurueck, auch wenn das Feld zu kurz ist (also eine Exception ausloest)
     Public Shared Function CharAuslesen(ByVal Reader As OleDbDataReader, ByVal FieldName As String, ByVal NullValue As Char) As Char
         Try
             ' Unknown field names make GetOrdinal throw, and that is reported here with the field
@@ -613,7 +613,7 @@ Public Class clsDatabase
         End Try
     End Function
 
-    ' gibt zurueck, auch wenn das Feld zu kurz ist (also eine ExceptionxError ausloest)
+    ' gibt zurueck, auch wenn das Feld zu kurz ist (also eine Exception ausloest)
     Public Shared Function CharAuslesen(ByVal Reader As OleDbDataReader, ByVal ord As Integer, ByVal NullValue As Char) As Char
         Try
             If Reader.IsDBNull(ord) Then Return NullValue
