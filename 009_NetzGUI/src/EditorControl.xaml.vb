@@ -429,12 +429,12 @@ Public Partial Class EditorControl
 
                 Dim objekt As clsObjekt = Nothing
                 Dim position As Short
-                Dim obj As Boolean = False
+                Dim objektGetroffen As Boolean = False
                 ' No hit test in print-area mode, so an object under the pointer never stops a
                 ' frame from starting there.
                 If EditorModus <> EditorModus.Druckbereich Then
-                    obj = _net.NetzBefehle.GetObjekt(CInt(pt.X), CInt(pt.Y), objekt, position)
-                    If Not obj Then objekt = Nothing
+                    objektGetroffen = _net.NetzBefehle.GetObjekt(CInt(pt.X), CInt(pt.Y), objekt, position)
+                    If Not objektGetroffen Then objekt = Nothing
                 End If
 
                 If EditorModus = EditorModus.Druckbereich Then
@@ -584,8 +584,6 @@ Public Partial Class EditorControl
     ''' pending drag and any frame selection but leaves an active drag running.
     ''' </summary>
     Private Sub InteractionScrollViewer_LostMouseCapture(sender As Object, e As System.Windows.Input.MouseEventArgs)
-        Dim pt As Point = New Point((e.GetPosition(InteractionScrollViewer).X + InteractionScrollViewer.HorizontalOffset) / _editorCanvas.Zoom, (e.GetPosition(InteractionScrollViewer).Y + InteractionScrollViewer.VerticalOffset) / _editorCanvas.Zoom)
-
         InteractionScrollViewer.Cursor = Cursors.Arrow
 
         _prepareForDragging = False
@@ -766,7 +764,7 @@ Public Partial Class EditorControl
                 Case Input.Key.D0
                     If System.Windows.Input.Keyboard.Modifiers = System.Windows.Input.ModifierKeys.Control Then
                         ' Ctrl+0 returns to the initial zoom of 0.5.
-                        Zoom = 0.5
+                        Zoom = EditorCanvas.INITIALZOOMFACTOR
                     End If
 
                 Case Input.Key.X
@@ -949,7 +947,7 @@ Public Partial Class EditorControl
     Private Sub Messen(verteilung As clsObjekt.IStrom)
         Try
             Dim dlg As dlgMessen = New dlgMessen With {.Verteilung = verteilung, .Owner = GetParentWindow()}
-            Dim result As Boolean = dlg.ShowDialog().Value
+            dlg.ShowDialog()
         Catch ex As Exception
         End Try
     End Sub
@@ -1044,7 +1042,7 @@ Public Partial Class EditorControl
     Public Sub Reset()
         InteractionScrollViewer.ScrollToHorizontalOffset(0)
         InteractionScrollViewer.ScrollToVerticalOffset(0)
-        Zoom = 0.5
+        Zoom = EditorCanvas.INITIALZOOMFACTOR
         _leftMouseButtonDownPosition = New Point()
     End Sub
 

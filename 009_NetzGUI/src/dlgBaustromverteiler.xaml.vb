@@ -223,9 +223,9 @@ Partial Public Class dlgBaustromverteiler
         With _Baustromverteiler.Verbraucher.Verschaltung
 
             ' Param_Leiter is a bit mask: 1 = L1, 2 = L2, 4 = L3. For example, 5 checks L1 and L3.
-            CheckBoxL1.IsChecked = (.Param_Leiter And 1) > 0
-            CheckBoxL2.IsChecked = (.Param_Leiter And 2) > 0
-            CheckBoxL3.IsChecked = (.Param_Leiter And 4) > 0
+            CheckBoxL1.IsChecked = (.Param_Leiter And clsVerschaltung.LeiterFlags.L1) > 0
+            CheckBoxL2.IsChecked = (.Param_Leiter And clsVerschaltung.LeiterFlags.L2) > 0
+            CheckBoxL3.IsChecked = (.Param_Leiter And clsVerschaltung.LeiterFlags.L3) > 0
             RadioButtonNPE.IsChecked = (.Param_PEN = clsVerschaltung.enmPEN.N_PE)
             RadioButtonPE.IsChecked = (.Param_PEN = clsVerschaltung.enmPEN.PE)
             RadioButtonPEN.IsChecked = (.Param_PEN = clsVerschaltung.enmPEN.PEN)

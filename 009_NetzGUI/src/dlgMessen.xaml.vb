@@ -303,7 +303,7 @@ Partial Public Class dlgMessen
         Dim x As Double, y As Double
 
         Try
-            Dim blnTestStr As Boolean = True
+            Dim blnKurvenKonstant As Boolean = True
             For intPhase As Integer = 0 To 3
                 'zunächst t:=x
                 i = 0
@@ -336,14 +336,14 @@ Partial Public Class dlgMessen
                     x = x + cXStep
                     i = i + 1
 
-                    ' blnTestStr stays True only if every sample of every phase is equal, for
+                    ' blnKurvenKonstant stays True only if every sample of every phase is equal, for
                     ' example when all magnitudes are zero. The Y axis is then fixed to ±100 so it
                     ' still has a span.
-                    If aoWerte(intPhase).y.Max <> aoWerte(intPhase).y.Min Then blnTestStr = False
+                    If aoWerte(intPhase).y.Max <> aoWerte(intPhase).y.Min Then blnKurvenKonstant = False
 
                 Loop
             Next
-            If blnTestStr Then
+            If blnKurvenKonstant Then
                 Me.DiagrammKurven.AutoSkalierungY = WPFControls.Diagramm.enmAutoScale.Keine
                 Me.DiagrammKurven.Phys_y_min = -100
                 Me.DiagrammKurven.Phys_y_max = +100

@@ -267,18 +267,18 @@ Partial Public Class dlgProjektExport
         If ProjektExport.NeueDatei Then
             TextBlockProgress.Text = Anwendung.Translate("Neue Exportdatei")
 
-            Dim ScreenName As New Microsoft.Win32.SaveFileDialog()
-            ScreenName.Title = Anwendung.Translate("Neue Exportdatei")
-            ScreenName.Filter = clsProjektExport.Def.MeineBezeichnung & " |*" & clsProjektExport.Def.Extension
+            Dim DateiDialog As New Microsoft.Win32.SaveFileDialog()
+            DateiDialog.Title = Anwendung.Translate("Neue Exportdatei")
+            DateiDialog.Filter = clsProjektExport.Def.MeineBezeichnung & " |*" & clsProjektExport.Def.Extension
 
             If String.IsNullOrEmpty(DefaultFileName) Then
                 ' Replace is case-sensitive here, so a project file ending in ".MDB" keeps that
                 ' text in the suggested name.
-                ScreenName.FileName = Replace(Path.GetFileName(clsProjekt.ProjektDateiname), ".mdb", clsProjektExport.Def.Extension)
-                ScreenName.InitialDirectory = Anwendung.Exportpfad
+                DateiDialog.FileName = Replace(Path.GetFileName(clsProjekt.ProjektDateiname), ".mdb", clsProjektExport.Def.Extension)
+                DateiDialog.InitialDirectory = Anwendung.Exportpfad
 
-                Ok = ScreenName.ShowDialog.Value
-                ProjektExport.DateinameZiel = ScreenName.FileName
+                Ok = DateiDialog.ShowDialog.Value
+                ProjektExport.DateinameZiel = DateiDialog.FileName
             Else
                 Ok = True
                 ProjektExport.DateinameZiel = DefaultFileName
@@ -287,16 +287,16 @@ Partial Public Class dlgProjektExport
         Else
             TextBlockProgress.Text = String.Format(Anwendung.Translate("Vorhandene Exportdatei"))
 
-            Dim ScreenName As New Microsoft.Win32.OpenFileDialog()
-            ScreenName.Title = Anwendung.Translate("Vorhandene Exportdatei")
-            ScreenName.Filter = clsProjektExport.Def.MeineBezeichnung & " |*" & clsProjektExport.Def.Extension
+            Dim DateiDialog As New Microsoft.Win32.OpenFileDialog()
+            DateiDialog.Title = Anwendung.Translate("Vorhandene Exportdatei")
+            DateiDialog.Filter = clsProjektExport.Def.MeineBezeichnung & " |*" & clsProjektExport.Def.Extension
 
             If String.IsNullOrEmpty(DefaultFileName) Then
-                ScreenName.InitialDirectory = Anwendung.Exportpfad
-                ScreenName.Multiselect = False
+                DateiDialog.InitialDirectory = Anwendung.Exportpfad
+                DateiDialog.Multiselect = False
 
-                Ok = ScreenName.ShowDialog.Value
-                ProjektExport.DateinameZiel = ScreenName.FileName
+                Ok = DateiDialog.ShowDialog.Value
+                ProjektExport.DateinameZiel = DateiDialog.FileName
             Else
                 Ok = True
                 ProjektExport.DateinameZiel = DefaultFileName
@@ -418,7 +418,7 @@ Partial Public Class dlgProjektExport
                         Exit For
                     End If
 
-                    ' The shutdown-condition check runs only for the Usr export type. A failure
+                    ' The shutdown-condition check runs only for the ELEKTROmanager export type. A failure
                     ' stops all remaining installations.
                     If clsProjektExport.Def.Typ = enmXML_Typ.ELEKTROmanager Then
                         If AbschaltbedingungPruefen(Netz) = False Then

@@ -72,7 +72,7 @@ Public Class dlgProjektImport
         End Get
     End Property
 
-    ' Inc: Netznetzeditor.clsGeneriereNetz.AddAnlage + Projekt.AnlagenplanSpeichernUnter 
+    ' Inc: Netzeditor.clsProjektImport.AddAnlage + Projekt.AnlagenplanSpeichernUnter 
     '      und Projekt.ImportProtokollSpeichern
     Private ReadOnly Property AnzahlGesamtschritte As Integer
         Get

@@ -78,7 +78,6 @@ Public Class dlgSicherung
             InitSteuerelemente()
             InitTexte()
 
-            'siehe CR 1879:
             If IstBaustromverteilerElement Then
                 ' These controls are hidden for a construction-site distribution element.
                 vcc.Visibility = Windows.Visibility.Collapsed

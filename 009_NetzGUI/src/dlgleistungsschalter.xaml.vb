@@ -91,10 +91,9 @@ Class dlgleistungsschalter
     Private ReadOnly Property Kurve_AMZ_Definiert() As Boolean
         Get
 
-            Dim Typ As Double = AMZ_Alpha_NumUpDown.Value()
-            Dim Ir As Double = I_Bemessung_NumUpDown.Value()
+            Dim Alpha As Double = AMZ_Alpha_NumUpDown.Value()
             ' Alpha and I0 must be nonzero because Kurve_AMZ divides by both.
-            Return cbAbMaxStrom.IsChecked AndAlso Typ <> 0 AndAlso I_Bezug <> 0
+            Return cbAbMaxStrom.IsChecked AndAlso Alpha <> 0 AndAlso I_Bezug <> 0
         End Get
     End Property
     ''' <summary>
@@ -484,7 +483,7 @@ Class dlgleistungsschalter
         End If
     End Sub
 
-    Private Sub I_Bezug_NumUpDown_ValueChanged(ByVal newValue As Double) Handles I_relativ_NumUpDown.ValueChanged
+    Private Sub I_relativ_NumUpDown_ValueChanged(ByVal newValue As Double) Handles I_relativ_NumUpDown.ValueChanged
         If Not _Leistungsschalter Is Nothing And Not InitValue Then
             Refresh()
             ZeichneKennlinie()

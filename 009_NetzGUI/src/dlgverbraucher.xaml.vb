@@ -302,9 +302,9 @@ Partial Public Class dlgVerbraucher
 
             ' Phases form a bit mask, L1 = 1, L2 = 2, L3 = 4. For example, L1 + L3 gives 5, and no
             ' phase gives 0.
-            If CheckBoxL1.IsChecked Then Pole += 1
-            If CheckBoxL2.IsChecked Then Pole += 2
-            If CheckBoxL3.IsChecked Then Pole += 4
+            If CheckBoxL1.IsChecked Then Pole += Netzeditor.clsVerschaltung.LeiterFlags.L1
+            If CheckBoxL2.IsChecked Then Pole += Netzeditor.clsVerschaltung.LeiterFlags.L2
+            If CheckBoxL3.IsChecked Then Pole += Netzeditor.clsVerschaltung.LeiterFlags.L3
 
             ' The last argument is empty for a Gewerbebau and a fixed list otherwise.
             _verbraucherDB.VerbraucherListe(_netz.Param_NetzSystem, Netzeditor.clsVerschaltung.Schutzleiter(PEN), _
