@@ -53,8 +53,7 @@ Partial Public Class FI_Schalter
 
                     Try
 
-                        ' If the display is not a UIElement, the cast throws and Value is not set.
-                        DirectCast(MesswertAnzeige, System.Windows.UIElement).Visibility = System.Windows.Visibility.Visible
+                        MesswertAnzeige.Visibility = System.Windows.Visibility.Visible
                         MesswertAnzeige.Value = FI.Strom_IdN
 
                     Catch ex As Exception
@@ -73,7 +72,7 @@ Partial Public Class FI_Schalter
 
                     Try
 
-                        DirectCast(MesswertAnzeige, System.Windows.UIElement).Visibility = System.Windows.Visibility.Collapsed
+                        MesswertAnzeige.Visibility = System.Windows.Visibility.Collapsed
 
                     Catch ex As Exception
 

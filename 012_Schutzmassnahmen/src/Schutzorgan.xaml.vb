@@ -2,7 +2,7 @@ Imports System.Windows
 Imports System.Windows.Input
 
 Public Class Schutzorgan
-    Dim c As clsSchutzorgan
+    Dim _Schutzorgan As clsSchutzorgan
     Dim Verbraucher As clsVerbraucher
     Public Shared Shadows SchutzorgantypProperty As DependencyProperty = DependencyProperty.Register("Schutzorgantyp", GetType(clsSchutzorgan.enumSchutzorganTyp), GetType(Schutzorgan),
                                                                                    New PropertyMetadata(clsSchutzorgan.enumSchutzorganTyp.Leitungsschutzschalter))
@@ -83,7 +83,7 @@ Public Class Schutzorgan
     ''' Initialisiere das Element
     ''' </summary>
     Public Sub Init(Schutzorgan As clsSchutzorgan, Verbraucher As clsVerbraucher)
-        c = Schutzorgan
+        _Schutzorgan = Schutzorgan
         Me.Verbraucher = Verbraucher
         RunTimeDisplay()
         ' Each call to Init adds another handler, so Init should run once per element.
@@ -91,10 +91,10 @@ Public Class Schutzorgan
     End Sub
 
     Public Sub RunTimeDisplay()
-        ' Needs Init first, because Verbraucher and c must be set. Each setter already calls
+        ' Needs Init first, because Verbraucher and _Schutzorgan must be set. Each setter already calls
         ' Display.
         Verbrauchertyp = Me.Verbraucher.Typ
-        Schutzorgantyp = c.Typ
+        Schutzorgantyp = _Schutzorgan.Typ
         Display()
     End Sub
 
@@ -140,9 +140,9 @@ Public Class Schutzorgan
 
             If MesswertAnzeige IsNot Nothing Then
                 Try
-                    ' The inner Try keeps the phase and type display intact when c is Nothing, as
+                    ' The inner Try keeps the phase and type display intact when _Schutzorgan is Nothing, as
                     ' in the designer, or when Anzeige fails. The old text then stays.
-                    MesswertAnzeige.ValueString = c.Anzeige
+                    MesswertAnzeige.ValueString = _Schutzorgan.Anzeige
                 Catch ex As Exception
 
                 End Try
@@ -157,15 +157,15 @@ Public Class Schutzorgan
     ''' </summary>
     Private Sub Schutzorgan_MouseLeftButtonDown(sender As Object, e As MouseButtonEventArgs) Handles Me.MouseLeftButtonDown
         ' Cycles Leistungsschalter, Leitungsschutzschalter, NHSicherung, then back. Any other type
-        ' stays unchanged. Nothing is redrawn here, so the display follows only if setting c.Typ
+        ' stays unchanged. Nothing is redrawn here, so the display follows only if setting _Schutzorgan.Typ
         ' raises ValueChanged.
-        Select Case c.Typ
+        Select Case _Schutzorgan.Typ
             Case clsSchutzorgan.enumSchutzorganTyp.Leistungsschalter
-                c.Typ = clsSchutzorgan.enumSchutzorganTyp.Leitungsschutzschalter
+                _Schutzorgan.Typ = clsSchutzorgan.enumSchutzorganTyp.Leitungsschutzschalter
             Case clsSchutzorgan.enumSchutzorganTyp.Leitungsschutzschalter
-                c.Typ = clsSchutzorgan.enumSchutzorganTyp.NHSicherung
+                _Schutzorgan.Typ = clsSchutzorgan.enumSchutzorganTyp.NHSicherung
             Case clsSchutzorgan.enumSchutzorganTyp.NHSicherung
-                c.Typ = clsSchutzorgan.enumSchutzorganTyp.Leistungsschalter
+                _Schutzorgan.Typ = clsSchutzorgan.enumSchutzorganTyp.Leistungsschalter
         End Select
     End Sub
 
@@ -189,7 +189,7 @@ Public Class Schutzorgan
 
     Private Sub Me_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles MyBase.Loaded
         If Not ComponentModel.DesignerProperties.GetIsInDesignMode(Me) Then
-            ' If Loaded fires before Init, Verbraucher and c are still Nothing.
+            ' If Loaded fires before Init, Verbraucher and _Schutzorgan are still Nothing.
             RunTimeDisplay()
         End If
     End Sub

@@ -2,7 +2,7 @@ Imports System.Windows
 Imports System.Windows.Input
 
 Public Class Verbraucher
-    Dim d As clsVerbraucher
+    Dim _Verbraucher As clsVerbraucher
     Dim VerbraucherAnschluss As RL7
     Dim Schutzorgan As Schutzorgan
     Dim Potenzialausgleich As PE_ZPA
@@ -38,7 +38,7 @@ Public Class Verbraucher
     ''' Initialisieren des Elements, u.a. Verdrahtung der Variablen und Elemente
     ''' </summary>
     Public Sub Init(Verbraucher As clsVerbraucher, VerbraucherAnschluss As RL7, Schutzorgan As Schutzorgan, Potenzialausgleich As PE_ZPA, PotenzialausgleichImpedanz As R_ZPA, Kurzschluss As KFI.Kurzschluss)
-        Me.d = Verbraucher
+        Me._Verbraucher = Verbraucher
         Me.VerbraucherAnschluss = VerbraucherAnschluss
         Me.Schutzorgan = Schutzorgan
         Me.Potenzialausgleich = Potenzialausgleich
@@ -53,7 +53,7 @@ Public Class Verbraucher
     ''' Achten von Laufzeitvariablen und Elemente
     ''' </summary>
     Private Sub RunTimeDisplay()
-        Verbrauchertyp = d.Typ
+        Verbrauchertyp = _Verbraucher.Typ
         Display()
         ' Schutzorgan and VerbraucherAnschluss must be set, while the other three are optional.
         ' Schutzorgan re-reads the type, so its phases follow the switch.
@@ -94,13 +94,13 @@ Public Class Verbraucher
     ''' Verbraucher umschalten
     ''' </summary>
     Private Sub Verbraucher_MouseLeftButtonDown(sender As Object, e As MouseButtonEventArgs) Handles Me.MouseLeftButtonDown
-        If d.Typ = KFI.clsVerbraucherBase.enumVerbraucherTyp.Einphasig Then
-            d.Typ = KFI.clsVerbraucherBase.enumVerbraucherTyp.Dreiphasig
+        If _Verbraucher.Typ = KFI.clsVerbraucherBase.enumVerbraucherTyp.Einphasig Then
+            _Verbraucher.Typ = KFI.clsVerbraucherBase.enumVerbraucherTyp.Dreiphasig
         Else
-            d.Typ = KFI.clsVerbraucherBase.enumVerbraucherTyp.Einphasig
+            _Verbraucher.Typ = KFI.clsVerbraucherBase.enumVerbraucherTyp.Einphasig
         End If
 
-        ' Redraws directly. If setting d.Typ also raises ValueChanged, RunTimeDisplay runs twice.
+        ' Redraws directly. If setting _Verbraucher.Typ also raises ValueChanged, RunTimeDisplay runs twice.
         RunTimeDisplay()
     End Sub
 

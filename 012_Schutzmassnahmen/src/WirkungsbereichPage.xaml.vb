@@ -253,22 +253,22 @@ Public Class clsAuswertung
         BestimmeAusschaltzeit(Eingabedaten, ESB)
         With clsMain.Eingabedaten.Koerperkontakt
             If Double.IsNaN(ESB.I_K) Then
-                KoerperstromBereich = 0
+                KoerperstromBereich = ESB_Base.enmKoerperstrombereich.Koerperstrombereich_01
                 .AnimationsStufe = -1
             Else
                 KoerperstromBereich = KFI.clsWirkungsbereich.GetBereich(Eingabedaten.Animation.StromSchwelle, ESB.I_K, Ta)
                 ' Area 2 maps to stage 2, so stage 1 is never set. Area 0 and a NaN current give
                 ' -1. Any other value leaves the stage unchanged.
                 Select Case KoerperstromBereich
-                    Case 0
+                    Case ESB_Base.enmKoerperstrombereich.Koerperstrombereich_01
                         .AnimationsStufe = -1
-                    Case 1
+                    Case ESB_Base.enmKoerperstrombereich.Koerperstrombereich_1
                         .AnimationsStufe = 0
-                    Case 2
+                    Case ESB_Base.enmKoerperstrombereich.Koerperstrombereich_2
                         .AnimationsStufe = 2
-                    Case 3
+                    Case ESB_Base.enmKoerperstrombereich.Koerperstrombereich_3
                         .AnimationsStufe = 3
-                    Case 4
+                    Case ESB_Base.enmKoerperstrombereich.Koerperstrombereich_4
                         .AnimationsStufe = 4
                 End Select
             End If

@@ -13,11 +13,11 @@ Public Class clsLeistungsschalter
     ''' Each setter writes its setting. Any value that differs from 0 also raises ValueChanged and
     ''' triggers a recalculation during construction.
     ''' </summary>
-    Public Sub New(ID As String, I1 As Double, t1 As Double, Ik3 As Double)
+    Public Sub New(ID As String, I1 As Double, t1 As Double, I3k As Double)
         Me._ID = ID
         Me.I1 = I1
         Me.t1 = t1
-        Me.I3k = Ik3
+        Me.I3k = I3k
         AddHandler WPFControls.Settings.SettingsLoaded, AddressOf onSettingsChanged
     End Sub
 
