@@ -115,12 +115,12 @@ Public Class VerbraucherDialog
     ''' <remarks></remarks>
     Private Sub OKButton_Click(sender As Object, e As RoutedEventArgs) Handles OkButton.Click
         With Me.Verbraucher
-            Dim errLeistung As Double
+            Dim neueLeistung As Double
             Dim strErr As String = Nothing
             ' Verbraucher.Leistung changes only when the text passes TextPruefen. Otherwise the
             ' message is shown and the dialog stays open.
-            If clsEingaben.TextPruefen(Me.Leistung, errLeistung, strErr, 0R, Double.NaN) Then
-                .Leistung = errLeistung
+            If clsEingaben.TextPruefen(Me.Leistung, neueLeistung, strErr, 0R, Double.NaN) Then
+                .Leistung = neueLeistung
             Else
                 Me.ErrorLabel.Fehler = strErr
                 Return
