@@ -338,7 +338,7 @@ Class AufbauplanCtrl
             ' A press only becomes a drag after the pointer has moved more than 2 divided by the
             ' zoom factor (about 1.67 at zoom 1.2), so a plain click with slight jitter still
             ' counts as a selection.
-            If Math.Abs(Diff.Length) > 2 / Drawing.ZoomFactorReal Then
+            If Math.Abs(Diff.Length) > DrawArea.MOUSE_DRAG_DELTA / Drawing.ZoomFactorReal Then
                 Fenster.Cursor = Cursors.Hand
                 _DraggedObjekt = _PossibleDragObjekt
                 _isDragging = True

@@ -983,7 +983,7 @@ Public Class Stromlaufplan
         Dim klemmenPos, klemmenRich As Integer
         v.Get_ConfigSLP(klemmenPos, klemmenRich, klemme)
 
-        Dim existsSameRichtung As Boolean = False
+        Dim existsGegenrichtung As Boolean = False
         Dim idxNeighbour As Integer = -1
         With v
             For i As Integer = 0 To .Anzahl_Out
@@ -992,7 +992,7 @@ Public Class Stromlaufplan
                     .Get_ConfigSLP(tmpPos, tmpRich, CShort(i))
                     ' A match means another terminal shares this position pointing the other way.
                     If tmpPos = klemmenPos AndAlso tmpRich = -klemmenRich Then
-                        existsSameRichtung = True
+                        existsGegenrichtung = True
                     End If
                     'Links Nachbar der eigenen Position ermitteln:
                     If nachLinks Then
@@ -1015,7 +1015,7 @@ Public Class Stromlaufplan
         ' Shared column: a new column is opened instead of swapping. Example: klemme at 3 with its
         ' partner at 3, others at 4 and 5. Left gives partner 4, others 5 and 6, klemme 3. Right
         ' gives others 5 and 6, klemme 4, partner 3.
-        If existsSameRichtung Then
+        If existsGegenrichtung Then
             With v
                 For i As Integer = 0 To .Anzahl_Out
                     If i <> klemme Then

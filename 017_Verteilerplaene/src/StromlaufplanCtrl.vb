@@ -600,7 +600,7 @@ Public Class StromlaufplanCtrl
         End If
 
         Dim pe_xy2 As Double = pe_y + 50
-        Dim maxKX As Integer = SLP.RasterSize.YMax
+        Dim maxKY As Integer = SLP.RasterSize.YMax
         Dim pe_y2 As Double = clsObjekt.Y2PxSLP(2)
         Dim yMinTextToCell2 As Integer = 2
 
@@ -622,7 +622,7 @@ Public Class StromlaufplanCtrl
             End If
 
             ' namen des abgangs an jeden abgang dranmalen
-            If Not String.IsNullOrWhiteSpace(text) AndAlso isCellVisible(kxAbgang, maxKX) Then
+            If Not String.IsNullOrWhiteSpace(text) AndAlso isCellVisible(kxAbgang, maxKY) Then
                 ' A 250-wide box shifted by 60 - 125, so the text is centred 60 px right of the
                 ' feeder.
                 dc.DrawTextEx(text, New Point(pe_x + 60 - 250 * 0.5, pe_xy2 + 5), 250, FontWeights.Normal, Brushes.MediumBlue, SLPTheme.FontSizeAbgang, TextAlignment.Center, False)

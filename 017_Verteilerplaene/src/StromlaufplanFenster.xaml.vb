@@ -274,7 +274,7 @@ Public Class StromlaufplanFenster
             e.Handled = True
             ' One step of 0.05 per wheel event in the direction of Delta, regardless of its size.
             ' Handled keeps the wheel from also scrolling the view.
-            SLP.ZoomFactor += 0.05 * Math.Sign(e.Delta)
+            SLP.ZoomFactor += DrawArea.MOUSE_WHEEL_ZOOM_STEP * Math.Sign(e.Delta)
         End If
     End Sub
 

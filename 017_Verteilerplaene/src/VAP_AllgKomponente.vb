@@ -16,7 +16,7 @@ Public Class VAP_AllgKomponente
     End Property
     Public Overrides ReadOnly Property ClassID As Integer
         Get
-            Return 1005
+            Return VAPIDs.Allgemein
         End Get
     End Property
 
@@ -38,8 +38,8 @@ Public Class VAP_AllgKomponente
                 If IsReiheneinbaumodul Then
                     ' The size is only recalculated for a DIN-rail module, at 18 per PLE and a
                     ' fixed height of 150. For example, 2.5 PLE gives 45 x 150.
-                    VAPBreite = PLE * 18
-                    VAPHoehe = 150
+                    VAPBreite = PLE * VerteilerplanManager.PLE_BREITE
+                    VAPHoehe = VerteilerplanManager.PLE_HOEHE
                 End If
                 NotifyPropertyChanged("PLE")
             End If
@@ -98,8 +98,8 @@ Public Class VAP_AllgKomponente
         If Not newVal = _isReiheneinbaumodul Then
             _isReiheneinbaumodul = newVal
             If IsReiheneinbaumodul Then
-                VAPBreite = PLE * 18
-                VAPHoehe = 150
+                VAPBreite = PLE * VerteilerplanManager.PLE_BREITE
+                VAPHoehe = VerteilerplanManager.PLE_HOEHE
             End If
             NotifyPropertyChanged("IsReiheneinbaumodul")
         End If

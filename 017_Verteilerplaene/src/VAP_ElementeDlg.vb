@@ -181,9 +181,9 @@ Public Class VAP_VerteilerfeldDlg
     Private Sub ButtonAccept_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles ButtonAccept.Click
 
         ' Each PLE needs at least 18 of width, so 4 PLE per row give a minimum width of 72.
-        Dim pleMinBreite As Double = PLEProReiheUpDown.Value * 18
+        Dim pleMinBreite As Double = PLEProReiheUpDown.Value * VerteilerplanManager.PLE_BREITE
         ' Each row needs at least 150 of height, so 3 rows give a minimum height of 450.
-        Dim reihenMinHoehe As Double = AnzahlReihenUpDown.Value * 150
+        Dim reihenMinHoehe As Double = AnzahlReihenUpDown.Value * VerteilerplanManager.PLE_HOEHE
 
         ' Width is checked before height, so only the first failing rule is reported. Returning
         ' keeps the dialog open and writes nothing to the field.
@@ -229,7 +229,7 @@ Public Class VAP_VerteilerfeldDlg
         ' The suggestion equals the minimum height, so it passes the check on accept.
         If Me.IsLoaded Then
             'Ensprechenden Vorschlag für Höhe generieren und eintragen
-            HoeheNumUpDown.Value = AnzahlReihenUpDown.Value * 150
+            HoeheNumUpDown.Value = AnzahlReihenUpDown.Value * VerteilerplanManager.PLE_HOEHE
         End If
 
     End Sub

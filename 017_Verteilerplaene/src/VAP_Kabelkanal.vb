@@ -16,7 +16,7 @@ Public Class VAP_Kabelkanal
     End Property
     Public Overrides ReadOnly Property ClassID As Integer
         Get
-            Return 1004
+            Return VAPIDs.Kabelkanal
         End Get
     End Property
 
@@ -87,7 +87,7 @@ Public Class VAP_Kabelkanal
     Protected Overrides Sub UpdateVisualVAP(ByVal dc As System.Windows.Media.DrawingContext)
         Dim rec As Rect = New Rect(0, 0, VAPBreite, VAPHoehe)
         dc.DrawRectangle(Brushes.LightGray, Nothing, rec)
-        Dim p As Pen = New Pen(VAPColor, 1)
+        Dim p As Pen = New Pen(VAPColor, PEN_SIZE)
         ' The dash pattern is 5 on, 2 off, 2 on, 2 off, in pen widths.
         p.DashStyle = New DashStyle({5, 2, 2, 2}, 0)
         ' Only the two long sides along the orientation are dashed.

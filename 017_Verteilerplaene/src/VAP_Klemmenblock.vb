@@ -15,7 +15,7 @@ Public Class VAP_Klemmenblock
     End Property
     Public Overrides ReadOnly Property ClassID As Integer
         Get
-            Return 1003
+            Return VAPIDs.Klemmenblock
         End Get
     End Property
 

@@ -19,7 +19,7 @@ Public Class VAP_Verteilerfeld
 
     Public Overrides ReadOnly Property ClassID As Integer
         Get
-            Return 1001
+            Return VAPIDs.Verteilerfeld
         End Get
     End Property
 
@@ -121,7 +121,7 @@ Public Class VAP_Verteilerfeld
 
         ' Centres a 150 high module in its row. One row of 150 gives 0, while rows of 75 give
         ' -37.5.
-        Dim offset = (Me.HoeheReihe - 150) / 2
+        Dim offset = (Me.HoeheReihe - VerteilerplanManager.PLE_HOEHE) / 2
         o.VAPPosition = New Point(pt.X, Me.VAPPosition.Y + Me.HoeheReihe * reihe + offset)
         o.VAPParentID = Me.VAPID
         ' Adding the same object again only updates its offset, so the handler is attached once
@@ -192,11 +192,11 @@ Public Class VAP_Verteilerfeld
     End Sub
 
     Private Sub drawReihe(dc As DrawingContext, xStart As Double, yStart As Double)
-        Dim PLEBreite As Double = 18 'Patchleistenelement
+        Dim PLEBreite As Double = VerteilerplanManager.PLE_BREITE 'Patchleistenelement
         Dim xMitte = xStart + ((Me.VAPBreite - (Me.PLEProReihe * PLEBreite)) / 2)
         ' The 60 high rail box is centred vertically in its row.
         Dim yMitte = yStart + ((Me.HoeheReihe - 60) / 2) 'Reihe kann sich vertikal bewegen, wenn das Verteilerfeld größer ist
-        Dim pn As New Pen(Brushes.Black, 0.5)
+        Dim pn As New Pen(Brushes.Black, PEN_SIZE_LIGHT)
         pn.DashStyle = New DashStyle({5, 5}, 0)
         Dim r As New Rect(xMitte, yMitte, (PLEBreite * Me.PLEProReihe), 60)
         dc.DrawRectangle(Nothing, pn, r)
@@ -236,7 +236,7 @@ Public Class VAP_Verteilerfeld
         setReihenInChildren()
         ' Absolute left edge of the rails, using the same 18 unit width as drawReihe. Example:
         ' width 250 with 12 units gives (250 - 216) / 2 = 17.
-        Dim ab = Me.VAPPosition.X + ((Me.VAPBreite - (Me.PLEProReihe * 18)) / 2)
+        Dim ab = Me.VAPPosition.X + ((Me.VAPBreite - (Me.PLEProReihe * VerteilerplanManager.PLE_BREITE)) / 2)
         For reihe = 0 To AnzahlReihen - 1
             ' Modules keep their current X order and are packed without gaps from the rail start.
             ' Y is not changed.
@@ -253,14 +253,14 @@ Public Class VAP_Verteilerfeld
         If Me._children.Count = 0 Then Return
         setReihenInChildren()
         ' Relative to the field here, because it is compared with the child offsets.
-        Dim ab = (Me.VAPBreite - (Me.PLEProReihe * 18)) / 2
+        Dim ab = (Me.VAPBreite - (Me.PLEProReihe * VerteilerplanManager.PLE_BREITE)) / 2
         For reihe As Integer = 0 To Me.AnzahlReihen - 1
             For c As Integer = 0 To Me._children.Count - 1
                 If Me._children(c).Reihe <> reihe Then Continue For
                 Dim o = Me._children(c).Objekt
                 Dim offset = Me._children(c).Offset
                 ' The rail spans ab to ab + PLEProReihe * 18, for example 17 to 233.
-                If offset.X < ab OrElse offset.X + o.VAPBreite > ab + Me.PLEProReihe * 18 Then
+                If offset.X < ab OrElse offset.X + o.VAPBreite > ab + Me.PLEProReihe * VerteilerplanManager.PLE_BREITE Then
                     ioRes.Add(New VAP_Fehlereintrag(
                                   o,
                                   VAP_Pruefungsart.AnordnungHutschinene,

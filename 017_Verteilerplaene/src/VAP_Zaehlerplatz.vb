@@ -16,7 +16,7 @@ Public Class VAP_Zaehlerplatz
     End Property
     Public Overrides ReadOnly Property ClassID As Integer
         Get
-            Return 1002
+            Return VAPIDs.Zaehlerplatz
         End Get
     End Property
 
@@ -68,7 +68,7 @@ Public Class VAP_Zaehlerplatz
     Public Sub RemoveZaehler()
         If Not _zaehler Is Nothing Then
             RemoveHandler _zaehler.PropertyChanged, AddressOf Child_Changed
-            _zaehler.VAPParentID = -1
+            _zaehler.VAPParentID = VerteilerAufbauplan.VAPID_NichtZugeordnet
             VAP.Remove(_zaehler, True, True)
             _zaehler = Nothing
         End If

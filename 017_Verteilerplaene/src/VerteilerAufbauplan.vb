@@ -179,7 +179,7 @@ Public Class VerteilerAufbauplan
         ' A repeated Add of an element already in the list only places it again. The Contains
         ' check stops a second list entry and a second PropertyChanged subscription.
         If bAdded AndAlso Not _elements.Contains(o) Then
-            CType(o, IVAP_Objekt).VAPStatus = VAPStatus.Bewegen
+            o.VAPStatus = VAPStatus.Bewegen
             Me._elements.Add(o)
             ' The element must implement INotifyPropertyChanged, or DirectCast throws after the
             ' element has already been added to the list.
@@ -231,7 +231,7 @@ Public Class VerteilerAufbauplan
             'Keine besonderen Bedingungen, Element beliebig platzieren
             o.VAPPosition = pt
             ' 0 marks the meter-less plant object as freely placed.
-            o.VAPParentID = 0
+            o.VAPParentID = VAPID_FreiPlatziert
             bAdded = True
         End If
         Return bAdded
@@ -269,7 +269,7 @@ Public Class VerteilerAufbauplan
             _elements.Remove(o)
             ' -1 marks the object as unplaced, so FindByPosition no longer finds plant objects
             ' removed this way.
-            o.VAPParentID = -1
+            o.VAPParentID = VAPID_NichtZugeordnet
             RemoveHandler DirectCast(o, ComponentModel.INotifyPropertyChanged).PropertyChanged, AddressOf Element_Changed
             If notify Then NotifyPropertyChanged("Elemente")
         End If

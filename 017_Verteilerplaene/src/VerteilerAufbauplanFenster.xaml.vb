@@ -462,7 +462,7 @@ Class VerteilerAufbauplanFenster
             ' Math.Sign makes each wheel event change the zoom by exactly 0.05, whatever the delta
             ' size. The event is only marked handled while Ctrl is held, so plain wheel turns
             ' still scroll.
-            Me.VAP.ZoomFactor += 0.05 * Math.Sign(e.Delta)
+            Me.VAP.ZoomFactor += DrawArea.MOUSE_WHEEL_ZOOM_STEP * Math.Sign(e.Delta)
         End If
     End Sub
 
@@ -518,16 +518,16 @@ Class VerteilerAufbauplanFenster
             Me.VAP.ZoomFactor = data
         Else
             'Berechneter Wert
-            Dim zoomFenstergroesse As Double = PlanCtrl.Drawing.GetInputZoomFullWidth(PlanCtrl.ViewportSize.Width)
+            Dim zoomFensterbreite As Double = PlanCtrl.Drawing.GetInputZoomFullWidth(PlanCtrl.ViewportSize.Width)
             Dim zoomFensterhoehe As Double = PlanCtrl.Drawing.GetInputZoomFullHeight(PlanCtrl.ViewportSize.Height)
             ' Non-positive tags are codes, not percentages: 0 fits the whole plan by taking the
             ' smaller of the width and height fits, -1 fits the width, -2 fits the height, and
             ' -3/-4 step the zoom by 0.05.
             Select Case data
                 Case 0
-                    If zoomFenstergroesse < zoomFensterhoehe Then Me.VAP.ZoomFactor = zoomFenstergroesse Else Me.VAP.ZoomFactor = zoomFensterhoehe
+                    If zoomFensterbreite < zoomFensterhoehe Then Me.VAP.ZoomFactor = zoomFensterbreite Else Me.VAP.ZoomFactor = zoomFensterhoehe
                 Case -1
-                    Me.VAP.ZoomFactor = zoomFenstergroesse
+                    Me.VAP.ZoomFactor = zoomFensterbreite
                 Case -2
                     Me.VAP.ZoomFactor = zoomFensterhoehe
                 Case -3

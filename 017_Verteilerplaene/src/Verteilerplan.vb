@@ -323,7 +323,7 @@ Public Class Verteilerplan
 				Dim vo As VerteilerObjekt = CType(o, VerteilerObjekt)
 				' Only objects that already have a layout parent are placed in the VAP. Others
 				' stay in the plan list only, and PruefeVAP reports them as not in the layout.
-				If vo.VAPParentID <> -1 Then
+				If vo.VAPParentID <> VerteilerAufbauplan.VAPID_NichtZugeordnet Then
 					VAP.Add(vo, vo.VAPPosition, notify)
 				End If
 			End If
@@ -337,17 +337,17 @@ Public Class Verteilerplan
 	''' </summary>
 	''' <returns>Gibt <c>True</c> zurück, wenn irgendein Element hinzugefügt wurde</returns>
 	Public Function AddFromAnlagenplan(objects As IList(Of clsObjekt), Optional notify As Boolean = True) As Boolean
-		Dim bError As Boolean = False
+		Dim bAdded As Boolean = False
 		For Each e In objects
 			' Each element is added without notification, so at most one change event is raised
-			' for the whole list. bError is True when at least one element was added.
-			bError = bError Or AddFromAnlagenplan(e, False)
+			' for the whole list. bAdded is True when at least one element was added.
+			bAdded = bAdded Or AddFromAnlagenplan(e, False)
 		Next
-		If bError Then
+		If bAdded Then
 			'zur Verdeutlichung implizit immer nur Änderungen an Elementen und NICHT Anzahl von Elementen
 			If notify Then NotifyPropertyChanged("Elemente")
 		End If
-		Return bError
+		Return bAdded
 	End Function
 
 	''' <summary>
