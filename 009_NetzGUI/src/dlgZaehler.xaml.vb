@@ -56,8 +56,8 @@ Public Class dlgZaehler
         ButtonCancel.Content = Translate("Abbrechen")
         ' The items must exist before Update sets SelectedIndex, and the order of these two Add
         ' calls decides which Param_Typ value stands for which type.
-        ComboBoxTyp.Items.Add(clsZaehler.Bezeichnung(clsZaehler.clsZaehler_Typ.Laenge))
-        ComboBoxTyp.Items.Add(clsZaehler.Bezeichnung(clsZaehler.clsZaehler_Typ.Strom))
+        ComboBoxTyp.Items.Add(clsZaehler.Bezeichnung(clsZaehler.clsZaehler_Typ.EVU_Zaehler))
+        ComboBoxTyp.Items.Add(clsZaehler.Bezeichnung(clsZaehler.clsZaehler_Typ.Zwischenzaehler))
         LabelTyp.Content = Translate("Typ:")
         LabelUebersetzung.Content = Translate("Übersetzungsverhältnis:")
         Update()

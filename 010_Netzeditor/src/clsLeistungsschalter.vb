@@ -112,13 +112,13 @@ Partial Public Class clsLeistungsschalter
     End Property
     ReadOnly Property ZusatzString() As String
         Get
-            Dim szNech As String
+            Dim szIBem As String
             Dim szIb As String
-            szNech = clsTools.FormatEinheit(Param_I_Bemessung, "A", , " ", , 3)
+            szIBem = clsTools.FormatEinheit(Param_I_Bemessung, "A", , " ", , 3)
             szIb = clsTools.FormatEinheit(Param_I_Bezug, "A", , " ", , 3)
             Select Case Param_SchutzTyp
                 Case enmSchutzTyp.schutzUMZ, enmSchutzTyp.schutzAMZ, enmSchutzTyp.schutzUMZ_AMZ
-                    Return (", IBem = " & szNech & ", IBezug = " & szIb)
+                    Return (", IBem = " & szIBem & ", IBezug = " & szIb)
                 Case Else
                     Return ("")
             End Select
@@ -509,11 +509,11 @@ Partial Public Class clsLeistungsschalter
             ' the rated current. The combined type takes the lower of I_Bezug and Ix.
             Select Case Param_SchutzTyp
                 Case enmSchutzTyp.schutzUMZ
-                    Return CDbl(Param_UMZ_Ix)
+                    Return Param_UMZ_Ix
                 Case enmSchutzTyp.schutzAMZ
-                    Return CDbl(Param_I_Bezug)
+                    Return Param_I_Bezug
                 Case enmSchutzTyp.schutzUMZ_AMZ
-                    Return CDbl(Math.Min(Param_I_Bezug, Param_UMZ_Ix))
+                    Return Math.Min(Param_I_Bezug, Param_UMZ_Ix)
                 Case Else
                     Return (-1)
             End Select
@@ -529,11 +529,11 @@ Partial Public Class clsLeistungsschalter
         Get
             Select Case Param_SchutzTyp
                 Case enmSchutzTyp.schutzUMZ
-                    Return CDbl(Param_UMZ_Ix)
+                    Return Param_UMZ_Ix
                 Case enmSchutzTyp.schutzAMZ
-                    Return CDbl(Param_I_Bemessung)
+                    Return Param_I_Bemessung
                 Case enmSchutzTyp.schutzUMZ_AMZ
-                    Return CDbl(Math.Min(Param_UMZ_Ix, Param_I_Bemessung))
+                    Return Math.Min(Param_UMZ_Ix, Param_I_Bemessung)
                 Case Else
                     Return (-1)
             End Select

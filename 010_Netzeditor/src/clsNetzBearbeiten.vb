@@ -886,19 +886,19 @@ Public MustInherit Class clsNetzBearbeiten
             ' An outgoing object at terminal 1 that is not a Zweig falls through to the final
             ' Return True.
             If TypeOf VerteilerAbzweig Is clsZweig Then
-                Dim VertEnteilerNachZweig As clsVerteilung = Nothing
+                Dim VerteilungNachZweig As clsVerteilung = Nothing
                 Dim PruefZweigTemp As clsZweig = CType(VerteilerAbzweig, clsZweig)
-                If PruefZweigTemp.Get_ConnectionOUT(VertEnteilerNachZweig, 1) Then
-                    Return (VertEnteilerNachZweig.Anzahl_Out <> 1 OrElse Not VertEnteilerNachZweig.IstKlemmeFrei(1))
+                If PruefZweigTemp.Get_ConnectionOUT(VerteilungNachZweig, 1) Then
+                    Return (VerteilungNachZweig.Anzahl_Out <> 1 OrElse Not VerteilungNachZweig.IstKlemmeFrei(1))
                 Else
                     Return False
                 End If
             End If
         ElseIf TypeOf PruefObjekt Is clsZweig Then
             PruefZweig = CType(PruefObjekt, clsZweig)
-            Dim VertEnteilerNachZweig As clsVerteilung = Nothing
-            If PruefZweig.Get_ConnectionOUT(VertEnteilerNachZweig, 1) Then
-                Return (VertEnteilerNachZweig.Anzahl_Out <> 1 OrElse Not VertEnteilerNachZweig.IstKlemmeFrei(1))
+            Dim VerteilungNachZweig As clsVerteilung = Nothing
+            If PruefZweig.Get_ConnectionOUT(VerteilungNachZweig, 1) Then
+                Return (VerteilungNachZweig.Anzahl_Out <> 1 OrElse Not VerteilungNachZweig.IstKlemmeFrei(1))
             Else
                 Return False
             End If

@@ -1256,7 +1256,7 @@ Public Class clsNetzBefehle
                     'Zweig trennen (auch die Leitung muss gelöst werden)
                     If InsertObjekt IsNot Nothing Then
                         'Zweig aufrennen und klemme retten
-                        CType(InsertObjekt, clsObjekt.IConnectIN).Get_ConnectionIN(Verteilung)
+                        InsertObjekt.Get_ConnectionIN(Verteilung)
                         InsertObjekt.Get_KlemmeIN(Klemme)
                         If Netz.Disconnect(InsertObjekt) = False Then
                             Throw New Exception(DisconnectErrorText(CType(InsertObjekt, clsObjekt).ClassID))
@@ -1354,7 +1354,7 @@ Public Class clsNetzBefehle
 
                     If .BezugsObjekt.IstEndObjekt Then
                         Verbraucher = .BezugsObjekt
-                        CType(Verbraucher, clsObjekt.IConnectIN).Get_ConnectionIN(Vorgaenger)
+                        Verbraucher.Get_ConnectionIN(Vorgaenger)
                         Verbraucher.Get_KlemmeIN(Klemme)
 
                         'Verbraucheranbindung trennen
@@ -2537,14 +2537,14 @@ Public Class clsNetzBefehle
                 With NetzBefehle
                     If TypeOf .BezugsObjekt Is clsVerteilung Then
                         Verteilung = .BezugsObjekt
-                        CType(Verteilung, clsVerteilung).Get_ConnectionOUT(InsertZweig, .BezugsPosition)
+                        Verteilung.Get_ConnectionOUT(InsertZweig, .BezugsPosition)
                     ElseIf TypeOf .BezugsObjekt Is clsZweig Then
                         InsertZweig = .BezugsObjekt
-                        CType(InsertZweig, clsZweig).Get_ConnectionIN(Verteilung)
+                        InsertZweig.Get_ConnectionIN(Verteilung)
                     Else
                         Throw New Exception(Translate("Dieser Teilnetz kann nicht eingefügt werden"))
                     End If
-                    CType(Verteilung, clsVerteilung).Get_Position(X, Y, .BezugsPosition)
+                    Verteilung.Get_Position(X, Y, .BezugsPosition)
                     If Netz.Disconnect(InsertZweig) = False Then
                         Throw New Exception(DisconnectErrorText(InsertZweig.ClassID))
                     End If
@@ -2594,14 +2594,14 @@ Public Class clsNetzBefehle
                 With NetzBefehle
                     If TypeOf .BezugsObjekt Is clsVerteilung Then
                         Verteilung = .BezugsObjekt
-                        CType(Verteilung, clsVerteilung).Get_ConnectionOUT(InsertZweig, .BezugsPosition)
+                        Verteilung.Get_ConnectionOUT(InsertZweig, .BezugsPosition)
                     ElseIf TypeOf .BezugsObjekt Is clsZweig Then
                         InsertZweig = .BezugsObjekt
-                        CType(InsertZweig, clsZweig).Get_ConnectionIN(Verteilung)
+                        InsertZweig.Get_ConnectionIN(Verteilung)
                     Else
                         Throw New Exception(Translate("Dieser Teilnetz kann nicht eingefügt werden"))
                     End If
-                    CType(Verteilung, clsVerteilung).Get_Position(X, Y, .BezugsPosition)
+                    Verteilung.Get_Position(X, Y, .BezugsPosition)
                     If Netz.Disconnect(InsertZweig) = False Then
                         Throw New Exception(DisconnectErrorText(InsertZweig.ClassID))
                     End If
@@ -2961,7 +2961,7 @@ Public Class clsNetzBefehle
                     End If
 
                     'Vorgänger-Verteilung trennen
-                    CType(Vorgaenger, clsObjekt.IConnectIN).Get_ConnectionIN(Verteilung1)
+                    Vorgaenger.Get_ConnectionIN(Verteilung1)
                     Vorgaenger.Get_KlemmeIN(Klemme)
                     If Netz.Disconnect(Vorgaenger) = False Then
                         Throw New Exception(DisconnectErrorText(CType(Vorgaenger, clsObjekt).ClassID))
@@ -2987,7 +2987,7 @@ Public Class clsNetzBefehle
                     End If
 
                     'Objekt anschließen
-                    If Netz.Connect(Verteilung2, CType(Vorgaenger, clsObjekt.IConnectIN), 1) = False Then
+                    If Netz.Connect(Verteilung2, Vorgaenger, 1) = False Then
                         Throw New Exception(ConnectErrorText(CType(Vorgaenger, clsObjekt).ClassID))
                     End If
 

@@ -1065,25 +1065,25 @@ Public Class clsProjektDB
 #Region "Leistungsschalter"
     Public Shared Function Save(DB As clsDatabase, ByVal Leistungsschalter As clsLeistungsschalter) As Boolean
         Try
-            Dim SicherungParam As New clsDatabase.clsParameterListe
+            Dim LeistungsschalterParam As New clsDatabase.clsParameterListe
             With Leistungsschalter
-                SicherungParam.Add("SpgFallID", .Netz.AnlagenID)
-                SicherungParam.Add("ObjektId", .ID)
-                SicherungParam.Add("SchutzTyp", .Param_SchutzTyp)
-                SicherungParam.Add("I_Bemessung", .Param_I_Bemessung)
-                SicherungParam.Add("I_Bezug", .Param_I_Bezug)
-                SicherungParam.Add("UMZ_Ix", .Param_UMZ_Ix)
-                SicherungParam.Add("UMZ_tx", .Param_UMZ_tx_s)
-                SicherungParam.Add("UMZ_Ixx", .Param_UMZ_Ixx)
-                SicherungParam.Add("UMZ_txx", .Param_UMZ_txx_ms)
-                SicherungParam.Add("AMZ_Alpha", .Param_AMZ_Alpha)
-                SicherungParam.Add("AMZ_k", .Param_AMZ_k)
-                SicherungParam.Add("AnzahlPole", .Param_AnzahlPole)
-                SicherungParam.Add("AnzahlGeraete", .Param_AnzahlGeraete)
+                LeistungsschalterParam.Add("SpgFallID", .Netz.AnlagenID)
+                LeistungsschalterParam.Add("ObjektId", .ID)
+                LeistungsschalterParam.Add("SchutzTyp", .Param_SchutzTyp)
+                LeistungsschalterParam.Add("I_Bemessung", .Param_I_Bemessung)
+                LeistungsschalterParam.Add("I_Bezug", .Param_I_Bezug)
+                LeistungsschalterParam.Add("UMZ_Ix", .Param_UMZ_Ix)
+                LeistungsschalterParam.Add("UMZ_tx", .Param_UMZ_tx_s)
+                LeistungsschalterParam.Add("UMZ_Ixx", .Param_UMZ_Ixx)
+                LeistungsschalterParam.Add("UMZ_txx", .Param_UMZ_txx_ms)
+                LeistungsschalterParam.Add("AMZ_Alpha", .Param_AMZ_Alpha)
+                LeistungsschalterParam.Add("AMZ_k", .Param_AMZ_k)
+                LeistungsschalterParam.Add("AnzahlPole", .Param_AnzahlPole)
+                LeistungsschalterParam.Add("AnzahlGeraete", .Param_AnzahlGeraete)
             End With
 
 
-            Return DB.Insert("Leistungsschalter", SicherungParam) > 0
+            Return DB.Insert("Leistungsschalter", LeistungsschalterParam) > 0
         Catch ex As Exception
             AppError.Message(ex)
             Return False

@@ -768,11 +768,10 @@ Public Class clsProjektExport
 
         GetVerbraucherparameter(Verbraucher, Name, type, Location, IDENTIFIER)
 
-        Dim Zweig As clsVerbraucher = Verbraucher
         Dim Verteilung As clsVerteilung
         Dim o As clsObjekt
         Dim Leitung As clsLeitung = Nothing
-        If Zweig.Get_ConnectionIN(Verteilung) Then
+        If Verbraucher.Get_ConnectionIN(Verteilung) Then
             If Verteilung.Get_ConnectionIN(o) AndAlso TypeOf o Is clsZweig Then
                 Leitung = CType(o, clsZweig).Leitung
             End If
@@ -1081,7 +1080,7 @@ Public Class clsProjektExport
         If Not (Objekt.Zweig Is Nothing) Then
             For i As Integer = 1 To Objekt.Zweig.Objekte_ohne_Leitung.Count
                 If (Objekt.Zweig.Objekte_ohne_Leitung(i - 1) Is Objekt) Then
-                    Position = CInt(i)
+                    Position = i
                     Return True
                 End If
             Next

@@ -1322,10 +1322,10 @@ RCD_Prüfen:
         ' 2 or 3 conductors mean single phase: a single inherited phase is kept, anything else
         ' becomes L1. 4 or 5 conductors mean three phases, e.g. inherited L2 becomes L1|L2|L3.
         ' Other counts leave the conductors unchanged and return False.
-        If AnzLeiter = CStr(2) OrElse AnzLeiter = CStr(3) Then
+        If AnzLeiter = "2" OrElse AnzLeiter = "3" Then
             If clsVerschaltung.AnzahlLeiter(Leiter) <> 1 Then Leiter = clsVerschaltung.LeiterFlags.L1
 
-        ElseIf AnzLeiter = CStr(4) OrElse AnzLeiter = CStr(5) Then
+        ElseIf AnzLeiter = "4" OrElse AnzLeiter = "5" Then
             If clsVerschaltung.AnzahlLeiter(Leiter) <> 3 Then Leiter = clsVerschaltung.LeiterFlags.L1 Or clsVerschaltung.LeiterFlags.L2 Or clsVerschaltung.LeiterFlags.L3
 
         Else
@@ -1339,10 +1339,10 @@ RCD_Prüfen:
 
         ' With 2 or 4 conductors, the enum's zero value becomes PE. With 3 or 5, a PEN is split
         ' into separate N and PE. Other counts leave PEN unchanged.
-        If AnzLeiter = CStr(2) OrElse AnzLeiter = CStr(4) Then
+        If AnzLeiter = "2" OrElse AnzLeiter = "4" Then
             If PEN = Nothing Then PEN = clsVerschaltung.enmPEN.PE
 
-        ElseIf AnzLeiter = CStr(3) OrElse AnzLeiter = CStr(5) Then
+        ElseIf AnzLeiter = "3" OrElse AnzLeiter = "5" Then
             If PEN = clsVerschaltung.enmPEN.PEN Then PEN = clsVerschaltung.enmPEN.N_PE
 
         Else

@@ -1295,7 +1295,7 @@ Friend Class clsPruefen
 
     Try
       Dim Abschaltzeit As Double
-      Dim TempZs As Double
+      Dim Abschaltzeit_Zweig As Double
       Dim FI_Abschaltung As Boolean
       Dim FI_Abschaltung_Zweig As Boolean
       Dim FILS_Satz_im_Stromkreis As Boolean
@@ -1313,7 +1313,7 @@ Friend Class clsPruefen
           FI_Abschaltung = False
           ' Abschaltzeit keeps the shortest disconnection time found on the path up to the feed,
           ' with -1 when no branch gives one.
-          Dim T_zul = .Verteilung.PruefenVerteilung.Kurzschlussstrom_min
+          Dim Ik_min = .Verteilung.PruefenVerteilung.Kurzschlussstrom_min
           Z_S = Z_Trafo
           Z_PE = New Komplex
           FILS_Satz_im_Stromkreis = False
@@ -1333,12 +1333,12 @@ Friend Class clsPruefen
                 FILS_Satz_im_Stromkreis = True
               End If
             End If
-            If ZweigPtr.PruefenZweig.Abschaltzeit(T_zul, TempZs, FI_Abschaltung_Zweig) Then
+            If ZweigPtr.PruefenZweig.Abschaltzeit(Ik_min, Abschaltzeit_Zweig, FI_Abschaltung_Zweig) Then
               If Abschaltzeit = -1.0R Then
-                Abschaltzeit = TempZs
+                Abschaltzeit = Abschaltzeit_Zweig
                 FI_Abschaltung = FI_Abschaltung_Zweig
-              ElseIf TempZs < Abschaltzeit Then
-                Abschaltzeit = TempZs
+              ElseIf Abschaltzeit_Zweig < Abschaltzeit Then
+                Abschaltzeit = Abschaltzeit_Zweig
                 FI_Abschaltung = FI_Abschaltung_Zweig
               End If
             End If
@@ -1422,7 +1422,7 @@ Friend Class clsPruefen
 
     Try
       Dim Ausloesestrom As Double
-      Dim FI_Fehlerwiderstand As Double
+      Dim Ausloesestrom_Zweig As Double
       Dim FILS_Satz_im_Stromkreis As Boolean
       Dim FI_Abschaltung As Boolean
       Dim RL, XL, R_PE As Double
@@ -1455,13 +1455,13 @@ Friend Class clsPruefen
             End If
             ' The smallest trip current on the path is kept. The stored -1 means none was found,
             ' and the TN pass then skips its 50 V test.
-            If ZweigPtr.PruefenZweig.Get_Ausloesestrom(FI_Fehlerwiderstand) Then
+            If ZweigPtr.PruefenZweig.Get_Ausloesestrom(Ausloesestrom_Zweig) Then
               If Ausloesestrom = -1.0R Then
-                Ausloesestrom = FI_Fehlerwiderstand
-              ElseIf FI_Fehlerwiderstand < Ausloesestrom Then
+                Ausloesestrom = Ausloesestrom_Zweig
+              ElseIf Ausloesestrom_Zweig < Ausloesestrom Then
                 'Größerer nur mehr, wenn TNS hereinkommt
                 'Bei minimalsten Laststrom der FI-LS
-                Ausloesestrom = FI_Fehlerwiderstand
+                Ausloesestrom = Ausloesestrom_Zweig
               End If
             End If
             ZweigPtr.Get_ConnectionIN(Verteilung)

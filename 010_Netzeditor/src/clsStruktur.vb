@@ -297,7 +297,7 @@ Class clsStruktur
                 End If
 
                 'Abfrage der Verteilung, welcher die Last zugeordnet ist
-                Verteilung = CType(LastStruktur.Knoten.Verteilung, clsVerteilung)
+                Verteilung = LastStruktur.Knoten.Verteilung
 
 
                 'Eingang zur Verteilung zurückverfolgen und die PEN-Zuordnungen abfragen            

@@ -41,7 +41,7 @@ Public Class clsVerschaltung
   ''' </summary>
   Public Shared Function CreateIN(connectIN As clsObjekt.IConnectIN, ParamBezug As Generic.Dictionary(Of String, String)) As clsVerschaltung
     If TypeOf connectIN Is clsObjekt Then
-      Return New clsVerschaltung(ParamBezug) With {._ConnectIN = DirectCast(connectIN, clsObjekt.IConnectIN)}
+      Return New clsVerschaltung(ParamBezug) With {._ConnectIN = connectIN}
     Else
       Throw New ArgumentException("Es wird ein Objekt erwartet.")
     End If
@@ -49,7 +49,7 @@ Public Class clsVerschaltung
 
   Public Shared Function CreateOUT(connectOUT As clsObjekt.IConnectOUT, ParamBezug As Generic.Dictionary(Of String, String)) As clsVerschaltung
     If TypeOf connectOUT Is clsObjekt Then
-      Return New clsVerschaltung(ParamBezug) With {._ConnectOUT = DirectCast(connectOUT, clsObjekt.IConnectOUT)}
+      Return New clsVerschaltung(ParamBezug) With {._ConnectOUT = connectOUT}
     Else
       Throw New ArgumentException("Es wird ein Objekt erwartet.")
     End If

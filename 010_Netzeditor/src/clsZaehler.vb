@@ -16,8 +16,8 @@ Public Class clsZaehler
     ''' Values of Param_Typ: 0 = utility meter, 1 = intermediate meter (see Bezeichnung).
     ''' </summary>
     Public Enum clsZaehler_Typ
-        Laenge = 0
-        Strom = 1
+        EVU_Zaehler = 0
+        Zwischenzaehler = 1
     End Enum
 
     Private Const cParam_Typ = "Typ"
