@@ -817,7 +817,7 @@ Public MustInherit Class clsNetzBearbeiten
             BezugsRectangle = Nothing
             If GetBezugsObjekt(x, y, InsertClassID, Objekt, Position) Then
                 ' 0 is enmEinfuegen.nicht_erlaubt.
-                If NeuEinfuegenZulaessig(InsertClassID, Objekt, Position) = 0 Then
+                If NeuEinfuegenZulaessig(InsertClassID, Objekt, Position) = enmEinfuegen.nicht_erlaubt Then
                     Return enmStatusPosition.verboten
                 Else
                     BezugsRectangle = BezugsRect(Objekt, Position)
@@ -850,7 +850,7 @@ Public MustInherit Class clsNetzBearbeiten
             End If
             BezugsRectangle = Nothing
             If GetBezugsObjekt(x, y, BezugsClassID, Objekt, Position) Then
-                If ObjektEinfuegenZulaessig(InsertObjekt, Objekt, Position) = 0 Then
+                If ObjektEinfuegenZulaessig(InsertObjekt, Objekt, Position) = enmEinfuegen.nicht_erlaubt Then
                     Return enmStatusPosition.verboten
                 Else
                     BezugsRectangle = BezugsRect(Objekt, Position)
@@ -1475,7 +1475,7 @@ Public MustInherit Class clsNetzBearbeiten
 
             If BezugsObjekt.IstZweigObjekt Then
                 ' A result other than 0 (nicht_erlaubt) enables the item.
-                NewMenuItem.IsEnabled = (NeuEinfuegenZulaessig(ClassID, BezugsObjekt, BezugsPosition) <> 0)
+                NewMenuItem.IsEnabled = (NeuEinfuegenZulaessig(ClassID, BezugsObjekt, BezugsPosition) <> enmEinfuegen.nicht_erlaubt)
             ElseIf ClassID = enmClassID.Verbraucher Then
                 ' On a Verteilung a new Verbraucher needs the marked terminal to be free.
                 NewMenuItem.IsEnabled = (TypeOf BezugsObjekt IsNot clsVerteilung OrElse

@@ -3203,7 +3203,7 @@ Public Class clsNetzBefehle
                         'Verschaltung löschen
                         With CType(Verbraucher, clsVerbraucher)
                             '#3.3.06 Die Verschaltung wird beim neu einsetzen bereits übernommen....
-                            .Param_SymbolID = 999
+                            .Param_SymbolID = clsDef.enmVerbraucherSymbol.Dummy
                             .Param_VerbraucherID = -1
                         End With
                     End If
@@ -3249,7 +3249,7 @@ Public Class clsNetzBefehle
                         'Verschaltung löschen
                         With CType(Verbraucher, clsVerbraucher)
                             '#3.3.06 Die Verschaltung wird beim neu einsetzen bereits übernommen....
-                            .Param_SymbolID = 999
+                            .Param_SymbolID = clsDef.enmVerbraucherSymbol.Dummy
                             .Param_VerbraucherID = -1
                         End With
                     End If

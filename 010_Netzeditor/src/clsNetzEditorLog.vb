@@ -193,9 +193,9 @@ Public Class clsNetzEditorLog
         With Netz.NetzBefehle
             ' BefehlTyp is tested as bit flags. Bit 16 is checked first, so a type with both
             ' 16 and 8 set logs "F".
-            If (CShort(.BefehlTyp) And 16) > 0 Then
+            If (CShort(.BefehlTyp) And clsNetzBearbeiten.BefehlTypFlag.Forward) > 0 Then
                 Return "F"
-            ElseIf (CShort(.BefehlTyp) And 8) > 0 Then
+            ElseIf (CShort(.BefehlTyp) And clsNetzBearbeiten.BefehlTypFlag.Undo) > 0 Then
                 Return "U"
             Else
                 Return " "
@@ -244,9 +244,9 @@ Public Class clsNetzEditorLog
     ''' </summary>
     Private Function ZwischenablageString() As String
         With Netz.NetzBefehle
-            If (CShort(.BefehlTyp) And 16) > 0 Then
+            If (CShort(.BefehlTyp) And clsNetzBearbeiten.BefehlTypFlag.Forward) > 0 Then
                 Return ""
-            ElseIf (CShort(.BefehlTyp) And 8) > 0 Then
+            ElseIf (CShort(.BefehlTyp) And clsNetzBearbeiten.BefehlTypFlag.Undo) > 0 Then
                 Return ""
             ElseIf clsNetzBearbeiten.Zwischenablage Is Nothing Then
                 Return ""

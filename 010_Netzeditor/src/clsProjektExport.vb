@@ -961,7 +961,7 @@ Public Class clsProjektExport
         If TypeOf Schutzorgan Is clsLeistungsschalter Then
             With CType(Schutzorgan, clsLeistungsschalter)
                 Select Case .Param_SchutzTyp
-                    Case 0
+                    Case clsLeistungsschalter.enmSchutzTyp.schutzUndefiniert
                         characteristic = ""
                     Case clsLeistungsschalter.enmSchutzTyp.schutzUMZ
                         characteristic = "UMZ"

@@ -1173,7 +1173,7 @@ RCD_Prüfen:
             ' Unmatched consumers get symbol 999 and id -1. The warning carries the terminal the
             ' consumer was connected to.
             If VerbraucherId <= 0 Then
-                Verbraucher.Param_SymbolID = 999
+                Verbraucher.Param_SymbolID = clsDef.enmVerbraucherSymbol.Dummy
                 Verbraucher.Param_VerbraucherID = -1
                 Me.WarnungHinzufuegen(Verbraucher, xc, False, String.Format("Keinen passenden Verbraucher für die Bezeichnung {0} gefunden!", Bezeichnung), Klemme)
             End If

@@ -404,11 +404,11 @@ Public Class clsSymbole
 
 
         'Verschaltung:
-        If (Param_Leiter And 1) > 0 Then dc.DrawLine(Symbol_Pen_Verschaltung, New Point(offset - 5, 59), New Point(offset + 5, 41)) Else dc.DrawLine(Pen_Verschaltung_Dot, New Point(offset - 5, 59), New Point(offset + 5, 41))
+        If (Param_Leiter And clsVerschaltung.LeiterFlags.L1) > 0 Then dc.DrawLine(Symbol_Pen_Verschaltung, New Point(offset - 5, 59), New Point(offset + 5, 41)) Else dc.DrawLine(Pen_Verschaltung_Dot, New Point(offset - 5, 59), New Point(offset + 5, 41))
         offset = offset + 5
-        If (Param_Leiter And 2) > 0 Then dc.DrawLine(Symbol_Pen_Verschaltung, New Point(offset - 5, 59), New Point(offset + 5, 41)) Else dc.DrawLine(Pen_Verschaltung_Dot, New Point(offset - 5, 59), New Point(offset + 5, 41))
+        If (Param_Leiter And clsVerschaltung.LeiterFlags.L2) > 0 Then dc.DrawLine(Symbol_Pen_Verschaltung, New Point(offset - 5, 59), New Point(offset + 5, 41)) Else dc.DrawLine(Pen_Verschaltung_Dot, New Point(offset - 5, 59), New Point(offset + 5, 41))
         offset = offset + 5
-        If (Param_Leiter And 4) > 0 Then dc.DrawLine(Symbol_Pen_Verschaltung, New Point(offset - 5, 59), New Point(offset + 5, 41)) Else dc.DrawLine(Pen_Verschaltung_Dot, New Point(offset - 5, 59), New Point(offset + 5, 41))
+        If (Param_Leiter And clsVerschaltung.LeiterFlags.L3) > 0 Then dc.DrawLine(Symbol_Pen_Verschaltung, New Point(offset - 5, 59), New Point(offset + 5, 41)) Else dc.DrawLine(Pen_Verschaltung_Dot, New Point(offset - 5, 59), New Point(offset + 5, 41))
         'PEN-Klemme
         offset = offset + 8
         ' The PEN stroke and the dot at its upper end appear only for PEN wiring. Otherwise the

@@ -777,9 +777,9 @@ Public Class clsVerteilung
                 ' 2 means a combined PEN conductor, 0 separate N and PE, 1 PE only. Example text:
                 ' "L1 / L2 / L3 / PEN".
                 Select Case Me.Zweig_PEN(Klemme)
-                    Case 2 : textAnschluss &= "PEN"
-                    Case 0 : textAnschluss &= "N / PE"
-                    Case 1 : textAnschluss &= "PE"
+                    Case clsVerschaltung.enmPEN.PEN : textAnschluss &= "PEN"
+                    Case clsVerschaltung.enmPEN.N_PE : textAnschluss &= "N / PE"
+                    Case clsVerschaltung.enmPEN.PE : textAnschluss &= "PE"
                 End Select
             End If
 
