@@ -1198,13 +1198,13 @@ Public MustInherit Class clsObjekt
     Public Shared Function X2PxSLP(ByVal x As Integer) As Double
         ' SLP coordinates are 1-based cells of 250 x 100 px. Example: x = 1 gives 0, x = 3 gives
         ' 500, and y = 2 gives 100.
-        Return (x - 1) * 250.0
+        Return (x - 1) * clsDef.SLP_CELL_WIDTH
     End Function
     Public Shared Function Y2PxSLP(ByVal y As Integer) As Double
-        Return (y - 1) * 100.0
+        Return (y - 1) * clsDef.SLP_CELL_HEIGHT
     End Function
     Protected Overridable Sub UpdateVisualSLP(ByVal dc As DrawingContext, ByVal info As SLPUpdateInfo)
-        dc.DrawRectangle(Brushes.PaleGoldenrod, Nothing, New Rect(0, 0, 250, 100))
+        dc.DrawRectangle(Brushes.PaleGoldenrod, Nothing, New Rect(0, 0, clsDef.SLP_CELL_WIDTH, clsDef.SLP_CELL_HEIGHT))
     End Sub
 
 

@@ -90,7 +90,7 @@ Public Class Stromlaufplan
     ReadOnly Property PixelSize As Size
         Get
             ' Each grid cell is 250 by 100 pixels. Example: 4 columns and 6 rows give 1000 by 600.
-            Return New Size(250.0 * RasterWidth, 100.0 * RasterHeight)
+            Return New Size(Netzeditor.clsDef.SLP_CELL_WIDTH * RasterWidth, Netzeditor.clsDef.SLP_CELL_HEIGHT * RasterHeight)
         End Get
     End Property
 
@@ -834,8 +834,8 @@ Public Class Stromlaufplan
     Public Function FindByPosition(x As Double, y As Double) As SLPAbstractSelection
         ' Inverse of PixelSize. Example: x = 620 gives Int(2.48) + 1 = column 3. Clicks left of or
         ' above the origin clamp to column or row 1.
-        Dim xP = CInt(Math.Max(1, Int(x / 250) + 1))
-        Dim yP = CInt(Math.Max(1, Int(y / 100) + 1))
+        Dim xP = CInt(Math.Max(1, Int(x / Netzeditor.clsDef.SLP_CELL_WIDTH) + 1))
+        Dim yP = CInt(Math.Max(1, Int(y / Netzeditor.clsDef.SLP_CELL_HEIGHT) + 1))
 
         For Each o In Elemente
             Select Case o.ClassID
@@ -875,7 +875,7 @@ Public Class Stromlaufplan
                             ' When the input and an output in one cell both match, the lower half
                             ' of the cell (from 50 px down) picks the upward-running entry and the
                             ' upper half picks the other.
-                            If y >= (yP - 1) * 100 + 50 Then
+                            If y >= (yP - 1) * Netzeditor.clsDef.SLP_CELL_HEIGHT + 50 Then
                                 Return inObj
                             Else
                                 Return outObj

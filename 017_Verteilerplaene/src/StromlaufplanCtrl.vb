@@ -100,10 +100,10 @@ Public Class StromlaufplanCtrl
                 ' Shift the content left by the hidden columns so the first visible cell starts at
                 ' the left edge. Cells are 250 wide and 100 high, scaled by zoom: XMin 3 at zoom
                 ' 0.9 gives -(2 * 250 * 0.9) = -450.
-                offsetX = -((SichtbareZellen.XMin - 1) * 250 * Drawing.ZoomFactorReal)
+                offsetX = -((SichtbareZellen.XMin - 1) * Netzeditor.clsDef.SLP_CELL_WIDTH * Drawing.ZoomFactorReal)
             End If
             If SichtbareZellen.YMin > 1 Then
-                offsetY = -((SichtbareZellen.YMin - 1) * 100 * Drawing.ZoomFactorReal)
+                offsetY = -((SichtbareZellen.YMin - 1) * Netzeditor.clsDef.SLP_CELL_HEIGHT * Drawing.ZoomFactorReal)
             End If
 
             Me.BorderPadding.RenderTransform = New TranslateTransform(offsetX, offsetY)
@@ -179,7 +179,7 @@ Public Class StromlaufplanCtrl
         If Not Me.Selection Is Nothing Then
             Dim sRect As New Rect(clsObjekt.X2PxSLP(Me.Selection.KoordinateX),
                                   clsObjekt.Y2PxSLP(Me.Selection.KoordinateY),
-                                  250.0, 100.0)
+                                  Netzeditor.clsDef.SLP_CELL_WIDTH, Netzeditor.clsDef.SLP_CELL_HEIGHT)
             ' The one-cell box grows by 40 on each side and 20 above and below, giving 330 x 140
             ' of margin to scroll into view.
             sRect.Inflate(40.0, 20.0)
@@ -371,7 +371,7 @@ Public Class StromlaufplanCtrl
             With SichtbareZellen
                 ' Size in unscaled pixels at 250 x 100 per cell, with inclusive bounds. XMin 2 to
                 ' XMax 5 gives 4 columns, so 1000 wide.
-                Return New Size(250 * (.XMax - .XMin + 1), 100 * (.YMax - .YMin + 1))
+                Return New Size(Netzeditor.clsDef.SLP_CELL_WIDTH * (.XMax - .XMin + 1), Netzeditor.clsDef.SLP_CELL_HEIGHT * (.YMax - .YMin + 1))
             End With
         End If
     End Function
@@ -390,8 +390,8 @@ Public Class StromlaufplanCtrl
         ' Gives the number of whole cells that fit after the margins, the vertical axis and the
         ' scaled top-left offset. Example: 1200 available, 240 clip and zoom 0.9 give (1200 - 240)
         ' / 225 = 4.27, so 4 cells. If the space is smaller than the clip, the result is negative.
-        outNumX = Math.Floor((availabileSize.Width - xClip) / (250 * Drawing.ZoomFactorReal))
-        outNumY = Math.Floor((availabileSize.Height - yClip) / (100 * Drawing.ZoomFactorReal))
+        outNumX = Math.Floor((availabileSize.Width - xClip) / (Netzeditor.clsDef.SLP_CELL_WIDTH * Drawing.ZoomFactorReal))
+        outNumY = Math.Floor((availabileSize.Height - yClip) / (Netzeditor.clsDef.SLP_CELL_HEIGHT * Drawing.ZoomFactorReal))
     End Sub
 
     Private Function CreateSelectionVisual() As DrawingVisual
@@ -402,7 +402,7 @@ Public Class StromlaufplanCtrl
         Dim objekt = Selection.Objekt
         ' Same one-cell box as ScrollToSelection, but drawn 31.25 px further left.
         Dim r As New Rect(clsObjekt.X2PxSLP(Selection.KoordinateX) - 31.25,
-                          clsObjekt.Y2PxSLP(Selection.KoordinateY), 250, 100)
+                          clsObjekt.Y2PxSLP(Selection.KoordinateY), Netzeditor.clsDef.SLP_CELL_WIDTH, Netzeditor.clsDef.SLP_CELL_HEIGHT)
 
         Dim sel As New System.Windows.Media.DrawingVisual
         Dim drawc As DrawingContext = sel.RenderOpen()
@@ -662,7 +662,7 @@ Public Class StromlaufplanCtrl
         Dim drawv As New System.Windows.Media.DrawingVisual
         Dim dc As DrawingContext = drawv.RenderOpen()
 
-        Dim step_w As Double = 250
+        Dim step_w As Double = Netzeditor.clsDef.SLP_CELL_WIDTH
         Dim h1 As Double = Me.CanvasAchseH.Height
         Dim h2 As Double = 18
 
