@@ -828,7 +828,6 @@ Public Class clsVerbraucher
                             UAbzug = Me.U(i).GetKonjugiert - Me.U(UEnde).GetKonjugiert
                             I_Aussen(i) = (S.GetKonjugiert / (UAbzug * UAbzug)) * UAbzug
                         Next
-                        ' 14.03.2006: #52 berechnen
                         Me.I(1) = I_Aussen(1) - I_Aussen(3)
                         Me.I(2) = I_Aussen(2) - I_Aussen(1)
                         Me.I(3) = I_Aussen(3) - I_Aussen(2)
@@ -953,7 +952,6 @@ Public Class clsVerbraucher
                         I_D = I_D / GAIN
 
                         For i = 1 To 3
-                            '#52 ; 28.4.2006
                             Ende = i + 1
                             If Ende = 4 Then Ende = 1
 
@@ -1060,7 +1058,6 @@ Public Class clsVerbraucher
                 ElseIf Me.Verschaltung.AnzahlAussenleiter = 2 Then
                     Strom = Math.Sqrt(P * P + Q * Q) / Me.Netz.Param_Un
                 Else
-                    '#109
                     Strom = Math.Sqrt(P * P + Q * Q) / Me.Netz.Param_Un0
                 End If
                 Return True
