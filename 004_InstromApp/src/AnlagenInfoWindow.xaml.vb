@@ -155,7 +155,7 @@ Class AnlagenInfoWindow
         Me.TextBoxKommentar.Text = _Anlage.Kommentar
         Me.TextBoxBearbeiter.Text = _Anlage.Anwender
         Me.RadioButtonGewerbe.IsChecked = _Anlage.Gewerbe
-        Me.RadioButtonWohn.IsChecked = Not _Anlage.Gewerbe
+        Me.RadioButtonWohn.IsChecked = Not Me.RadioButtonGewerbe.IsChecked
         Me.RadioButtonVDE1.IsChecked = (_Anlage.VDE_100 = Netzeditor.clsAnlage.enmVDE_100.VDE_1997_01)
         Me.RadioButtonVDE2.IsChecked = Not Me.RadioButtonVDE1.IsChecked
         Me.RadioButtonVDE3.IsChecked = (_Anlage.VDE_298 = Kabel.enmVDE_298.Veraltet)
