@@ -269,7 +269,7 @@ Partial Public Class MainWindow
                 Dim dateiName As String = Nothing
                 If Def.DDS_DefaultFileName(dateiName, "ExportForEpInstrom.dds") AndAlso _
                    System.IO.File.Exists(dateiName) Then
-                    dlg.InitialDirectory = System.IO.Path.GetFullPath(dateiName)
+                    dlg.InitialDirectory = System.IO.Path.GetDirectoryName(System.IO.Path.GetFullPath(dateiName))
                     If Anwendung.Rueckfrage("Daten aus letztem aktivem DDS-Projekt übernehmen?", "", MessageBoxButton.YesNo, Nothing) = MessageBoxResult.Yes Then
                         dlg.FileName = dateiName
                         DDS_Import = True
