@@ -77,8 +77,12 @@ Namespace My
                         s_WindowBeingCreated = New Hashtable()
                     End If
                     s_WindowBeingCreated.Add(GetType(T), Nothing)
-                    Resulttemp = New T()
-                    Return Resulttemp
+                    Try
+                        Resulttemp = New T()
+                        Return Resulttemp
+                    Finally
+                        s_WindowBeingCreated.Remove(GetType(T))
+                    End Try
                 Else
                     Return instance
                 End If
