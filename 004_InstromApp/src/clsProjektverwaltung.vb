@@ -202,8 +202,10 @@ Public Class clsProjektverwaltung
             File.SetLastWriteTime(dateiName, Now)
             File.SetLastAccessTime(dateiName, Now)
 
-            ' The result is not checked; creation continues even if the check fails.
-            DateiLaden(dateiName)
+            ' Creation stops with False if the file check or opening fails.
+            If Not DateiLaden(dateiName) Then
+                Return False
+            End If
 
             ' Cleared after DateiLaden, in case checking the template marked it. A fresh project
             ' is then saved without the conversion prompt or the conversion backup.
