@@ -77,13 +77,16 @@ Public Class dlgFolderBrowser
                         Dim SubFolderNode As New Controls.TreeViewItem
                         SubFolderNode.Header = directory
                         ' Reading the subfolder here makes an unreadable one throw before it is
-                        ' added. The catch below then ends the listing for CurFolder.
-                        directory.GetDirectories()
-                        ' The placeholder makes the node expandable without reading its children
-                        ' yet.
-                        SubFolderNode.Items.Add("*")
-                        ' UnterOrdner einhängen
-                        item.Items.Add(SubFolderNode)
+                        ' added. The catch below then skips it and the listing goes on.
+                        Try
+                            directory.GetDirectories()
+                            ' The placeholder makes the node expandable without reading its children
+                            ' yet.
+                            SubFolderNode.Items.Add("*")
+                            ' UnterOrdner einhängen
+                            item.Items.Add(SubFolderNode)
+                        Catch ex As Exception
+                        End Try
                     End If
                 Next
             Catch ex As Exception
