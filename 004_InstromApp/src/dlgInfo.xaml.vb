@@ -166,8 +166,8 @@ Public Class dlgInfo
     End Sub
 
     Private Sub StartWindow_Closing(sender As Object, e As CancelEventArgs) Handles Me.Closing
+        _timerClose.Stop()
         If _isStartupWindow Then
-            _timerClose.Stop()
 
             'globale Variable
             GetInstance = Nothing
