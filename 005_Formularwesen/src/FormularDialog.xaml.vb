@@ -333,6 +333,10 @@ Public Class FormularDialog : Inherits System.Windows.Window : Implements System
             AktuelleSeiteIndex = -1
         ElseIf AktuelleSeiteIndex = -1 Then
             AktuelleSeiteIndex = 0
+        Else
+            ' Same index after a rebuild: the setter does not run, so bind menu and view to the new page.
+            scrollToPage(AktuelleSeiteIndex)
+            refreshFormularMenu()
         End If
 
 
@@ -509,6 +513,9 @@ Public Class FormularDialog : Inherits System.Windows.Window : Implements System
             rect.Inflate(0, 30)
             seite.Page.BringIntoView(rect)
         End If
+
+        ' The scroll request is carried out in the next layout pass, so run it before reattaching.
+        PageScroller.UpdateLayout()
 
         AddHandler PageScroller.ScrollChanged, AddressOf PageScroller_ScrollChanged
     End Sub
@@ -874,6 +881,7 @@ Public Class FormularDialog : Inherits System.Windows.Window : Implements System
     ''' </summary>
     Private Sub Window_PreviewMouseWheel(ByVal sender As Object, ByVal e As System.Windows.Input.MouseWheelEventArgs) Handles Me.PreviewMouseWheel
         If Keyboard.Modifiers = ModifierKeys.Control Then
+            e.Handled = True
             If Math.Sign(e.Delta) > 0 Then
                 IncreaseZoom_Executed(Nothing, Nothing)
             Else
@@ -894,11 +902,12 @@ Public Class FormularDialog : Inherits System.Windows.Window : Implements System
 
     ''' <summary>
     ''' Tracks the page nearest the centre while the user scrolls. It writes the field directly, so
-    ''' there is no scroll back and no menu rebuild.
+    ''' there is no scroll back; the form menu is rebuilt only when the page changes.
     ''' </summary>
     Private Sub PageScroller_ScrollChanged(ByVal sender As System.Object, ByVal e As System.Windows.Controls.ScrollChangedEventArgs)
         Dim newIdx As Integer = getPageInCenter()
         If newIdx <> -1 Then
+            Dim seiteGewechselt As Boolean = (newIdx <> AktuelleSeiteIndex)
             'Update _AktuelleSeiteIndex immediately, otherwise it will not be in sync with
             'AktuelleSeite, until all pending events etc. are processed. This is critical
             'when calling scrollToPage().
@@ -906,6 +915,8 @@ Public Class FormularDialog : Inherits System.Windows.Window : Implements System
 
             NotifyPropertyChanged("AktuelleSeiteIndex")
             NotifyPropertyChanged("AktuelleSeiteNummer")
+
+            If seiteGewechselt Then refreshFormularMenu()
         End If
     End Sub
 
