@@ -420,22 +420,22 @@ Public Class Anwendung
     Private Shared _Hinweis As String = Nothing
     ''' <summary>
     ''' args(0) is the executable; an optional args(1) replaces the documents folder as base of all
-    ''' working paths. The quote stripping runs only after the existence test has passed on the raw
-    ''' text.
+    ''' working paths. Surrounding quotes are removed before the existence test.
     ''' </summary>
     Public Shared Function ReadStartParameter() As Boolean
         Try
             Dim args() As String = System.Environment.GetCommandLineArgs
 
             If args.Length > 1 Then
-                If Directory.Exists(args(1)) Then
-                    _PfadEigeneDateien = args(1)
-                    If Left(_PfadEigeneDateien, 1) = """" Then
-                        _PfadEigeneDateien = Mid(_PfadEigeneDateien, 2)
-                    End If
-                    If Right(_PfadEigeneDateien, 1) = """" Then
-                        _PfadEigeneDateien = Mid(_PfadEigeneDateien, 1, Len(_PfadEigeneDateien) - 1)
-                    End If
+                Dim pfad As String = args(1)
+                If Left(pfad, 1) = """" Then
+                    pfad = Mid(pfad, 2)
+                End If
+                If Right(pfad, 1) = """" Then
+                    pfad = Mid(pfad, 1, Len(pfad) - 1)
+                End If
+                If Directory.Exists(pfad) Then
+                    _PfadEigeneDateien = pfad
                 Else
                     _Hinweis = String.Format("Datenpfad {0} nicht gefunden!", args(1))
                 End If
@@ -684,6 +684,9 @@ Public Class Anwendung
             AppError.Message(ex, False)
             OutlookFound = Nothing
         End Try
+        If OutlookFound IsNot Nothing Then
+            OutlookFound.Close()
+        End If
         Return OutlookFound IsNot Nothing
     End Function
 
