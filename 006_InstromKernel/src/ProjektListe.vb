@@ -59,7 +59,7 @@ Public Class ProjektListe
 
     ''' <summary>
     ''' Example with maxLength 20: "C:\Projekte\Kunde\Anlage\Teil\Datei.prj" becomes
-    ''' "C:\...\Teil\Datei.prj". Segments are added from the end while name + collected part +
+    ''' "C:\...\Datei.prj". Segments are added from the end while "\" + name + collected part +
     ''' "C:\..." stay within 20.
     ''' </summary>
     Public Shared Function GetShortFileName(FullFileName As String, Optional maxLength As Integer = 50) As String
@@ -79,7 +79,7 @@ Public Class ProjektListe
         ' Stops at index 1, so the root segment at index 0 is never added.
         For i = Names.GetUpperBound(0) To 1 Step -1
             Dateinamen_temp = "\" & Names(i) & Dateinamen
-            If Names(i).Length + Dateinamen.Length + txtRoot.Length > maxLength Then
+            If Dateinamen_temp.Length + txtRoot.Length > maxLength Then
                 Exit For
             Else
                 Dateinamen = Dateinamen_temp

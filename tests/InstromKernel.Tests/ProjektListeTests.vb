@@ -34,7 +34,8 @@ Public Class ProjektListeTests
     Public Sub Lange_Pfade_werden_vorne_gekuerzt()
         Dim Pfad As String = "C:\Projekte\Kunde\Anlage\Teil\Datei.prj"
         Assert.Equal(Pfad, ProjektListe.GetShortFileName(Pfad))
-        Assert.Equal(Path.GetPathRoot(Pfad) & "...\Teil\Datei.prj", ProjektListe.GetShortFileName(Pfad, 20))
+        Dim Grenze As Integer = (Path.GetPathRoot(Pfad) & "...\Teil\Datei.prj").Length - 1
+        Assert.Equal(Path.GetPathRoot(Pfad) & "...\Datei.prj", ProjektListe.GetShortFileName(Pfad, Grenze))
     End Sub
 
 End Class
