@@ -264,7 +264,7 @@ Partial Public Class Kurzschluss
             If Not MesswertAnzeige Is Nothing Then
                 If Vorhanden Then
                     If Not MesswertAnzeige Is Nothing Then
-                        MesswertAnzeige.LinkedMouseFrame.Unmark()
+                        MesswertAnzeige.LinkedMouseFrame.Mark()
                     End If
                 End If
             End If
