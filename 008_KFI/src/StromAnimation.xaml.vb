@@ -171,6 +171,8 @@ Public Class StromAnimation
 
 
     Dim sbStrom As Storyboard
+    Dim sbStromVon As Double
+    Dim sbStromBis As Double
 
     Private Sub StromAnimationStopp()
 
@@ -185,8 +187,8 @@ Public Class StromAnimation
     Private Sub StromAnimationStart(ByVal DashOffset_From As Double, ByVal DashOffset_To As Double)
 
         ' This is skipped while the animation is active, so repeated Strom updates do not restart
-        ' the motion. The running animation keeps its old offsets.
-        If sbStrom Is Nothing OrElse sbStrom.GetCurrentState <> Media.Animation.ClockState.Active Then
+        ' the motion. It restarts only when the offsets differ from the running ones.
+        If sbStrom Is Nothing OrElse sbStrom.GetCurrentState <> Media.Animation.ClockState.Active OrElse sbStromVon <> DashOffset_From OrElse sbStromBis <> DashOffset_To Then
             Dim DemStromAnimation As New DoubleAnimation
             DemStromAnimation.From = DashOffset_From
             DemStromAnimation.To = DashOffset_To
@@ -210,6 +212,8 @@ Public Class StromAnimation
 
             sbStrom.Children.Add(DemStromAnimation)
 
+            sbStromVon = DashOffset_From
+            sbStromBis = DashOffset_To
             sbStrom.Begin()
         End If
 
