@@ -151,7 +151,7 @@ Public Class clsWirkungsbereich
         ElseIf Ip > Ip34_max Then
             Return 0.01
         Else
-            Return 10
+            Return Double.PositiveInfinity
         End If
     End Function
 
