@@ -40,9 +40,10 @@ Public Class VerteilerConfigCtrl
 
     Private Property AnzahlPole As Integer
         Get
-            ' With no selection, the pole count reads as 0 and the device count reads as 1.
+            ' With no selection, the pole count reads as the stored count and the device count as 1.
             If ComboBoxAnzahlPole.SelectedItem IsNot Nothing Then
                 Return DirectCast(ComboBoxAnzahlPole.SelectedItem, ComboboxEintrag).Anzahl
+            ElseIf _vo IsNot Nothing Then : Return _vo.Param_AnzahlPole
             Else : Return 0
             End If
         End Get
@@ -53,7 +54,7 @@ Public Class VerteilerConfigCtrl
                     Exit Property
                 End If
             Next
-            ComboBoxAnzahlPole.SelectedItem = -1
+            ComboBoxAnzahlPole.SelectedIndex = -1
         End Set
     End Property
 
@@ -71,7 +72,7 @@ Public Class VerteilerConfigCtrl
                     Exit Property
                 End If
             Next
-            ComboBoxAnzahlGeraete.SelectedItem = -1
+            ComboBoxAnzahlGeraete.SelectedIndex = -1
         End Set
     End Property
 
@@ -102,13 +103,12 @@ Public Class VerteilerConfigCtrl
         If _vo.AnzahlGeraete_max(_vo.AnzahlPole_min) > 1 OrElse _vo.AnzahlPole_max > 1 Then
             GridAnzahl.Visibility = Windows.Visibility.Visible
 
-            Call PopulateAnzahlPole()
-
-            ' Detached while the stored pole count is selected, so that the change does not refill
-            ' the device list and overwrite the PLE value loaded from the object with the pole
-            ' default. The handler is attached only here, so pole changes take effect only after
-            ' the control has been filled once.
+            ' Detached while the pole list is refilled and the stored pole count is selected, so
+            ' that the change does not refill the device list and overwrite the PLE value loaded
+            ' from the object with the pole default. The handler is attached only here, so pole
+            ' changes take effect only after the control has been filled once.
             RemoveHandler ComboBoxAnzahlPole.SelectionChanged, AddressOf ComboBoxAnzahlPole_SelectionChanged
+            Call PopulateAnzahlPole()
             AnzahlPole = _vo.Param_AnzahlPole
             AddHandler ComboBoxAnzahlPole.SelectionChanged, AddressOf ComboBoxAnzahlPole_SelectionChanged
 
