@@ -29,6 +29,8 @@ Partial Public Class VerteilerConfigCtrlKlemme
             If Not ComboBoxAnzahlPole.SelectedItem Is Nothing Then
                 Dim comboBoxEintrag As ComboboxEintrag = DirectCast(ComboBoxAnzahlPole.SelectedItem, ComboboxEintrag)
                 Return comboBoxEintrag.Anzahl
+            ElseIf Not _vo Is Nothing Then
+                Return _vo.Param_AnzahlPole
             Else
                 Return 0
             End If
@@ -41,7 +43,7 @@ Partial Public Class VerteilerConfigCtrlKlemme
                     Exit Property
                 End If
             Next
-            ComboBoxAnzahlPole.SelectedItem = -1
+            ComboBoxAnzahlPole.SelectedIndex = -1
         End Set
     End Property
     Private Property AnzahlGeraete As Integer
@@ -51,7 +53,7 @@ Partial Public Class VerteilerConfigCtrlKlemme
                 Return comboBoxEintrag.Anzahl
             Else
                 ' With no selection the device count falls back to 1. The pole count getter falls
-                ' back to 0.
+                ' back to the stored pole count.
                 Return 1
             End If
         End Get
@@ -63,7 +65,7 @@ Partial Public Class VerteilerConfigCtrlKlemme
                     Exit Property
                 End If
             Next
-            ComboBoxAnzahlGeraete.SelectedItem = -1
+            ComboBoxAnzahlGeraete.SelectedIndex = -1
         End Set
     End Property
     Public Property bbc As BezeichnungBMKCtrl
@@ -84,6 +86,7 @@ Partial Public Class VerteilerConfigCtrlKlemme
     ''' </summary>
     Private Sub initializeValues()
         If Not _vo Is Nothing Then
+            RemoveHandler ComboBoxAnzahlPole.SelectionChanged, AddressOf ComboBoxAnzahlPole_SelectionChanged
             cbIsReiheneinbaumodul.IsChecked = _vo.IsReiheneinbaumodul
             PLENumUpDown.Value = _vo.PLE
             BreiteNumUpDown.Value = _vo.VAPBreite
