@@ -276,9 +276,11 @@ Partial Public Class dlgBaustromverteiler
             With _Baustromverteiler
 
                 ' The old values are kept so a rejected connection can be written back to the
-                ' consumer.
+                ' consumer and the branch.
                 Dim PENOld As Integer = .Verbraucher.Verschaltung.Param_PEN
                 Dim LeiterOld As Integer = .Verbraucher.Verschaltung.Param_Leiter
+                Dim ZweigPENOld As Integer = .Zweig.Verschaltung.Param_PEN
+                Dim ZweigLeiterOld As Integer = .Zweig.Verschaltung.Param_Leiter
 
                 ' Consumer and branch get the same conductors and PEN scheme. Neither PEN nor PE
                 ' selected falls back to N+PE.
@@ -293,6 +295,8 @@ Partial Public Class dlgBaustromverteiler
                 If Not .VerbraucherAnVerschaltungAnpassen(.Verbraucher.Verschaltung) Then
                     .Verbraucher.Verschaltung.Param_PEN = PENOld
                     .Verbraucher.Verschaltung.Param_Leiter = LeiterOld
+                    .Zweig.Verschaltung.Param_PEN = ZweigPENOld
+                    .Zweig.Verschaltung.Param_Leiter = ZweigLeiterOld
                     Anwendung.Hinweis(Anwendung.Translate("Der Anschluss ist nicht zulässig!"), "", MessageBoxButton.OK, Nothing)
                     Exit Sub
                 End If
