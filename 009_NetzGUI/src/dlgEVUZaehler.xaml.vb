@@ -130,6 +130,7 @@ Partial Public Class dlgEVUZaehler
     End Sub
     Private Sub ZaehlerGridView_SelectionChanged(ByVal sender As Object, ByVal e As System.Windows.Controls.SelectionChangedEventArgs)
         ' Zaehler follows every selection change, and Accept stays disabled until the first one.
+        If ZaehlerGridView.SelectedItem Is Nothing Then Return
         Me.Zaehler = DirectCast(ZaehlerGridView.SelectedItem, ZahlerListenEintrag).Zaehler
         ButtonAccept.IsEnabled = True
     End Sub
