@@ -68,7 +68,7 @@ Partial Public Class dlgKlemme
         Update()
 
         ' Neutral conductor separation can only be edited when the PEN setting is ungeerdet.
-        If _Klemme.Zweig.Verschaltung.Param_PEN = Netzeditor.clsVerschaltung.enmPEN.ungeerdet Then
+        If Not _Klemme Is Nothing AndAlso _Klemme.Zweig.Verschaltung.Param_PEN = Netzeditor.clsVerschaltung.enmPEN.ungeerdet Then
             CheckBoxNeutralleitertrennung.IsEnabled = True
         Else
             CheckBoxNeutralleitertrennung.IsEnabled = False
