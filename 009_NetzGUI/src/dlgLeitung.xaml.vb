@@ -157,6 +157,7 @@ Public Class dlgLeitung
         If _bd.AnzahlStromkreise <= 1 Then              'Wenn ein Kreis gewählt, Anordnung auf disabled setzen
             AnordnungComboBox.IsEnabled = False
             If AnordnungComboBox.HasItems Then AnordnungComboBox.SelectedIndex = 0          'Anordnung vorsorglich auf ersten Eintrag setzen
+            If AnordnungComboBox.SelectedItem IsNot Nothing Then _bd.AnordnungID = DirectCast(DirectCast(AnordnungComboBox.SelectedItem, ComboBoxItem).Tag, Anordnung).ID
         Else
             AnordnungComboBox.IsEnabled = True
         End If
@@ -614,7 +615,7 @@ Public Class dlgLeitung
         Dim BezugsTemp As Double = _bd.RefVA.Bezugstemperatur
         ' Changing the temperature combo raises its own handler, which runs Compute. Calling
         ' Compute only in the other branch avoids running it twice.
-        If BezugsTemp <> Double.Parse(UmgTempCombo.SelectedValue) Then                       'bei abweichender Bezugstemperatur diese als Umgebungstemperatur übernehmen
+        If UmgTempCombo.SelectedValue Is Nothing OrElse BezugsTemp <> Double.Parse(UmgTempCombo.SelectedValue) Then                       'bei abweichender Bezugstemperatur diese als Umgebungstemperatur übernehmen
             UmgTempCombo.SelectedValue = BezugsTemp.ToString
         Else
             Compute()
