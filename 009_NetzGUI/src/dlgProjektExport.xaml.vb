@@ -234,6 +234,9 @@ Partial Public Class dlgProjektExport
 
     Private Sub ButtonStart_Click(sender As Object, e As RoutedEventArgs) Handles ButtonStart.Click
 
+        ' A previous run that is still stopping must finish before a new one can start.
+        If worker IsNot Nothing AndAlso worker.IsBusy Then Return
+
         If AnzahlAktiverAnlagen = 0 Then
             Anwendung.Hinweis(Anwendung.Translate("Es wurden noch keine Anlagen ausgewählt!"), "", MessageBoxButton.OK, Nothing)
             Return

@@ -242,6 +242,9 @@ Public Class dlgProjektImport
 
     Private Sub ButtonStart_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles ButtonStart.Click
 
+        ' A previous run that is still stopping must finish before a new one can start.
+        If worker IsNot Nothing AndAlso worker.IsBusy Then Exit Sub
+
         If AnzahlAktiverAnlagen = 0 Then
             Hinweis(Translate("Es wurden noch keine Anlagen ausgewählt!"), "", Windows.MessageBoxButton.OK, Nothing)
             Exit Sub
@@ -439,6 +442,10 @@ Public Class dlgProjektImport
                                     ProjektAnlage.Status = Translate("Benutzerabbruch")
                                     Exit For
                                 End If
+                            Else
+                                ProjektAnlage.Status = Translate("Fehler")
+                                ex = New Exception(String.Format(Translate("Die Anlage '{0}' konnte nicht gespeichert werden."), ProjektAnlage.AnlageZiel))
+                                Exit For
                             End If
                             If AnzahlFehler = 0 Then
                                 ProjektAnlage.Status = Translate("Fertig")
