@@ -691,13 +691,13 @@ Public Class dlgSicherung
     Private Sub ButtonAccept_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles ButtonAccept.Click
         Try
             ' Wenn Kennlinienelement, dann muss eine Kennlinie gewählt sein:
-            If HauptIndex < 0 OrElse ((Sicherung.GeraeteKennung = "LSFI" Or Sicherung.GeraeteKennung = "FI") AndAlso cmbNennstrom.SelectedIndex < 0) Then
+            If HauptIndex < 0 OrElse ((Sicherung.GeraeteKennung = "LSFI" Or Sicherung.GeraeteKennung = "FI") AndAlso cmbNennstrom.SelectedIndex < 0) OrElse (Sicherung.GeraeteKennung = "LSFI" AndAlso cmbFehlerstrom.SelectedIndex < 0) Then
                 Instromkernel.Anwendung.Hinweis(Instromkernel.Anwendung.Translate("Die Angaben sind nicht vollständig!"), "", System.Windows.MessageBoxButton.OK, Nothing)
             Else
                 ' The dialog only writes its changes once the check has passed. Afterwards it
-                ' closes with DialogResult True.
+                ' closes with DialogResult True, provided the own parameters were accepted.
+                If Not AcceptChanges() Then Return
                 bbc.AcceptChanges()
-                AcceptChanges()
                 vcc.AcceptChanges()
                 _Sicherung.Netz.Anlage.DeleteImportEintraege(_Sicherung)
                 Me.DialogResult = True
