@@ -499,7 +499,6 @@ Class dlgleistungsschalter
 
     Private Sub UMZ_tx_s_NumUpDown_ValueChanged(ByVal newValue As Double) Handles UMZ_tx_s_NumUpDown.ValueChanged
         If Not _Leistungsschalter Is Nothing And Not InitValue Then
-            _Leistungsschalter.Param_UMZ_tx_s = Double.Parse(CStr(UMZ_tx_s_NumUpDown.Value))
             Refresh()
             ZeichneKennlinie()
         End If
