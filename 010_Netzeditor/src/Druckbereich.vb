@@ -70,6 +70,7 @@ Public Class Druckbereich
                 ' Nothing.
                 If Rect.Width > 0 AndAlso Rect.Height > 0 Then
                     _visual = Druckbereich.DrawPrintRect(Rect, IsSelected, Name, Farbe)
+                    NotifyPropertyChanged("Visual")
                 End If
                 NotifyPropertyChanged("IsSelected")
 
