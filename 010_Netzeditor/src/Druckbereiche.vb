@@ -16,7 +16,16 @@ Public Class Druckbereiche
             Return Netz IsNot Nothing AndAlso Netz.Druckbereiche.SelectedDruckbereich IsNot Nothing
         End Function
 
-        Public Event CanExecuteChanged(sender As Object, e As EventArgs) Implements Windows.Input.ICommand.CanExecuteChanged
+        Public Custom Event CanExecuteChanged As EventHandler Implements Windows.Input.ICommand.CanExecuteChanged
+            AddHandler(value As EventHandler)
+                AddHandler Windows.Input.CommandManager.RequerySuggested, value
+            End AddHandler
+            RemoveHandler(value As EventHandler)
+                RemoveHandler Windows.Input.CommandManager.RequerySuggested, value
+            End RemoveHandler
+            RaiseEvent(sender As Object, e As EventArgs)
+            End RaiseEvent
+        End Event
 
         Public Sub Execute(parameter As Object) Implements Windows.Input.ICommand.Execute
             Netz.Druckbereiche.RemoveDruckbereich(Netz.Druckbereiche.SelectedDruckbereich)
