@@ -159,12 +159,12 @@ Public MustInherit Class VerteilerObjekt
         Dim StartText As String = ""
         Dim Zeichen As String
         Dim i As Integer = Len(BMK)
-        Do
+        Do While i > 0
             Zeichen = Mid(BMK, i, 1)
             If InStr("0123456789", Zeichen) <= 0 Then Exit Do
             StartText = Zeichen & StartText
             i -= 1
-        Loop While i <> 0
+        Loop
 
         If i > 0 Then
             Vorspan = Mid(BMK, 1, i)
@@ -543,7 +543,7 @@ Public MustInherit Class VerteilerObjekt
         ' height 150 the circles sit at y = 50 and y = 100, radius 3. Zero terminals draws
         ' nothing.
         Dim w As Double = VAPBreite / numAnschluesse
-        Dim x As Integer = 0
+        Dim x As Double = 0
         For i As Integer = 0 To numAnschluesse - 1
             dc.DrawEllipse(Nothing, VAPPen, New Point(x + w / 2, 0.3 * VAPHoehe + 5), 3, 3)
             dc.DrawEllipse(Nothing, VAPPen, New Point(x + w / 2, 0.7 * VAPHoehe - 5), 3, 3)

@@ -141,7 +141,7 @@ Public Class clsSchalter
 
         Me.DrawHalbrahmenVAP(dc, 0, 0)
 
-        Dim x As Integer = 0
+        Dim x As Double = 0
         For i As Integer = 0 To Me.Param_AnzahlGeraete * AnzahlPole - 1
             ' One body per device, drawn at its first pole and spanning all of that device's
             ' poles.
