@@ -174,7 +174,7 @@ Public Class clsExportImportAssociation
             VerbraucherId = EquipmentList(0)
             For Each id As Integer In EquipmentList
                 Dim Verbraucher = (From x As clsVerbraucherDB.stcVerbraucher2 In VerbraucherListe Where x.VerbraucherID = id Select x.Name).FirstOrDefault
-                If InStr(Kennung, Verbraucher) > 0 Then
+                If Not String.IsNullOrEmpty(Verbraucher) AndAlso InStr(Kennung, Verbraucher) > 0 Then
                     VerbraucherId = id
                     Exit For
                 End If
