@@ -43,7 +43,7 @@ Partial Public Class clsLeistungsschalter
         Param(cParam_UMZ_Ixx) = "500"
         Param(cParam_UMZ_txx_ms) = "300"
         ' Written with '.' to match the Val parsing in the typed properties.
-        Param(cParam_AMZ_alpha) = "0.002"
+        Param(cParam_AMZ_alpha) = "0.02"
         Param(cParam_AMZ_k) = "0.14"
 
         Param(cParam_Baustromverteilerelement) = "False"
