@@ -1116,6 +1116,7 @@ Public MustInherit Class clsNetzBearbeiten
 
             If Not Netz.NetzBefehle.Kopieren.CanExecute(Nothing) Then Return False
 
+            Zwischenablage_alt = Zwischenablage
             Zwischenablage = Nothing
 
 
