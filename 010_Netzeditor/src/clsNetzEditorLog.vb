@@ -58,9 +58,9 @@ Public Class clsNetzEditorLog
             ' The name is taken once and reused in the message, so the message names the file
             ' actually written even if the clock moves on meanwhile.
             Dim FileName As String = LogFileName
-            WriteBefehlListe(FileName)
+            Dim Geschrieben As Boolean = WriteBefehlListe(FileName)
             BefehlListe.Clear()
-            InstromKernel.Anwendung.Hinweis(InstromKernel.Anwendung.Translate("Fehlerprotokoll {0} wurde erstellt.", FileName), "", System.Windows.MessageBoxButton.OK, Nothing)
+            If Geschrieben Then InstromKernel.Anwendung.Hinweis(InstromKernel.Anwendung.Translate("Fehlerprotokoll {0} wurde erstellt.", FileName), "", System.Windows.MessageBoxButton.OK, Nothing)
         Catch ex As Exception
             SyviNor.AppError.Message(ex, False)
         End Try
@@ -76,8 +76,7 @@ Public Class clsNetzEditorLog
             sFehler = InstromKernel.Anwendung.Translate("Objekt {0} konnte nicht erstellt werden", Kennung)
             ' The error text becomes the last line of the file, after the logged commands.
             BefehlListe.Add(sFehler)
-            WriteBefehlListe(FileName)
-            InstromKernel.Anwendung.Fehler(sFehler, InstromKernel.Anwendung.Translate("Fehlerprotokoll {0} wurde erstellt.", FileName), System.Windows.MessageBoxButton.OK, Nothing)
+            InstromKernel.Anwendung.Fehler(sFehler, If(WriteBefehlListe(FileName), InstromKernel.Anwendung.Translate("Fehlerprotokoll {0} wurde erstellt.", FileName), ""), System.Windows.MessageBoxButton.OK, Nothing)
         Catch ex As Exception
             SyviNor.AppError.Message(ex, False)
         End Try
@@ -98,8 +97,7 @@ Public Class clsNetzEditorLog
                 BefehlListe.Add(Zeile)
             Next
 
-            WriteBefehlListe(FileName)
-            InstromKernel.Anwendung.Fehler(sFehler, InstromKernel.Anwendung.Translate("Fehlerprotokoll {0} wurde erstellt.", FileName), System.Windows.MessageBoxButton.OK, Nothing)
+            InstromKernel.Anwendung.Fehler(sFehler, If(WriteBefehlListe(FileName), InstromKernel.Anwendung.Translate("Fehlerprotokoll {0} wurde erstellt.", FileName), ""), System.Windows.MessageBoxButton.OK, Nothing)
         Catch ex As Exception
             SyviNor.AppError.Message(ex, False)
         End Try
