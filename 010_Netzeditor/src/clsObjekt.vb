@@ -290,9 +290,9 @@ Public MustInherit Class clsObjekt
                 Case editorModus.Drucken
                     Dim dbk As Druckbereich = Netz.Druckbereiche.SelectedDruckbereich
                     ' In print mode a selection only counts while a print area with nonzero width
-                    ' and height is selected; then any set bit counts.
+                    ' and height is selected; then the print bit counts.
                     If (dbk Is Nothing) OrElse dbk.Rect.Width = 0 OrElse dbk.Rect.Height = 0 Then Return False
-                    Return CUInt(_Selected) <> 0
+                    Return (_Selected And SelectionType.Drucken) <> 0
                 Case Else
                     Return False
             End Select
@@ -637,7 +637,7 @@ Public MustInherit Class clsObjekt
                     Spalte(pos) = CInt(CType(OE, clsZweig).FehlerStatus)
                 End If
 
-                Return False
+                Return True
             End If
         Catch ex As Exception
             AppError.Message(ex, False)
