@@ -325,14 +325,16 @@ Public Class clsProjekt
     ''' <summary>Anlageninitialisierung:
     ''' Titelliste und Spannungsfallberechnung wird aus der DB geladen.</summary>
     Private Function InitVerbraucherTitelliste() As Boolean
+        Dim VerbrauchrDB As Verbraucher.clsVerbraucherDB = Nothing
         Try
-            Dim VerbrauchrDB As New Verbraucher.clsVerbraucherDB(Anwendung.VerbraucherDatenbank, Anwendung.Gruppendatei, Anwendung.Benutzer, Anwendung.Passwort, "DE", True)
+            VerbrauchrDB = New Verbraucher.clsVerbraucherDB(Anwendung.VerbraucherDatenbank, Anwendung.Gruppendatei, Anwendung.Benutzer, Anwendung.Passwort, "DE", True)
             VerbrauchrDB.InitTiteliste()
-            VerbrauchrDB.Close()
             Return True
         Catch ex As Exception
             AppError.Message(ex)
             Return False
+        Finally
+            If VerbrauchrDB IsNot Nothing Then VerbrauchrDB.Close()
         End Try
     End Function
 
