@@ -1750,6 +1750,7 @@ Public Class clsProjektDB
             AppError.Message(ex)
             Return False
         Finally
+            If DB.cnn IsNot Nothing AndAlso DB.cnn.State <> System.Data.ConnectionState.Closed Then DB.Close()
             DB = Nothing
         End Try
     End Function
@@ -1809,6 +1810,9 @@ Public Class clsProjektDB
         End Try
     End Function
 
+    ''' <summary>True when UpgradeDB_InstromPro4 added Kurzschlussschutz on this upgrade run.</summary>
+    Private Shared MotorschutzNeu As Boolean
+
     ''' <summary>
     ''' Each Alter or Create runs on every upgrade and may fail when the column or table already
     ''' exists. Where an Update depends on a new column, it sits under an If that takes a result of
@@ -1822,7 +1826,8 @@ Public Class clsProjektDB
             'Neue Parameter beim Motorschutz
             DB.ExecuteNonQuery("Alter Table Motorschutz add Column Kurzschluss Double")
             DB.ExecuteNonQuery("Alter Table Motorschutz add Column Einstellverh Double")
-            If DB.ExecuteNonQuery("Alter Table Motorschutz add Column Kurzschlussschutz Logical") >= 0 Then
+            ' UpgradeDB_InstromPro4 runs first and may already have added Kurzschlussschutz.
+            If DB.ExecuteNonQuery("Alter Table Motorschutz add Column Kurzschlussschutz Logical") >= 0 OrElse MotorschutzNeu Then
                 DB.ExecuteNonQuery("Update Motorschutz Set Kurzschlussschutz=Yes, Kurzschluss=12, Einstellverh=1.6")
                 ' Einstellverh was set to 1.6 on the line above, so a row with EinstellWert 10
                 ' gets EinstellBereich_max 16. Rows with EinstellWert 0 or less keep their
@@ -1974,7 +1979,8 @@ Public Class clsProjektDB
             DB.ExecuteNonQuery("Alter Table SPGFALL add Column Trafo_Anzahl Integer")
 
             'für Motorschutz
-            If DB.ExecuteNonQuery("Alter Table Motorschutz add Column Kurzschlussschutz Logical") >= 0 Then
+            MotorschutzNeu = DB.ExecuteNonQuery("Alter Table Motorschutz add Column Kurzschlussschutz Logical") >= 0
+            If MotorschutzNeu Then
                 DB.ExecuteNonQuery("Alter Table Motorschutz add Column Kurzschluss double")
                 DB.ExecuteNonQuery("Alter Table Motorschutz add Column Einstellverh double")
                 DB.ExecuteNonQuery("Alter Table Motorschutz add Column ISchaltverm double")
@@ -2005,7 +2011,7 @@ Public Class clsProjektDB
         Try
             'Charakteristik die an 4 Stellen in der Sicherung hatte (die letzte immer in leer - weil nicht belegt)
             If DB.ExecuteNonQuery("Update Sicherung Set Charakteristik2=Charakteristik_X, Sicherung2ID=SicherungID_X, Nennstrom2=Nennstrom_X WHERE Bauform='LSFI'") >= 0 Then
-                If DB.ExecuteNonQuery("Alter Table Sicherung drop Charakteristik_X") > 0 Then
+                If DB.ExecuteNonQuery("Alter Table Sicherung drop Charakteristik_X") >= 0 Then
                     DB.ExecuteNonQuery("Alter Table Sicherung drop Nennstrom_X")
                     DB.ExecuteNonQuery("Alter Table Sicherung drop SicherungID_X")
                     DB.ExecuteNonQuery("Alter Table Sicherung drop Nennstrom2_X")
@@ -2083,7 +2089,7 @@ Public Class clsProjektDB
             ' Widens Hersteller2 and, when that succeeds, appends Hersteller3 to it after a CR LF.
             ' Values "A" and "BC" give "A", CR LF, "BC". With Len > 1, a one-character Hersteller3
             ' is not carried over.
-            If DB.ExecuteNonQuery("Alter Table Deckblatt Alter Column Hersteller2 Text(255)") Then
+            If DB.ExecuteNonQuery("Alter Table Deckblatt Alter Column Hersteller2 Text(255)") >= 0 Then
                 ' Hersteller3 an Hersteller2 anhängen
                 DB.ExecuteNonQuery("Update Deckblatt Set Hersteller2=Hersteller2 & chr(13) & chr(10) & Hersteller3 where len(Hersteller3) > 1")
             End If
