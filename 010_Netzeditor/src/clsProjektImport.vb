@@ -181,6 +181,8 @@ Public Class clsProjektImport
                     Netz.VerteilungOut.Param_Kommentar = Def.GetKommentar(ImportAnlage.xa)
                     err = XML_Rekursion(ImportAnlage.xa, Netz.VerteilungOut)
                 End If
+            Else
+                err = New Exception(Translate("Die Kabeldatenbank kann nicht geöffnet werden."))
             End If
             ' This step runs only for GMC_Profitest files.
             If err Is Nothing AndAlso Def.Typ = enmXML_Typ.GMC_Profitest Then
@@ -505,7 +507,7 @@ RCD_Prüfen:
                 End If
             End If
 
-            Zweig.Leitung.Param_BauartID = "NYM-J 5x"
+            If xs Is Nothing Then Zweig.Leitung.Param_BauartID = "NYM-J 5x"
 
             Zweig.Out_Verteilung.Param_Name = Zweig.Param_ImportExportId
             Zweig.Out_Verteilung.Param_ImportExportId = Zweig.Param_ImportExportId
@@ -1130,7 +1132,7 @@ RCD_Prüfen:
             Verbraucher.Param_AnzahlGeraete = Anzahl
             Verbraucher.Param_ImportExportId = Def.GetID(xc)
             Verbraucher.Param_CadObjectId = Def.GetCadObjectId(xc)
-            Verbraucher.Param_ArticleId = Def.GetArticleId(xv)
+            Verbraucher.Param_ArticleId = Def.GetArticleId(xc)
             If Def.Typ <> enmXML_Typ.GMC_Profitest Then
                 Verbraucher.BMK = Def.GetName(xc, False)
             End If
