@@ -5,10 +5,9 @@
 Public Class clsProtokollEintrag : Implements ComponentModel.INotifyPropertyChanged
 
     ''' <summary>
-    ''' Shared by all entries: every constructor call replaces it, so Loeschen flags the net passed
-    ''' to the most recently created entry.
+    ''' Held per entry: Loeschen flags the net passed to this entry's constructor.
     ''' </summary>
-    Private Shared Property Netz As clsNetz
+    Private Property Netz As clsNetz
     Public Property Nr As Integer
     Public Property ObjektId As Integer
     Public Property Klemme As Integer = 1
@@ -44,8 +43,7 @@ Public Class clsProtokollEintrag : Implements ComponentModel.INotifyPropertyChan
                 _Loeschen = value
                 RaiseEvent PropertyChanged(Me, New ComponentModel.PropertyChangedEventArgs("Loeschen"))
 
-                ' Requires that at least one entry has been constructed; until then Netz is
-                ' Nothing.
+                ' Netz is the net passed to this entry's constructor.
                 Netz.NetzBefehle.Changed = True
             End If
         End Set
@@ -53,7 +51,7 @@ Public Class clsProtokollEintrag : Implements ComponentModel.INotifyPropertyChan
 
 
     Sub New(Netz As clsNetz, Nr As Integer, ObjektId As Integer, ImportId As String, _Bezeichnung As String, Kommentar As String, Meldung As String, Optional Klemme As Integer = 1)
-        clsProtokollEintrag.Netz = Netz
+        Me.Netz = Netz
         Me.Nr = Nr
         Me.ObjektId = ObjektId
         Me.Klemme = Klemme
