@@ -380,7 +380,7 @@ Public Class clsPruefParam
                     End If
                 End If
             Else
-                e = New Exception(CInt(Anwendung.Hinweis(Anwendung.Translate("Fehler beim Zusammenstellen der Prüfungsdaten"), "", System.Windows.MessageBoxButton.OK, Nothing)))
+                e = New Exception(Anwendung.Translate("Fehler beim Zusammenstellen der Prüfungsdaten"))
                 ok = False
             End If
 
