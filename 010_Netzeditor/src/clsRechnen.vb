@@ -159,9 +159,9 @@ Friend Class clsRechnen
                 End If
             Loop
 
-            ' Results are written out only when this holds; after MaxIterationen passes nothing is
-            ' transferred.
-            If Iterations < MaxIterationen Then
+            ' Results are written out only when this holds; after more than MaxIterationen passes
+            ' nothing is transferred.
+            If Iterations <= MaxIterationen Then
 
                 'Knotensparnnungen in  Verteilung schieben ___________________________
                 For Each Knoten In Struktur.Knoten
