@@ -854,9 +854,8 @@ Public Class clsSymbole
             dc.DrawLine(Symbol_Pen2, New Point(0, 50), New Point(20, 50))
             dc.DrawLine(Symbol_Pen2, New Point(85, 50), New Point(100, 50))
 
-            ' Optionen.Text is required here because it is passed on without a check, and
-            ' FormattedText rejects Nothing. The label sits below the box at y = 92.
-            DrawSymbolTextCenter(dc, Optionen.Text, 0, 92, 100, 16, False)
+            ' The label sits below the box at y = 92, and only when text is set.
+            If Not String.IsNullOrEmpty(Optionen.Text) Then DrawSymbolTextCenter(dc, Optionen.Text, 0, 92, 100, 16, False)
 
             If Anwendung.Programm.DebugAnzeige > 0 Then Testausgabe(dc)
 
