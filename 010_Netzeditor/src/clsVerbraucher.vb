@@ -555,7 +555,7 @@ Public Class clsVerbraucher
 
     Public Property Param_Wirkungsgrad() As Double
         Get
-            Return (CDbl(Me.Parameter(cParam_Wirkungsgrad)))
+            Return (Val(Me.Parameter(cParam_Wirkungsgrad)))
         End Get
         Set(ByVal value As Double)
             ' Values outside (0, 100] are dropped and the old efficiency stays. This keeps the 100
@@ -1149,7 +1149,7 @@ Public Class clsVerbraucher
             ' written above.
             If Trim(Me.Param_Anforderung) <> "" Then
                 Me.SetInfoZeile(ProjektInfo(4), Anwendung.Translate("Anforderungsklasse"), Me.Anforderungsklasse)
-                Me.SetInfoZeile(ProjektInfo(5), Anwendung.Translate("Schutzpegel."), SyviNor.clsTools.FormatEinheit(Me.Param_Schutzpegel, "V"))
+                Me.SetInfoZeile(ProjektInfo(5), Anwendung.Translate("Schutzpegel."), SyviNor.clsTools.FormatEinheit(Me.Param_Schutzpegel * 1000, "V"))
             End If
             If Me.Param_An Then
                 Me.SetInfoZeile(ProjektInfo(7), Anwendung.Translate("Ein"), Anwendung.Translate("ja"))
