@@ -389,23 +389,23 @@ Public Class clsXDoc
     End Function
 
     ''' <summary>
-    ''' A missing attribute or a Nothing element ends in the Catch and gives Nothing, so callers
-    ''' check with String.IsNullOrEmpty.
+    ''' A missing attribute or a Nothing element ends in the Catch and gives DefaultValue (Nothing
+    ''' unless given), so callers check with String.IsNullOrEmpty.
     ''' </summary>
     Public Shared Function GetAttributeString(ByVal xe As XElement, ByVal AttributName As String, Optional ByVal DefaultValue As String = Nothing) As String
         Try
             Return xe.Attribute(AttributName).Value
         Catch ex As Exception
-            Return Nothing
+            Return DefaultValue
         End Try
     End Function
 
     Public Shared Function GetAttributeInteger(ByVal xe As XElement, ByVal AttributName As String, Optional ByVal DefaultValue As Integer = 0) As Integer
         Try
-            ' A missing attribute or a value CInt cannot convert gives 0.
+            ' A missing attribute or a value CInt cannot convert gives DefaultValue.
             Return CInt(xe.Attribute(AttributName).Value)
         Catch ex As Exception
-            Return 0
+            Return DefaultValue
         End Try
     End Function
 

@@ -6,7 +6,7 @@ Public Class XDocTests
         Dim xe = XElement.Parse("<Circuit id=""K1"" Length=""12 m"" numberofconduction=""5"" position=""x"" ocp_position=""3"" />")
         Dim d As New clsXDoc(enmXML_Typ.ELEKTROmanager)
         Assert.Equal("K1", d.GetID(xe))
-        Assert.Null(clsXDoc.GetAttributeString(xe, "fehlt", "vorgabe"))
+        Assert.Equal("vorgabe", clsXDoc.GetAttributeString(xe, "fehlt", "vorgabe"))
         Assert.Equal(5, clsXDoc.GetAttributeInteger(xe, "numberofconduction"))
         Assert.Equal(0, clsXDoc.GetAttributeInteger(xe, "id"))
         Assert.Equal(12.0, d.GetLeitungsLaenge(xe), 9)
