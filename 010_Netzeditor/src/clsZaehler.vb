@@ -256,8 +256,11 @@ Public Class clsZaehler
             Bezeichnung = Anwendung.Translate("EVU-Zähler")
         ElseIf Param_Typ = 1 Then
             Bezeichnung = Anwendung.Translate("Zwischenzähler")
+        ElseIf Param_Typ = -1 Then
+            ' Type -1 draws no type text, as in the info lines.
+            Bezeichnung = ""
         Else
-            ' Unlike the shared Bezeichnung, drawing fails for any type other than 0 or 1.
+            ' Unlike the shared Bezeichnung, drawing fails for any type other than -1, 0 or 1.
             Throw New Exception("Unbekannter Zählertyp.")
         End If
 
