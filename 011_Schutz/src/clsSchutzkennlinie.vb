@@ -649,11 +649,11 @@ Public Class clsSchutzkennlinie
                 x = 0
             Else
 
-                ' Runs until the bracket is narrower than 1e-15 in absolute terms. Each step moves
-                ' alpha to the secant root.
+                ' Runs until the bracket is narrower than 1e-15, taken relative to alpha once alpha
+                ' exceeds 1. Each step moves alpha to the secant root.
                 While True
                     'Iteration durch Regula Falsi
-                    If Math.Abs(alpha - Eingrenzung) < 10 ^ -15 Then
+                    If Math.Abs(alpha - Eingrenzung) < 10 ^ -15 * Math.Max(1.0, Math.Abs(alpha)) Then
                         Exit While
                     End If
                     Dim m As Double = (gamma - beta) / (alpha - Eingrenzung)
@@ -718,7 +718,7 @@ Public Class clsSchutzkennlinie
                 End If
             End If
 
-            Return True
+            Return Interpolation
         Catch ex As Exception
             _LastException = ex
             Return False
@@ -766,8 +766,8 @@ Public Class clsSchutzkennlinie
 
             ' TridiagonalMatrix takes right-hand side, sub-, super- and main diagonal in that
             ' order, hence d, a, c, b. The solution h covers interior knots 1 to n-1 only; cs(0) =
-            ' 0 is the natural end condition.
-            If TridiagonalMatrix(d, a, c, b, h, n - 2) Then
+            ' 0 is the natural end condition. A single interval has no interior knot to solve for.
+            If n < 2 OrElse TridiagonalMatrix(d, a, c, b, h, n - 2) Then
                 cs(0) = 0
                 For i = 1 To n - 1
                     cs(i) = h(i - 1)
@@ -819,7 +819,7 @@ Public Class clsSchutzkennlinie
 
             ReDim p(n)
             ReDim q(n)
-            ReDim e(n - 1)
+            ReDim e(n)
             ReDim f(n)
 
             p(0) = d(0)        'p() = Zeilenmultiplikator
@@ -832,7 +832,7 @@ Public Class clsSchutzkennlinie
                     e(i) = c(i) / p(i)
                 Next i
 
-                p(n) = d(n) - (b(n) * e(n - 1))
+                If n > 0 Then p(n) = d(n) - (b(n) * e(n - 1))
 
                 ' Forward elimination of the right-hand side with the same pivots.
                 f(0) = a(0) / p(0)

@@ -57,6 +57,23 @@ Public Class KennlinieTests
     End Sub
 
     <Fact>
+    Public Sub Kennlinien_mit_zwei_oder_drei_Punkten()
+        Dim Drei As New clsSchutzkennlinie(Punkte(10, 100, 20, 10, 100, 0.1), Punkte(15, 100, 30, 10, 150, 0.1))
+        Assert.InRange(Drei.t_max(20, Nothing), 10.001, 99.999)
+        Assert.Null(Drei.LastException)
+        Dim Zwei As New clsSchutzkennlinie(Punkte(10, 100, 100, 1), Punkte(10, 100, 100, 1))
+        Assert.Equal(10.0, Zwei.t_max(Math.Sqrt(1000), Nothing), 6)
+    End Sub
+
+    <Fact>
+    Public Sub Lange_Abschnitte_enden()
+        Dim Lang As New clsSchutzkennlinie(Punkte(1, 100000.0, 1000000.0, 0.001, 10000000.0, 0.0001, 100000000.0, 0.00001),
+                                           Punkte(1, 100000.0, 1000000.0, 0.001, 10000000.0, 0.0001, 100000000.0, 0.00001))
+        Dim Lauf = Threading.Tasks.Task.Run(Function() Lang.t_max(47863, Nothing) + Lang.Ip_max(0.14, Nothing))
+        Assert.True(Lauf.Wait(5000))
+    End Sub
+
+    <Fact>
     Public Sub Sicherung_Anzeige()
         Threading.Thread.CurrentThread.CurrentCulture = New CultureInfo("de-DE")
         Dim s As New Sicherung With {.IBemessung = 16, .Charakteristik = "B"}
