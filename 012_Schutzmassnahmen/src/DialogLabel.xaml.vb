@@ -16,7 +16,7 @@ Public Class DialogLabel
     Public Shared K2Property As DependencyProperty = DependencyProperty.Register("K2", GetType(String), GetType(DialogLabel), New PropertyMetadata("K2"))
     Public Shared OperatorProperty As DependencyProperty = DependencyProperty.Register("Operator", GetType(String), GetType(DialogLabel), New PropertyMetadata(""))
     Public Shared EinheitProperty As DependencyProperty = DependencyProperty.Register("Einheit", GetType(String), GetType(DialogLabel), New PropertyMetadata(""))
-    Public Shared RelativeFontSizeProperty As DependencyProperty = DependencyProperty.Register("RelativeFontSize in %", GetType(Integer), GetType(DialogLabel), New PropertyMetadata(75))
+    Public Shared RelativeFontSizeProperty As DependencyProperty = DependencyProperty.Register("RelativeFontSize", GetType(Integer), GetType(DialogLabel), New PropertyMetadata(75))
 
     ''' <summary>
     ''' Hides the inherited Width and sizes only LabelGrid; the control's own Width is not
