@@ -9,7 +9,7 @@ Public Class Klemme
 
     Public Shared RahmenfarbeProperty As DependencyProperty = DependencyProperty.Register("Rahmenfarbe", _
                                                                             GetType(Color), GetType(Klemme), _
-                                                                            New PropertyMetadata(Colors.Black))
+                                                                            New PropertyMetadata(Colors.Black, New PropertyChangedCallback(AddressOf OnRahmenfarbeChanged)))
     Public Property Rahmenfarbe() As Color
         Get
             Dim Wert = GetValue(RahmenfarbeProperty)
@@ -23,6 +23,11 @@ Public Class Klemme
             Display()
         End Set
     End Property
+
+    Private Shared Sub OnRahmenfarbeChanged(ByVal d As DependencyObject, ByVal e As DependencyPropertyChangedEventArgs)
+        Dim k = TryCast(d, Klemme)
+        If k IsNot Nothing Then k.Display()
+    End Sub
 
     Private Sub Display()
         Try
