@@ -93,7 +93,11 @@ Namespace My
                     ' The type is recorded before New T() runs, so a re-entrant call from that
                     ' constructor is detected.
                     s_WindowBeingCreated.Add(GetType(T), Nothing)
-                    Return New T()
+                    Try
+                        Return New T()
+                    Finally
+                        s_WindowBeingCreated.Remove(GetType(T))
+                    End Try
                 Else
                     Return instance
                 End If
