@@ -36,7 +36,7 @@ Public Class GebundenerMesswert
                 ' The partner frame is pointed at this control's frame, making the link mutual.
                 ' Passing Nothing clears only this side.
                 value.LinkedMouseFrame = MouseFrame
-                myMouseFrame.LinkedMouseFrame = MouseFrame
+                myMouseFrame.LinkedMouseFrame = value
             End If
         End Set
     End Property

@@ -40,7 +40,7 @@ Public Class GebundenerMesswert
             If value IsNot Nothing Then
                 ' The given frame is pointed back at this control's frame.
                 value.LinkedMouseFrame = Me.MouseFrame
-                myMouseFrame.LinkedMouseFrame = Me.MouseFrame
+                myMouseFrame.LinkedMouseFrame = value
             End If
         End Set
     End Property
@@ -54,7 +54,7 @@ Public Class GebundenerMesswert
             ' Same pattern as LinkedMouseFrame, on the second link slot of both frames.
             If value IsNot Nothing Then
                 value.LinkedMouseFrame2 = MouseFrame
-                myMouseFrame.LinkedMouseFrame2 = MouseFrame
+                myMouseFrame.LinkedMouseFrame2 = value
             End If
         End Set
     End Property
@@ -68,7 +68,7 @@ Public Class GebundenerMesswert
             ' Same pattern on the third link slot.
             If value IsNot Nothing Then
                 value.LinkedMouseFrame3 = Me.MouseFrame
-                myMouseFrame.LinkedMouseFrame3 = Me.MouseFrame
+                myMouseFrame.LinkedMouseFrame3 = value
             End If
         End Set
     End Property
