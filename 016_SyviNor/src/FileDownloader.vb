@@ -130,7 +130,10 @@ Public Class FileDownloader
         _worker.ReportProgress(0, New DownloadState(uriSource, sizeTotal, sizeDone, 0.0))
 
         ' FileStream zum Schreiben
-        Dim fsTarget As New FileStream(_pathTarget, FileMode.Create)
+        Dim fsTarget As FileStream = Nothing
+        Dim speed As Double = 0
+        Try
+        fsTarget = New FileStream(_pathTarget, FileMode.Create)
 
         ' Stopwatch zur Geschwindigkeitsberechnung
         Dim stopWatch As New Stopwatch
@@ -139,7 +142,6 @@ Public Class FileDownloader
         Dim speedValues As Integer = 5
         Dim indexList As Integer = 0
         Dim sizeDoneInterval As Integer = 0
-        Dim speed As Double = 0
 
         Do
             ' Auf Abbruch prüfen
@@ -201,6 +203,15 @@ Public Class FileDownloader
             End If
 
         Loop
+        Catch
+            ' Ressourcen freigeben und unvollständige Datei entfernen
+            webResp.Close()
+            If fsTarget IsNot Nothing Then
+                fsTarget.Close()
+                File.Delete(_pathTarget)
+            End If
+            Throw
+        End Try
 
         ' Ressourcen freigeben
         webResp.GetResponseStream.Close()
