@@ -965,7 +965,7 @@ Public Class Geometrie2D
                     q.XY_to_V(0, 0)
                     Return False
                 End If
-                q.XY_to_V(-Gerade.c, Gerade.a)
+                q.XY_to_V(-Gerade.c / Gerade.a, 0)
             Else
                 ' For a non-vertical line q is the y-axis crossing (0, -c/b).
                 q.XY_to_V(0, -Gerade.c / Gerade.b)
