@@ -796,7 +796,7 @@ Public Class clsDatabase
             ' which in turn falls back to Short.
             Return Reader.GetInt64(ord)
         Catch
-            Return CType(IntegerAuslesen(Reader, ord, CType(NullValue, Short)), Long)
+            Return CType(IntegerAuslesen(Reader, ord, CType(NullValue, Integer)), Long)
         End Try
     End Function
 
@@ -1224,7 +1224,7 @@ Public Class clsDatabase
                 For Each kvp As KeyValuePair(Of String, clsParameter) In Liste
                     ' Entries outside the window are skipped but still counted, so positions stay
                     ' those of the whole list.
-                    If Not (i < _StartIndexInsert OrElse i > _EndIndexInsert) Then
+                    If Not (i < _StartIndexInsert OrElse i > EndIndexInsert) Then
                         VarName = kvp.Key
                         ParaName = "@" & VarName
                         p = kvp.Value
@@ -1261,7 +1261,7 @@ Public Class clsDatabase
                 i = 0
                 SetListe = ""
                 For Each kvp As KeyValuePair(Of String, clsParameter) In Liste
-                    If Not (i < _StartIndexUpdate OrElse i > _EndIndexUpdate) Then
+                    If Not (i < _StartIndexUpdate OrElse i > EndIndexUpdate) Then
                         VarName = kvp.Key
                         ParaName = "@" & VarName
                         p = kvp.Value
