@@ -77,7 +77,7 @@ Public Class clsMathe
         If Wert >= dblWert * 5 Then
             Mantisse = 5
             Return dblWert * 5
-        ElseIf Wert > dblWert * 2 Then
+        ElseIf Wert >= dblWert * 2 Then
             Mantisse = 2
             Return dblWert * 2
         Else
@@ -123,8 +123,8 @@ Public Class clsMathe
                 Return False
             End If
             ' y0 and y1 keep opposite signs, so [x0, x1] always brackets the root. Iteration stops
-            ' once the bracket is narrower than 1e-15 in absolute terms.
-            Do While (Math.Abs(x1 - x0) >= 1.0E-15)
+            ' once the bracket is narrower than 1e-15, scaled by |x1| when |x1| exceeds 1.
+            Do While (Math.Abs(x1 - x0) >= 1.0E-15 * Math.Max(1.0, Math.Abs(x1)))
                 Dim X_neu As Double
                 Dim y_neu As Double
                 Dim m As Double = (y1 - y0) / (x1 - x0)

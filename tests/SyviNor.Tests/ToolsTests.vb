@@ -15,6 +15,14 @@ Public Class ToolsTests
     End Sub
 
     <Fact>
+    Public Sub Pegasus_endet_bei_Wurzel_ueber_8()
+        Dim X As Double
+        Dim Lauf = Threading.Tasks.Task.Run(Function() clsMathe.PegasusMethode(-65, 0, 1, 0, 0, 100, X))
+        Assert.True(Lauf.Wait(5000))
+        Assert.Equal(Math.Sqrt(65), X, 12)
+    End Sub
+
+    <Fact>
     Public Sub Runden_auf_Zehnerpotenzen_und_2_5_10()
         Dim m As Integer
         Assert.Equal(100.0, clsMathe.Runden_10_max(35))
