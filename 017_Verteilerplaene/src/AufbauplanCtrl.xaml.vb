@@ -215,7 +215,10 @@ Class AufbauplanCtrl
         _DraggedObjekt = Nothing
         _PossibleDragObjekt = Nothing
         _isDragging = False
-        If cancelSelection Then _SelectedObjekt = Nothing
+        If cancelSelection AndAlso _SelectedObjekt IsNot Nothing Then
+            _SelectedObjekt = Nothing
+            NotifyPropertyChanged("SelectedObjekt")
+        End If
         Fenster.Cursor = Cursors.Arrow
         If refreshArea Then Refresh()
     End Sub
@@ -355,16 +358,16 @@ Class AufbauplanCtrl
     Private Sub AreaScroller_PreviewMouseUp(sender As Object, e As MouseButtonEventArgs) Handles AreaScroller.PreviewMouseUp
         Dim VAPpos As Point = e.GetPosition(Drawing)
         Dim Diff As Vector = VAPpos - _initialDragPosition
+        Dim r As Rect = New Rect(0, 0, AreaScroller.ViewportWidth, AreaScroller.ViewportHeight)
         If Not _isDragging Then
             'click on background -> deselect
-            Dim r As Rect = New Rect(0, 0, AreaScroller.ViewportWidth, AreaScroller.ViewportHeight)
             If e.ChangedButton = MouseButton.Left AndAlso r.Contains(e.GetPosition(AreaScroller)) Then
                 ' Holding Ctrl steps to the next object under the pointer instead of reselecting
                 ' the current one.
                 SelectedObjekt = GetObjectForPoint(VAPpos, _
                                                    Keyboard.IsKeyDown(Key.LeftCtrl) OrElse Keyboard.IsKeyDown(Key.RightCtrl))
             End If
-        Else
+        ElseIf r.Contains(e.GetPosition(AreaScroller)) Then
             'drag&drop beendet -> versuch dragged objekt auf VAP einzufügen
             'Hier auf raster einloggen
             Dim VAPPosNeu As New Point(_DraggedObjekt.VAPPosition.X + Diff.X, _DraggedObjekt.VAPPosition.Y + Diff.Y)
