@@ -173,6 +173,7 @@ Public Class SLP_Befehle
         End Sub
 
         Public Overrides Function CanExecute(parameter As Object) As Boolean
+            If _Befehle.SLPFenster Is Nothing Then Return False
             Dim sel = _Befehle.SLPFenster.Selection
             Return sel IsNot Nothing AndAlso sel.Objekt IsNot Nothing
         End Function
@@ -201,6 +202,7 @@ Public Class SLP_Befehle
         End Sub
 
         Public Overrides Function CanExecute(parameter As Object) As Boolean
+            If _Befehle.SLPFenster Is Nothing Then Return False
             Dim sel = _Befehle.SLPFenster.Selection
             ' Only inputs and outputs of distributions can be mirrored. An SLPSimpleSelection is
             ' not accepted here.
@@ -231,6 +233,7 @@ Public Class SLP_Befehle
         End Sub
 
         Public Overrides Function CanExecute(parameter As Object) As Boolean
+            If _Befehle.SLPFenster Is Nothing Then Return False
             Dim sel = _Befehle.SLPFenster.Selection
             ' The parameter has to be a Boolean. A menu item or key binding that sets no
             ' CommandParameter leaves this command disabled.
