@@ -745,7 +745,7 @@ Public Class StromlaufplanCtrl
     Private Sub AreaScroller_PreviewMouseDoubleClick(sender As Object, e As Input.MouseButtonEventArgs) Handles AreaScroller.PreviewMouseDoubleClick
         Dim rect As New Rect(0, 0, AreaScroller.ViewportWidth, AreaScroller.ViewportHeight)
         If rect.Contains(e.GetPosition(AreaScroller)) Then
-            If Selection IsNot Nothing Then
+            If Selection IsNot Nothing AndAlso Selection.Objekt IsNot Nothing Then
                 If TypeOf (Selection) Is SLPEingangSelection Then
                     ' 0 marks the input. Outputs are counted from 1, so Ausgang 0 becomes position
                     ' 1.
