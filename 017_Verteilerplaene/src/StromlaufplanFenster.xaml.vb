@@ -246,6 +246,12 @@ Public Class StromlaufplanFenster
         End If
     End Sub
 
+    Private Sub StromlaufplanFenster_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Closed
+        If Not IsNothing(_SLP) Then
+            RemoveHandler Verteilerplan.PropertyChanged, AddressOf Verteilerplan_Changed
+        End If
+    End Sub
+
     '''
     ''' Stromlaufplan geändert
     '''
