@@ -119,6 +119,6 @@ Partial Public Class VAPPruefungWnd
     ''' </summary>
     Private Sub VAPPruefungWnd_Closed(sender As Object, e As System.EventArgs) Handles Me.Closed
         'nach dem Schließen: überprüfen, ob 
-        If _lstFehler.Where(Function(x) x.Pruefung = VAP_Pruefungsart.Positionierung).Select(Function(x) x).Count > 0 Then VAP.AutoVerschiebenAufPlatte(Me.Owner)
+        If _lstFehler IsNot Nothing AndAlso _lstFehler.Where(Function(x) x.Pruefung = VAP_Pruefungsart.Positionierung).Select(Function(x) x).Count > 0 Then VAP.AutoVerschiebenAufPlatte(Me.Owner)
     End Sub
 End Class
