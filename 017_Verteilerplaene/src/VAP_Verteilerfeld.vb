@@ -147,7 +147,7 @@ Public Class VAP_Verteilerfeld
         ' The handler is detached before VAPParentID is reset, so that change notification does
         ' not reach Child_Changed and call removeChild again.
         RemoveHandler o.PropertyChanged, AddressOf Child_Changed
-        o.VAPParentID = -1
+        If o.VAPParentID = Me.VAPID Then o.VAPParentID = -1
         _children.Remove(oldChild)
         If removeFromVAP Then VAP.Remove(o, True, True)
     End Sub
@@ -298,7 +298,7 @@ Public Class VAP_Verteilerfeld
         If args.PropertyName = "VAPPosition" Then
             oldChild.Offset = oldChild.Objekt.VAPPosition - VAPPosition
         ElseIf args.PropertyName = "VAPParentID" AndAlso o.VAPParentID <> VAPID Then
-            removeChild(o)
+            removeChild(o, False)
         End If
     End Sub
 End Class
