@@ -56,7 +56,7 @@ Public Class VAP_Zaehlerplatz
             Return False
         End If
         updatePosition(z)
-        If z Is _zaehler Then AddHandler z.PropertyChanged, AddressOf Child_Changed
+        If Not (z Is _zaehler) Then AddHandler z.PropertyChanged, AddressOf Child_Changed
         _zaehler = z
         Return True
     End Function
@@ -81,8 +81,8 @@ Public Class VAP_Zaehlerplatz
     Private Sub updatePosition(z As clsZaehler)
         Dim dX = 0.5 * (Me.VAPBreite - z.VAPBreite)
         Dim dY = 0.5 * (Me.VAPHoehe - z.VAPHoehe)
-        z.VAPPosition = New Point(Me.VAPPosition.X + dX, Me.VAPPosition.Y + dY)
         z.VAPParentID = Me.VAPID
+        z.VAPPosition = New Point(Me.VAPPosition.X + dX, Me.VAPPosition.Y + dY)
     End Sub
 
     Public Overrides Function Edit(owner As Window) As Boolean
@@ -117,10 +117,17 @@ Public Class VAP_Zaehlerplatz
     End Sub
 
     ''' <summary>
-    ''' A meter moved on its own is snapped back to the centre of the place.
+    ''' A meter moved on its own is snapped back to the centre of the place; a meter given another
+    ''' parent is let go. The handler is off meanwhile, because every VAPPosition set raises this again.
     ''' </summary>
     Private Sub Child_Changed(sender As Object, args As System.ComponentModel.PropertyChangedEventArgs)
+        RemoveHandler _zaehler.PropertyChanged, AddressOf Child_Changed
+        If _zaehler.VAPParentID <> Me.VAPID Then
+            _zaehler = Nothing
+            Return
+        End If
         If args.PropertyName = "VAPPosition" Then updatePosition(_zaehler)
+        AddHandler _zaehler.PropertyChanged, AddressOf Child_Changed
     End Sub
 
 End Class
