@@ -280,10 +280,10 @@ Public Class VerteilerAufbauplan
     ''' <remarks></remarks>
     Public Sub RemoveAll()
         'Einzeln entfernen
-        While _elements.Count > 0
+        For Each o As Netzeditor.IVAP_Objekt In _elements.ToList()
             ' Notify is off so that only one Elemente notification is raised after the loop.
-            Remove(_elements(0), False)
-        End While
+            Remove(o, False)
+        Next
         'Dann fertig
         NotifyPropertyChanged("Elemente")
     End Sub
@@ -424,9 +424,9 @@ Public Class VerteilerAufbauplan
             While rd.Read()
                 Dim classID As Integer? = SyviNor.clsDatabase.IntegerAuslesen(rd, "ClassID")
                 Dim objectID As Integer = SyviNor.clsDatabase.IntegerAuslesen(rd, "ObjektID", -1)
-                ' This ID comes from the elements already in the plan, not from rows read earlier
-                ' in this loop.
-                If objectID = -1 Then objectID = GetNextVAPID()
+                ' This ID lies above those of the elements already in the plan and of rows read
+                ' earlier in this loop.
+                If objectID = -1 Then objectID = Math.Max(GetNextVAPID(), If(objects.Count = 0, 1, objects.Max(Function(x) x.VAPID) + 1))
                 'Eigenschaften
                 Dim o As AbstractVAPObject = AbstractVAPObject.Create(CType(classID.Value, AbstractVAPObject.VAPIDs), objectID, Verteilerplan.ID)
                 o.Bezeichnung = SyviNor.clsDatabase.StringAuslesen(rd, "Name", "")
