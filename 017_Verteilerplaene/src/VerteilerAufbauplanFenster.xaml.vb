@@ -505,6 +505,13 @@ Class VerteilerAufbauplanFenster
         Me.Close()
     End Sub
 
+    'Beim Schließen des Fensters...
+    Private Sub VerteilerAufbauplanFenster_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Closed
+        If _VAP Is Nothing Then Exit Sub
+        RemoveHandler Me.Verteilerplan.PropertyChanged, AddressOf Verteilerplan_Changed
+        RemoveHandler Me.VAP.PropertyChanged, AddressOf VAP_Changed
+    End Sub
+
     'Ansicht-Menüpunkte
     Private Sub MenuZoom_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles MenuZoomFenstergroesse.Click, MenuZoomVerkleinern.Click, MenuZoomVergroessern.Click, MenuZoom50.Click, MenuZoom75.Click, MenuZoom100.Click, MenuZoom150.Click, MenuZoom200.Click, MenuZoom300.Click, MenuZoomFensterbreite.Click, MenuZoomFensterhoehe.Click
         Dim data As Double = 100
