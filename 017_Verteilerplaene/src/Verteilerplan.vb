@@ -269,7 +269,7 @@ Public Class Verteilerplan
 			Remove(_elements(0), False)
 		End While
 
-		NotifyElementsChanged()
+		If notify Then NotifyElementsChanged()
 	End Sub
 
 	Private Sub NotifyPropertyChanged(prop As String)
