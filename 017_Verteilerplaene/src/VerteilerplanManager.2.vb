@@ -421,6 +421,10 @@ Public Class VerteilerplanManager
                 ' Unsuitable consumers are unassigned silently; only unknown plan IDs set
                 ' error_found and trigger the warning.
                 If TypeOf o Is clsVerbraucher AndAlso Not DirectCast(o, clsVerbraucher).IsVerteilerplanGeeignet Then
+                    If HasPlan(o.VerteilerplanID) Then
+                        Dim pv As Verteilerplan = Plan(o.VerteilerplanID)
+                        If pv.Remove(o, False) AndAlso Not prozessFinished.Contains(pv) Then prozessFinished.Add(pv)
+                    End If
                     o.VerteilerplanID = -1
                 ElseIf Not HasPlan(o.VerteilerplanID) Then
                     o.VerteilerplanID = -1
@@ -691,7 +695,7 @@ Public Class VerteilerplanManager
                 Next
                 Return True 'Exceptions eingeschlossen
             Else
-                Return True 'Keine Pläne vorhanden
+                Return _plaene.Count = 0 'Nur erfolgreich, wenn keine Pläne vorhanden
             End If
         Catch ex As Exception
             AppError.Message(ex, False)
