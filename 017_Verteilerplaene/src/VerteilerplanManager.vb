@@ -1,5 +1,6 @@
 Imports InstromKernel
 Imports Netzeditor
+Imports System.Linq
 
 ''' <summary>
 ''' MANAGER FÜR VERTEILERPLÄNE - INTERFACE ZU VERTEILERPLÄNEN ETC.
@@ -80,7 +81,7 @@ Class VerteilerplanManager
                 If (Exists(vp.Bezeichnung)) Then
                     Dim feldname As String = vp.Bezeichnung
                     ' The wizard's new plan is dropped and the existing one is carried on.
-                    vp = _plaene(feldname)
+                    vp = Plaene.First(Function(p) String.Compare(feldname, p.Bezeichnung, True) = 0)
 
                     ' Yes clears Lizenzauthentifizierung. Either answer goes on to edit the
                     ' existing plan.
