@@ -164,9 +164,9 @@ Public Class Verteilerplan_Befehle
 
                 m.Items.Add(sm)
             Next
-            ' The submenu is shown only for more than one plan. With a single plan there is
-            ' nothing to switch to.
-            If m.Items.Count > 1 Then
+            ' The submenu is shown for more than one plan. With a single plan it is shown only
+            ' when no plan is active, since otherwise there is nothing to switch to.
+            If m.Items.Count > 1 OrElse (m.Items.Count = 1 AndAlso VerteilerplanManager.Instance.SelectedPlan Is Nothing) Then
                 UI.Items.Add(m)
             End If
 
