@@ -1175,6 +1175,7 @@ New PropertyMetadata(""))
                 End If
 
                 ' Kurven löschen 
+                KurvenCanvas.Children.Clear()
                 For i = DiagrammCanvas.Children.Count - 1 To ChildrenCountKurven Step -1
                     DiagrammCanvas.Children.RemoveAt(i)
                 Next
@@ -2000,6 +2001,8 @@ New PropertyMetadata(""))
 
             Dim myPathFigure As New PathFigure
 
+            Dim myFigures As New PathFigureCollection
+
             Dim myPolyLinieSegment As PolyLineSegment = Nothing
 
             i = 0
@@ -2033,6 +2036,8 @@ New PropertyMetadata(""))
                                     myPolyLinieSegment.Points.Add(pt)
                                 Else
                                     myPathFigure.Segments.Add(myPolyLinieSegment)
+                                    myFigures.Add(myPathFigure)
+                                    myPathFigure = New PathFigure
                                     myPolyLinieSegment = New PolyLineSegment
                                     myPathFigure.StartPoint = pt
                                 End If
@@ -2051,7 +2056,7 @@ New PropertyMetadata(""))
             myPathFigure.Segments.Add(myPolyLinieSegment)
 
             Kurve = New PathGeometry
-            Kurve.Figures = New PathFigureCollection
+            Kurve.Figures = myFigures
             Kurve.Figures.Add(myPathFigure)
             Return True
         Catch ex As Exception
