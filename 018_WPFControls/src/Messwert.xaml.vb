@@ -491,17 +491,20 @@ Public Class Messwert
     ''' <summary> Aktuallisierung der Anzeige neu Zeichen </summary>
     Private Sub update()
         Try
+            txtPower.Text = PowerText
             ' Order of precedence: a non-empty ValueString is shown verbatim; otherwise NaN shows
             ' NullFormat; otherwise the number is formatted. In the first two cases the unit is
             ' cleared unless EinheitImmerAnzeigen is set.
             If String.IsNullOrEmpty(ValueString) Then
                 If Double.IsNaN(Value) Then
+                    txtOperator.Text = OperatorChar
                     txtValue.Text = NullFormat
                     If Not EinheitImmerAnzeigen Then txtUnit.Text = ""
                 Else
                     SetOperatorWertEinheit()
                 End If
             Else
+                txtOperator.Text = OperatorChar
                 txtValue.Text = ValueString
                 If Not EinheitImmerAnzeigen Then txtUnit.Text = ""
             End If
