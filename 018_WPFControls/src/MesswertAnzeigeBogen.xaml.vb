@@ -238,8 +238,8 @@ Partial Public Class MesswertAnzeigeBogen
     End Sub
     Private Sub update()
         ' Every setter ends here, so each change clears and rebuilds all children. Until the
-        ' control has a size nothing is drawn.
-        If (Me.ActualWidth <= 0 Or Me.ActualHeight <= 0) Then Exit Sub
+        ' control has a size, and while MaxValue equals MinValue, nothing is redrawn.
+        If (Me.ActualWidth <= 0 Or Me.ActualHeight <= 0 Or MaxValue = MinValue) Then Exit Sub
 
         ' The side margin is sized from the MaxValue label only, widened by 20 % plus
         ' ExtraTextSpace. Example: 300 × 200 control, label 20 × 16, ExtraTextSpace 0 gives txtX =
@@ -250,7 +250,7 @@ Partial Public Class MesswertAnzeigeBogen
         ' The centre sits half a label height above the bottom edge, so labels centred on the end
         ' points still end at the bottom edge.
         _ptCenter = New Point(Me.ActualWidth / 2, Me.ActualHeight - txtY / 2)
-        _radiusAchse = Math.Min(Me.ActualWidth / 2 - txtX, Me.ActualHeight - txtY / 2 - txtY)
+        _radiusAchse = Math.Max(0, Math.Min(Me.ActualWidth / 2 - txtX, Me.ActualHeight - txtY / 2 - txtY))
 
         _zeigerCur.Anchor = _ptCenter
         ' 2 px shorter than the axis radius so the tip stays short of the axis line.
@@ -347,8 +347,8 @@ Partial Public Class MesswertAnzeigeBogen
     Private Sub drawMarkers()
         Dim kStart As Komplex
         Dim kEnd As Komplex
-        ' Radians per value unit. Default: (0 − π) / (50 − 0) ≈ −0.0628. A MaxValue equal to
-        ' MinValue divides by zero.
+        ' Radians per value unit. Default: (0 − π) / (50 − 0) ≈ −0.0628. update stops before this
+        ' when MaxValue equals MinValue.
         Dim f As Double = (_angleMax_rad - _angleMin_rad) / (MaxValue - MinValue)
         ' Large ticks are 30 % of the radius and small ones 15 %, and both reach 3 % beyond it. At
         ' radius 126 that is 37.8, 18.9 and 3.78.
