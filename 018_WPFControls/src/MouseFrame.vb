@@ -82,6 +82,7 @@ Inherits ContentControl
   ''' </summary>
   Public Shadows Property BorderThickness() As Thickness
     Get
+      If Border Is Nothing Then Return New Thickness()
       Return Border.BorderThickness
     End Get
     Set(ByVal value As Thickness)
