@@ -264,7 +264,7 @@ Public Class PhyNumUpDown
         If Result <> clsTools.ZahlSignifikant(Result, Significance) Then
             Result = clsTools.ZahlSignifikant(Result, Significance)
             If IncreaseInt > 0 Then
-                Value = Result
+                Value = (Sign * Result)
                 TextBoxNumeric.Text = ValueString
                 TextBoxUnit.Text = _prefix + Unit
                 Exit Sub
