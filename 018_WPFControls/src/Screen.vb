@@ -47,8 +47,8 @@ Public Class Screen
             ' Neither side goes below 100.
             MainWindow.Width = Math.Max(percent * MainWindow.Width, 100)
             MainWindow.Height = Math.Max(percent * MainWindow.Height, 100)
-            MainWindow.Left = 0.5 * Math.Max(0, area.Width - MainWindow.Width)
-            MainWindow.Top = 0.5 * Math.Max(0, area.Height - MainWindow.Height)
+            MainWindow.Left = area.Left + 0.5 * Math.Max(0, area.Width - MainWindow.Width)
+            MainWindow.Top = area.Top + 0.5 * Math.Max(0, area.Height - MainWindow.Height)
             Return True
         End If
         Return False
