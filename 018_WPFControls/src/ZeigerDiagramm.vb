@@ -259,6 +259,8 @@ Public Class ZeigerDiagramm
 				' counterclockwise.
 				pEnd.Y = pnt0.Y - pEnd.Y
 				dc.DrawLine(p, pnt0, pEnd)
+			Else
+				dblBetrag = 0
 			End If
 
 			' Zero length is skipped because the head angle below divides by it.
