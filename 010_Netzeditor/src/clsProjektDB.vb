@@ -1750,7 +1750,7 @@ Public Class clsProjektDB
             AppError.Message(ex)
             Return False
         Finally
-            If DB.cnn IsNot Nothing AndAlso DB.cnn.State <> System.Data.ConnectionState.Closed Then DB.Close()
+            DB.Close()
             DB = Nothing
         End Try
     End Function
