@@ -17,10 +17,10 @@ Public Class Klemme
             Return CType(Wert, Color)
         End Get
         Set(ByVal value As Color)
+            ' A change redraws through OnRahmenfarbeChanged, also when XAML or a binding writes the
+            ' value. The default black raises no change, so Display is also called on Loaded and,
+            ' in the designer, on LayoutUpdated.
             SetValue(RahmenfarbeProperty, value)
-            ' XAML and bindings write the value through SetValue and skip this setter, so Display
-            ' is also called on Loaded and, in the designer, on LayoutUpdated.
-            Display()
         End Set
     End Property
 

@@ -225,9 +225,8 @@ Public Class Messwert
     Public Property Power() As Integer
         Set(ByVal value As Integer)
             SetValue(PropertyPower, value)
-            ' SetValue must come first because PowerText reads Power, along with the current
-            ' ValueString and Value.
-            txtPower.Text = PowerText
+            ' SetValue must come first because update shows PowerText, which reads Power, along
+            ' with the current ValueString and Value.
             update()
         End Set
         Get
