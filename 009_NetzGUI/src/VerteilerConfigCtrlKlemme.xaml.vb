@@ -86,6 +86,9 @@ Partial Public Class VerteilerConfigCtrlKlemme
     ''' </summary>
     Private Sub initializeValues()
         If Not _vo Is Nothing Then
+            ' The handler is detached while the pole list is refilled and the stored pole count is
+            ' selected. Otherwise its handler would refill the device list and overwrite the stored
+            ' PLE with the default for that pole count.
             RemoveHandler ComboBoxAnzahlPole.SelectionChanged, AddressOf ComboBoxAnzahlPole_SelectionChanged
             cbIsReiheneinbaumodul.IsChecked = _vo.IsReiheneinbaumodul
             PLENumUpDown.Value = _vo.PLE
@@ -105,10 +108,6 @@ Partial Public Class VerteilerConfigCtrlKlemme
 
                 PopulateAnzahlPole()
 
-                ' The handler is detached while the stored pole count is selected. Otherwise its
-                ' handler would refill the device list and overwrite the stored PLE with the
-                ' default for that pole count.
-                RemoveHandler ComboBoxAnzahlPole.SelectionChanged, AddressOf ComboBoxAnzahlPole_SelectionChanged
                 AnzahlPole = _vo.Param_AnzahlPole
                 ' This is the only place the handler is attached. Removing it first keeps it from
                 ' being attached twice when the item is set again.
