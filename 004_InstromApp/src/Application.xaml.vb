@@ -36,6 +36,8 @@ Class Application
 
         Dim Meldung As New dlgMeldung(dlgMeldung.enmMeldungsdialog.Fehler, "Exception", e.Exception.Message, Details, System.Windows.MessageBoxButton.OK)
         Meldung.ShowDialog()
+        ' Marked handled, so the program goes on after the message, as ProgrammEnde False asks.
+        e.Handled = True
 
     End Sub
 
