@@ -1015,15 +1015,15 @@ Public Partial Class EditorControl
     End Function
 
     ''' <summary>
-    ''' Starts at the grandparent of this control and matches only a class whose direct base type is
-    ''' Window.
+    ''' Walks up the logical tree from this control to the first Window, or Nothing when there is
+    ''' none.
     ''' </summary>
     Private Function GetParentWindow() As Window
-        Dim current As System.Windows.DependencyObject = Me.Parent
+        Dim current As System.Windows.DependencyObject = Me
 
         Do
             current = System.Windows.LogicalTreeHelper.GetParent(current)
-        Loop While current.GetType.BaseType IsNot GetType(System.Windows.Window)
+        Loop While current IsNot Nothing AndAlso Not TypeOf current Is System.Windows.Window
 
         Return current
     End Function
