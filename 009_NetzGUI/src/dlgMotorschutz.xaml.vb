@@ -187,7 +187,7 @@ Partial Public Class dlgMotorschutz
             InitValue = True
 
             ' A ratio change only ever raises the minimum; the maximum is left as entered.
-            If PhyUpDownEinstellwert_max.Value > 0 AndAlso PhyUpDownEinstellwert.Value > 0 Then
+            If PhyUpDownEinstellwert_max.Value > 0 AndAlso PhyUpDownEinstellwert.Value > 0 AndAlso NumUpDownEinstellwert_verh.Value > 0 Then
                 Dim EinstellwertMin As Double = ZahlSignifikant(PhyUpDownEinstellwert_max.Value / NumUpDownEinstellwert_verh.Value, 3)
 
                 If PhyUpDownEinstellwert.Value < EinstellwertMin Then
