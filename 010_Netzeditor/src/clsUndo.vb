@@ -116,15 +116,13 @@ Public Class clsUndo
             AppError.Message(ex)
             Return False
         Finally
-            ' Runs after a failure too, but is skipped at position 0. It restores BezugsObjekt
-            ' and BezugsPosition from the edit-mode selection that the replay overwrote.
-            If BefehlsNr >= 1 Then
-                SendUndoInfo()
-                With Netz.NetzBefehle
-                    .BezugsObjekt = .SelectedObjectEditMode
-                    .BezugsPosition = .SelectedPositionEditMode
-                End With
-            End If
+            ' Runs after a failure too. It restores BezugsObjekt and BezugsPosition from the
+            ' edit-mode selection that the replay overwrote.
+            SendUndoInfo()
+            With Netz.NetzBefehle
+                .BezugsObjekt = .SelectedObjectEditMode
+                .BezugsPosition = .SelectedPositionEditMode
+            End With
         End Try
     End Function
 
