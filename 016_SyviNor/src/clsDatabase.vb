@@ -161,9 +161,9 @@ Public Class clsDatabase
             ret = cmd.ExecuteNonQuery
             Return ret
         Catch err As Exception
-            ' An OleDbException with this ErrorCode sets Exists and returns 0 without a message.
+            ' A duplicate key (Jet error 3022) sets Exists and returns 0 without a message.
             ' Every other failure is reported and returns -1.
-            If TypeOf err Is OleDbException AndAlso CType(err, OleDbException).ErrorCode = (-2147467259) Then
+            If TypeOf err Is OleDbException AndAlso CType(err, OleDbException).ErrorCode = (-2147467259) AndAlso CType(err, OleDbException).Errors.Count > 0 AndAlso CType(err, OleDbException).Errors(0).SQLState = "3022" Then
                 Exists = True
                 Return 0
             End If
@@ -244,9 +244,9 @@ Public Class clsDatabase
             ret = cmd.ExecuteNonQuery
             Return ret
         Catch err As Exception
-            ' Same handling as the Insert overload with Exists: this ErrorCode sets Exists and
+            ' Same handling as the Insert overload with Exists: a duplicate key sets Exists and
             ' returns 0 without a report.
-            If TypeOf err Is OleDbException AndAlso CType(err, OleDbException).ErrorCode = (-2147467259) Then
+            If TypeOf err Is OleDbException AndAlso CType(err, OleDbException).ErrorCode = (-2147467259) AndAlso CType(err, OleDbException).Errors.Count > 0 AndAlso CType(err, OleDbException).Errors(0).SQLState = "3022" Then
                 Exists = True
                 Return 0
             End If
