@@ -1093,7 +1093,7 @@ Public Class clsListen
                                 ByVal y As clsStueckListeEintrag) As Integer Implements System.Collections.Generic.IComparer(Of clsStueckListeEintrag).Compare
             If x.ClassID < y.ClassID Then Return -1
             If x.ClassID > y.ClassID Then Return 1
-            Return If(x.Daten < y.Daten, -1, 1)
+            Return If(x.Daten < y.Daten, -1, If(x.Daten > y.Daten, 1, 0))
         End Function
     End Class
 
