@@ -319,7 +319,7 @@ Public Class clsProjektExport
             Dim iC As Integer = 0
             Dim xc(0) As Xml.Linq.XElement
             ' Setting xrc to Nothing marks that there is no RCD wrapper. Further down, this makes
-            ' xc(0) the result and sends the meter into xc(0).
+            ' xc(0) the result.
             If RCD Is Nothing Then
                 iC = Create_Circuit_Elemente(Zweig, ObjektListe, xc)
                 ex = RekursionVerteilung(Zweig, Zweig.Out_Verteilung, xc(iC - 1))
@@ -374,8 +374,8 @@ Public Class clsProjektExport
             If ex IsNot Nothing Then
                 Return ex
             End If
-            ' With an RCD, the meter goes under the RCD element. Without one, it goes under the
-            ' first circuit.
+            ' Create_Zaehler_Element puts the meter on the project element for these formats and
+            ' returns Nothing, so it is not added under the RCD element or the first circuit too.
             If Zaehler IsNot Nothing AndAlso Def.Typ <> enmXML_Typ.GMC_Profitest Then ' bei Profitest kein Export der Zähler
                 Dim xeZaehler As Xml.Linq.XElement
                 If xrc Is Nothing Then
@@ -715,8 +715,9 @@ Public Class clsProjektExport
     End Function
 
     ''' <summary>
-    ''' For formats other than DDS_CAD, the meter is also appended directly to the project element
-    ''' (ExportAnlage.xp), not only returned. This needs WriteAnlage to have set ExportAnlage first.
+    ''' For formats other than DDS_CAD, the meter is appended directly to the project element
+    ''' (ExportAnlage.xp) and Nothing is returned, so the caller adds it nowhere else. This needs
+    ''' WriteAnlage to have set ExportAnlage first.
     ''' </summary>
     Private Function Create_Zaehler_Element(Zaehler As clsZaehler) As Xml.Linq.XElement
         Dim position As String
@@ -749,6 +750,7 @@ Public Class clsProjektExport
             ' der Zähler wird in XML-Datei nicht dem Circuit angehängt
             ' Der Zähler wird direkt an die Anlage angeschlossen und nicht an den ersten Stromkreis.
             ExportAnlage.xp.Add(xe)
+            Return Nothing
         End If
         Return xe
     End Function
