@@ -474,7 +474,7 @@ Public Class clsProjektExport
 
             ' An empty file name leaves out the --file option.
             If datei <> "" Then
-                option_file = " --file=" & datei
+                option_file = " --file=""" & datei & """"
             End If
             option_todo = " --todo=" & todo
 
