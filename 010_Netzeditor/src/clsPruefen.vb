@@ -875,7 +875,6 @@ Friend Class clsPruefen
                                         ByRef Steckdose As Boolean,
                                         ByRef AnzahlVerbraucher As Integer) As Boolean
     Dim Strom As Double
-    AnzahlVerbraucher = 0
     For Each LastStruktur In KnotenEingang.Lasten
       ' A socket ends this node at once, and its remaining loads are not added.
       If LastStruktur.Verbraucher.Param_Steckdose Then
