@@ -169,6 +169,7 @@ Public Class clsVerteilung
 
             ' SucheUeberstromSchutzorgan stops the recursion at the first overcurrent protective
             ' device it meets.
+            UeberstromSchutzorgan_gefunden = False
             Me.Netz.StartRecursion(Me, New clsNetz.ObjektFkt(AddressOf SucheUeberstromSchutzorgan), 0, Nothing)
             Return Not UeberstromSchutzorgan_gefunden
         Catch ex As Exception
