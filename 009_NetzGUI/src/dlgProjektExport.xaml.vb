@@ -543,11 +543,14 @@ Partial Public Class dlgProjektExport
             ImportProgressBar.Value = 100
             TextBlockProgress.Text = Anwendung.Translate("Speichern")
             ErrorEx = ProjektExport.Speichern()
-            TextBlockProgress.Text = Anwendung.Translate("Fertig")
+            ' A failed save falls through to the error handling below.
+            If ErrorEx Is Nothing Then
+                TextBlockProgress.Text = Anwendung.Translate("Fertig")
 
-            Anwendung.Hinweis(Anwendung.Translate("Ausgewählte Anlagen wurden erfolgreich exportiert!"), "", MessageBoxButton.OK, Nothing)
-            Me.Close()
-            Return
+                Anwendung.Hinweis(Anwendung.Translate("Ausgewählte Anlagen wurden erfolgreich exportiert!"), "", MessageBoxButton.OK, Nothing)
+                Me.Close()
+                Return
+            End If
         End If
 
         AppError.Message(ErrorEx, False)
