@@ -195,8 +195,8 @@ Partial Public Class NumUpDown
 
         ' the following code snipped will set the DataContext of
         ' the TextBox to the correct DataContext in case it is
-        ' created dynamically by user code
-        Me.DataContext = Me
+        ' created dynamically by user code, while the control keeps the data context it inherits
+        TextBoxNumeric.DataContext = Me
     End Sub
 
     Protected Sub TextBoxNumeric_Loaded(sender As Object, e As System.Windows.RoutedEventArgs)

@@ -333,12 +333,13 @@ Public Class PhyNumUpDown
 #Region "Loading of the user control"
     Private Sub UserControl_Loaded(ByVal sender As Object, ByVal e As RoutedEventArgs)
         ' The timer is created disabled and only the button handlers start and stop it.
-        ' DataContext = Me makes bindings inside the control resolve against its own properties.
+        ' The text box's DataContext = Me makes bindings inside it resolve against the control's
+        ' own properties, while the control keeps the data context it inherits.
         _timer = New DispatcherTimer
         AddHandler _timer.Tick, New EventHandler(AddressOf Tick)
         _timer.Interval = TimeSpan.FromMilliseconds(_timerIntervall)
         _timer.IsEnabled = False
-        DataContext = Me
+        TextBoxNumeric.DataContext = Me
     End Sub
 
     Private Sub TextBoxNumeric_Loaded(ByVal sender As Object, ByVal e As RoutedEventArgs)
