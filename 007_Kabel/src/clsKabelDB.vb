@@ -151,9 +151,9 @@ Public Class clsKabelDB
     Public Function GetStromAb(ByVal VerlegeartID As String, ByVal IsoMaterialID As Short, ByVal LeitungsArtID As Short, ByVal LeiterMatID As Short, ByVal BetriebasrtID As Short, ByVal Querschnitt As Double) As Double
         Dim SQL As String
 
-        ' Matches every cross-section at or above the given one. The query has no ORDER BY, so
-        ' it does not fix which matching row supplies the value.
-        SQL = "Select " & "Imax30" & " from VIEW_Strombelastbarkeit Where RefVAID = " & SqlText(VerlegeartID) & " and IsoMaterialID = " & IsoMaterialID & " and LeitungsartID = " & LeitungsArtID & " and LeiterMaterialID = " & LeiterMatID & " and BetriebsartID = " & BetriebasrtID & " and Querschnitt >= " & Querschnitt.ToString().Replace(",", ".")
+        ' Matches every cross-section at or above the given one; ascending order makes the
+        ' smallest of them supply the value.
+        SQL = "Select " & "Imax30" & " from VIEW_Strombelastbarkeit Where RefVAID = " & SqlText(VerlegeartID) & " and IsoMaterialID = " & IsoMaterialID & " and LeitungsartID = " & LeitungsArtID & " and LeiterMaterialID = " & LeiterMatID & " and BetriebsartID = " & BetriebasrtID & " and Querschnitt >= " & Querschnitt.ToString().Replace(",", ".") & " ORDER BY Querschnitt ASC"
         Return (Me.DB.SelectDouble(SQL, Me.ParameterLand, Double.NaN))
     End Function
 
