@@ -1885,11 +1885,14 @@ Public Class clsNetzBefehle
                         Throw New Exception(CopyTreeErrorText(InsertZweig.ClassID))
                     End If
                     If MyBase.EinfuegenZweig_dahinter(srcInsert, Kopie) Then
-                        If TypeOf srcInsert Is clsVerteilung Then
-                            ' When a board was pasted, the forward entry stores the copied branch.
-                            .Undo.Add_Forward(.EinfuegenK, Kopie.ClassID, .BezugsObjekt, .BezugsPosition, New clsErweiterteParameter(Kopie, enmEinfuegen.Zweig_dahinter), False)
-                        Else
-                            .Undo.Add_Forward(.EinfuegenK, srcInsert.ClassID, .BezugsObjekt, .BezugsPosition, New clsErweiterteParameter(srcInsert, enmEinfuegen.Zweig_dahinter), False)
+                        If Not .Undo_Befehl AndAlso Not .Forward_Befehl Then
+                            If TypeOf srcInsert Is clsVerteilung Then
+                                ' When a board was pasted, the forward entry stores the copied branch.
+                                .Undo.Add_Forward(.EinfuegenK, Kopie.ClassID, .BezugsObjekt, .BezugsPosition, New clsErweiterteParameter(Kopie, enmEinfuegen.Zweig_dahinter), False)
+                            Else
+                                .Undo.Add_Forward(.EinfuegenK, srcInsert.ClassID, .BezugsObjekt, .BezugsPosition, New clsErweiterteParameter(srcInsert, enmEinfuegen.Zweig_dahinter), False)
+                            End If
+                            .Changed = True
                         End If
                         If Not .Undo_Befehl Then
                             .Undo.SendUndoInfo()
