@@ -163,13 +163,21 @@ Public Class clsDatabase
         Catch err As Exception
             ' A duplicate key (Jet error 3022) sets Exists and returns 0 without a message.
             ' Every other failure is reported and returns -1.
-            If TypeOf err Is OleDbException AndAlso CType(err, OleDbException).ErrorCode = (-2147467259) AndAlso CType(err, OleDbException).Errors.Count > 0 AndAlso CType(err, OleDbException).Errors(0).SQLState = "3022" Then
+            If IstDoppelterSchluessel(err) Then
                 Exists = True
                 Return 0
             End If
             Call AppError.Message(err, False)
             Return -1
         End Try
+    End Function
+
+    ''' <summary>
+    ''' True for Jet's duplicate-key error (3022), which the Exists overloads report as an existing row.
+    ''' </summary>
+    Private Shared Function IstDoppelterSchluessel(ByVal err As Exception) As Boolean
+        Dim oleErr As OleDbException = TryCast(err, OleDbException)
+        Return oleErr IsNot Nothing AndAlso oleErr.ErrorCode = (-2147467259) AndAlso oleErr.Errors.Count > 0 AndAlso oleErr.Errors(0).SQLState = "3022"
     End Function
 
     Public Function InsertCommand(ByVal TableName As String, ByVal ParameterListe As clsParameterListe, ByRef cmd As OleDbCommand) As Boolean
@@ -246,7 +254,7 @@ Public Class clsDatabase
         Catch err As Exception
             ' Same handling as the Insert overload with Exists: a duplicate key sets Exists and
             ' returns 0 without a report.
-            If TypeOf err Is OleDbException AndAlso CType(err, OleDbException).ErrorCode = (-2147467259) AndAlso CType(err, OleDbException).Errors.Count > 0 AndAlso CType(err, OleDbException).Errors(0).SQLState = "3022" Then
+            If IstDoppelterSchluessel(err) Then
                 Exists = True
                 Return 0
             End If
